@@ -1,0 +1,9 @@
+Imports WELROLOR.Registry
+
+Public Class RegistryTests
+    <Fact>
+    Public Sub Smoke()
+        Dim r As New clsRegistry
+        Assert.NotNull(r)
+    End Sub
+End Class
