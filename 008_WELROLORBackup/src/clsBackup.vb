@@ -948,7 +948,7 @@ Wiederholung:
                         dr("SQLUser") = moRestorConfig.DBUser
                         dr("sqlPW") = moRestorConfig.DBPasswort
                         dr("Laufwerk") = moConfig.NetzlaufwerkBuchstabe
-                        dr("UNCPath") = Network.clsNetwork.GetHostName & "\X5Database"
+                        dr("UNCPath") = "\\" & Network.clsNetwork.GetHostName & "\X5Database"
                         oResultX5Kasse.Rows.Add(dr)
 
                     End If
@@ -1067,6 +1067,9 @@ Wiederholung:
                 End If
 
             Next
+
+            ' The client configuration program (005) reads this table from welrolorX5Config.xml.
+            If Not oResultX5Kasse Is Nothing Then oResultX5Kasse.WriteXml(moConfig.AutoConfigPath & "welrolorX5Config.xml")
         Catch ex As Exception
             AddLog("Fehler: ")
             AddLog(ex.Message)
@@ -2516,7 +2519,8 @@ skipSicherungsConfig:
         Next
         Directory.Delete(Tools.clsPath.Temp & "\WELROLOR\Dasi")
 
-        RaiseEvent EndBackup(failed)
+        mblnIsBurning = False
+        RaiseEvent EndBackup(Not failed)
         ' Setting the WithEvents field to Nothing detaches the Handles methods. CDREcorders
         ' creates a fresh burner on its next call.
         moBurner = Nothing
@@ -2526,7 +2530,7 @@ skipSicherungsConfig:
         If txt <> "" Then
             ' Abort is passed as a literal, so a handler cannot cancel the burn through this
             ' event.
-            RaiseEvent ZipProgress(Percent, "Backup CD wird erstellt", "Backup CD wird erstellt", CLng(0), CLng(0), Zip.clsZip.eZipMethod.Komprimieren, False)
+            RaiseEvent ZipProgress(Percent, "Backup CD wird erstellt", "Backup CD wird erstellt", CLng(0), CLng(0), Zip.clsZip.eZipMethod.Compress, False)
         End If
     End Sub
 

@@ -278,7 +278,7 @@ Public Class clsOption
         End If
         Return False
     End Function
-    Public Function LoadOptions(ByVal Path As String, ByVal Filename As String) As Boolean
+    Public Function LoadOptions(Optional ByVal Path As String = "", Optional ByVal Filename As String = "default.buj") As Boolean
         Dim strFilepath As String = ""
         Dim strXMLFilename As String = ""
         If Path.Length = 0 Then
