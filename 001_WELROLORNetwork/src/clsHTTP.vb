@@ -92,7 +92,7 @@ Public Class clsHTTP
             Do
                 count = File.Read(b, 0, 1024)
                 If FileContent Is Nothing Then FileContent = New ArrayList
-                FileContent.Add(byteToString(b))
+                If count > 0 Then FileContent.Add(byteToString(b).Substring(0, count))
                 pos += count
                 ' If Length throws, max keeps its previous value, which is 0 before any success.
                 Try

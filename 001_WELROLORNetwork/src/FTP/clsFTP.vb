@@ -1037,7 +1037,7 @@ Public Class clsFTP
 
                     RequestFTP.KeepAlive = mblnKeepAlive
                     RequestFTP.UseBinary = mblnUseBinary
-                    RequestFTP.Method = "STOU"
+                    RequestFTP.Method = "STOR"
                     RequestFTP.UsePassive = mblnUsePassiv
                     RequestFTP.Credentials = New NetworkCredential(mstrUser, mstrPW)
                     LokalFile = New FileStream(localfile, FileMode.Open)
@@ -1168,7 +1168,7 @@ Public Class clsFTP
 
             reqFTP = CType(FtpWebRequest.Create(mstrHost & folder), FtpWebRequest)
 
-            reqFTP.Method = "NLST"
+            reqFTP.Method = "LIST"
             reqFTP.UseBinary = mblnUseBinary
             reqFTP.KeepAlive = mblnKeepAlive
             reqFTP.UsePassive = mblnUsePassiv
@@ -1254,8 +1254,8 @@ Public Class clsFTP
     Public Function GetFileSizeFromServer(sFile As String) As Long
         Dim ret As Long = -1
         Try
-            For Each dr As DataRow In GetFolder(sFile).Rows
-                ret = CLng(dr.Item("length"))
+            For Each dr As DataRow In GetFolder(sFile.Substring(0, sFile.LastIndexOf("/") + 1)).Rows
+                If dr.Item("name").ToString = sFile.Substring(sFile.LastIndexOf("/") + 1) Then ret = CLng(dr.Item("length"))
             Next
         Catch ex As Exception
             Throw GetFTPError(ex, 4)
