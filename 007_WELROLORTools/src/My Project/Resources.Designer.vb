@@ -1,0 +1,42 @@
+Option Strict On
+Option Explicit On
+
+Namespace My.Resources
+
+    ''' <summary>
+    ''' Stark typisierte Ressourcenklasse für die Ressourcen dieses Projekts (My Project\Resources.resx).
+    ''' </summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(),
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Private resourceCulture As Global.System.Globalization.CultureInfo
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("WELROLOR.Tools.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set(ByVal value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property terralogoHDy() As Global.System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("terralogoHDy", resourceCulture), Global.System.Drawing.Bitmap)
+            End Get
+        End Property
+    End Module
+End Namespace
