@@ -177,31 +177,31 @@ Public Class clsRegistry
             Select Case area
                 Case Registry.HKey_Classes_Root
                     If RegKey = "\" Then
-                        moRegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(RegKey)
+                        moRegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("")
                     Else
                         moRegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(RegKey)
                     End If
                 Case Registry.HKey_Current_Config
                     If RegKey = "\" Then
-                        moRegistryKey = Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(RegKey)
+                        moRegistryKey = Microsoft.Win32.Registry.CurrentConfig.OpenSubKey("")
                     Else
                         moRegistryKey = Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(RegKey)
                     End If
                 Case Registry.HKey_Current_User
                     If RegKey = "\" Then
-                        moRegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RegKey)
+                        moRegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("")
                     Else
                         moRegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RegKey)
                     End If
                 Case Registry.HKey_Local_Maschine
                     If RegKey = "\" Then
-                        moRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RegKey)
+                        moRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("")
                     Else
                         moRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RegKey)
                     End If
                 Case Registry.HKey_Users
                     If RegKey = "\" Then
-                        moRegistryKey = Microsoft.Win32.Registry.Users.OpenSubKey(RegKey)
+                        moRegistryKey = Microsoft.Win32.Registry.Users.OpenSubKey("")
                     Else
                         moRegistryKey = Microsoft.Win32.Registry.Users.OpenSubKey(RegKey)
                     End If
