@@ -605,7 +605,7 @@ Public Class clsX5MandantenInfo
         Dim oreg As New WELROLOR.Registry.clsRegistry
         Dim rst = CreateObject("TD_DBObjects.clsRecordset")
         Try
-            If oreg.LoadKey(WELROLOR.Registry.clsRegistry.Registry.HKEY_LOCAL_MACHINE, "SOFTWARE\WELROLOR Data GmbH\Mandanten\PP32") Then
+            If oreg.LoadKey(WELROLOR.Registry.clsRegistry.Registry.HKey_Local_Maschine, "SOFTWARE\WELROLOR Data GmbH\Mandanten\PP32") Then
                 For Each key As String In oreg.Values
                     If key.ToLower = "backuppath" Then
                         returnvalue = oreg.Value(key)
