@@ -1,0 +1,140 @@
+Imports System.IO
+Imports WELROLOR.Backup
+Imports Microsoft.Win32
+
+Public Class BackupTests
+    Private mstrMeldung As String = ""
+    Private mblnEnde As Boolean?
+    Private mintStart As Integer
+    Private mintProgress As Integer
+
+    Public Sub New()
+        Umgebung()
+    End Sub
+
+    Private Sub Meldung(ByVal txt As String, ByRef Answer As Object)
+        mstrMeldung = txt
+    End Sub
+
+    ''' <summary>Ein Backup wie es der Datensicherungsassistent anlegt, mit einem weiteren Ordner.</summary>
+    Private Function NeuesBackup() As clsBackup
+        Dim b As New clsBackup("WELROLOR X5")
+        Dim sQuelle As String = NeuerOrdner()
+        File.WriteAllText(Path.Combine(sQuelle, "brief.txt"), "Hallo")
+        b.Config.OtherFolders.Add(sQuelle)
+        AddHandler b.StartBackup, Sub() mintStart += 1
+        AddHandler b.EndBackup, Sub(ok As Boolean) mblnEnde = ok
+        AddHandler b.Progress, Sub(v As Integer, m As Integer, t As String) mintProgress += 1
+        AddHandler b.Message, AddressOf Meldung
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub SichertWeitereOrdnerNummeriertAufDisk()
+        Dim sZiel As String = NeuerOrdner()
+        File.WriteAllText(Path.Combine(sZiel, "sicherung.zip"), "alt")
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.OnDisk = True
+        b.Config.BackupPath = Path.Combine(sZiel, "sicherung.zip")
+
+        b.BackItUp()
+
+        Dim blnVerschluesselt As Boolean
+        Assert.Equal({"OF.zip", "of.conf"}, Eintraege(Path.Combine(sZiel, "sicherung_1.zip"), blnVerschluesselt).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray)
+        Assert.True(blnVerschluesselt)
+        Assert.Equal(Path.Combine(sZiel, "sicherung.zip"), b.Config.BackupPath)
+        Assert.Equal(1, mintStart)
+        Assert.True(mintProgress > 0)
+        Assert.True(mblnEnde)
+        Assert.NotEmpty(b.Log)
+    End Sub
+
+    <Fact>
+    Public Sub OhnePfadOderZielBrichtMitDemFehlercodeAb()
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.BackupPath = ""
+        Assert.Equal("101610000001", Assert.Throws(Of Exception)(Sub() b.BackItUp()).InnerException.Message)
+        b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")
+        b.Config.OnDisk = False
+        Assert.Equal("101610000002", Assert.Throws(Of Exception)(Sub() b.BackItUp()).InnerException.Message)
+    End Sub
+
+    <Fact>
+    Public Sub SichertPerFTPUndVerwaltetDieDateienDort()
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.OnDisk = False
+        b.Config.FTP = True
+        b.Config.FTPServer = "localhost"
+        b.Config.FTPUser = "welrolor"
+        b.Config.FTPPasswort = "welrolor"
+        b.Config.BackupPath = "/"
+        Dim sName As String = "Datensicherung_von__" & Today.ToString("dd_MM_yyyy") & ".zip"
+
+        b.BackItUp()
+
+        Assert.True(mblnEnde)
+        Assert.True(b.CheckFTP())
+        Assert.Contains(sName, b.getFTPDirectorys("/").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        Assert.True(b.FTPDeleteFile(sName))
+        Assert.DoesNotContain(sName, b.getFTPDirectorys("/").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        b.Config.FTPPasswort = "falsch"
+        Assert.False(b.CheckFTP())
+    End Sub
+
+    <Fact>
+    Public Sub SichertInDenWELROLORTresor()
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.FTPUser = "welrolor"
+        b.Config.FTPPasswort = "falsch"
+        Assert.Throws(Of Exception)(Function() b.CheckWELROLORTresor())
+        b.Config.FTPPasswort = "welrolor"
+        Assert.True(b.CheckWELROLORTresor())
+        Assert.Equal("ftp://backup3.datentresor.example", b.Config.FTPServer)
+        b.Config.OnDisk = False
+        b.Config.WELROLORTresor = True
+
+        b.BackItUp()
+
+        Assert.True(mblnEnde)
+        Assert.Contains("Datensicherung_von__" & Today.ToString("dd_MM_yyyy") & ".zip",
+                        b.getFTPDirectorys("/users/welrolor/").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+    End Sub
+
+    <Fact>
+    Public Sub OhneLizenzWerdenKeineDatenbankenGesichert()
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")
+        b.Config.X5KasseDB.Add(1)
+        b.Config.X5Catalogs.Add(1)
+
+        Assert.Equal("Fehler bei der Sicherung der X5 Daten!", Assert.Throws(Of Exception)(Sub() b.BackItUp()).Message)
+
+        Assert.Contains("nicht über die erforderliche Lizenz verfügen", mstrMeldung)
+        Assert.Contains(b.Log, Function(s) s.EndsWith("Lizenz nicht vorhanden."))
+        Assert.False(File.Exists(b.Config.BackupPath))
+        Assert.Empty(Directory.GetFiles(WELROLOR.Tools.clsPath.Temp & "\WELROLOR\Dasi", "*.mdb"))
+        Assert.Equal(eLizenzDemo, b.CheckBackupAssistLizenz("WELROLOR X5"))
+    End Sub
+
+    Private ReadOnly eLizenzDemo As clsBackup.eLizenz = clsBackup.eLizenz.Demo
+
+    <Fact>
+    Public Sub ListetDieKassenUndLaedtEine()
+        Const Schluessel As String = "SOFTWARE\WELROLOR Data GmbH\Kasse\7"
+        Dim sMdb As String = Path.Combine(NeuerOrdner(), "kasse7.mdb")
+        Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(Schluessel)
+            k.SetValue("Name", "Laden")
+            k.SetValue("DBPath", sMdb)
+        End Using
+        Try
+            Dim r As DataRow = NeuesBackup().GetPosSystems().Select("ID = 7").Single
+            Assert.Equal("Laden", r(0))
+            Assert.Equal(sMdb, r(2))
+            Dim oPos As New WELROLOR.Backup.X5POSBackup.X5PosInfo
+            Assert.Equal(sMdb, oPos.LoadPosMandant(7).DBPath)
+            Assert.Throws(Of Exception)(Function() oPos.LoadPosMandant(8))
+        Finally
+            Registry.LocalMachine.DeleteSubKeyTree(Schluessel)
+        End Try
+    End Sub
+End Class
