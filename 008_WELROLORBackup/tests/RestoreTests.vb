@@ -64,6 +64,12 @@ Public Class RestoreTests
     End Function
 
     <Fact>
+    Public Sub ListetDieX5Mandanten()
+        Dim dt As DataTable = New clsBackup("WELROLOR X5").GetX5Mandanten()
+        Assert.Equal({"Muster"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Mandantenname"))))
+    End Sub
+
+    <Fact>
     Public Sub ErkenntSicherungenUndListetIhreSaetze()
         Dim sArchiv As String = X5Archiv()
         Dim b As clsBackup = NeueRuecksicherung(sArchiv)
