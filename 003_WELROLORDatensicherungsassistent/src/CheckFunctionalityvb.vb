@@ -90,11 +90,11 @@ Public Class CheckFunctionalityvb
             ' Results other than the three cases below show nothing and leave _Testsuccess
             ' unchanged.
             Select Case _ftp.DoFileEvents(False)
-                Case clsFTP.FTPResults.EndeFehler
+                Case clsFTP.FTPResults.AbgebrochenAutomatisch
                     MsgBox("Abbruch Fehler")
-                Case clsFTP.FTPResults.EndeUserabort
+                Case clsFTP.FTPResults.AbgebrochenUser
                     MsgBox("Abbruch User")
-                Case clsFTP.FTPResults.EndeErfolgreich
+                Case clsFTP.FTPResults.Erfolgreich
                     _Testsuccess = True
             End Select
         End If
@@ -106,11 +106,11 @@ Public Class CheckFunctionalityvb
             If CreateFile(strTempFile, 1024) Then
                 _ftp.AddFileToUpload("uploadtest", strTempFile, "", "")
                 Select Case _ftp.DoFileEvents(False)
-                    Case clsFTP.FTPResults.EndeFehler
+                    Case clsFTP.FTPResults.AbgebrochenAutomatisch
                         MsgBox("Abbruch Fehler")
-                    Case clsFTP.FTPResults.EndeUserabort
+                    Case clsFTP.FTPResults.AbgebrochenUser
                         MsgBox("Abbruch User")
-                    Case clsFTP.FTPResults.EndeErfolgreich
+                    Case clsFTP.FTPResults.Erfolgreich
                         _Testsuccess = True
                 End Select
             End If
@@ -123,11 +123,11 @@ Public Class CheckFunctionalityvb
             If CreateFile(strTempFile, 1000 * 1000) Then
                 _ftp.AddFileToUpload("uploadtest", strTempFile, "", "")
                 Select Case _ftp.DoFileEvents(False)
-                    Case clsFTP.FTPResults.EndeFehler
+                    Case clsFTP.FTPResults.AbgebrochenAutomatisch
                         MsgBox("Abbruch Fehler")
-                    Case clsFTP.FTPResults.EndeUserabort
+                    Case clsFTP.FTPResults.AbgebrochenUser
                         MsgBox("Abbruch User")
-                    Case clsFTP.FTPResults.EndeErfolgreich
+                    Case clsFTP.FTPResults.Erfolgreich
                         _Testsuccess = True
                 End Select
             End If
@@ -139,11 +139,11 @@ Public Class CheckFunctionalityvb
             If CreateFile(strTempFile, 10 * 1000 * 1000) Then
                 _ftp.AddFileToUpload("uploadtest", strTempFile, "", "")
                 Select Case _ftp.DoFileEvents(False)
-                    Case clsFTP.FTPResults.EndeFehler
+                    Case clsFTP.FTPResults.AbgebrochenAutomatisch
                         MsgBox("Abbruch Fehler")
-                    Case clsFTP.FTPResults.EndeUserabort
+                    Case clsFTP.FTPResults.AbgebrochenUser
                         MsgBox("Abbruch User")
-                    Case clsFTP.FTPResults.EndeErfolgreich
+                    Case clsFTP.FTPResults.Erfolgreich
                         _Testsuccess = True
                 End Select
             End If
@@ -155,11 +155,11 @@ Public Class CheckFunctionalityvb
             If CreateFile(strTempFile, 100 * 1000 * 1000) Then
                 _ftp.AddFileToUpload("uploadtest", strTempFile, "", "")
                 Select Case _ftp.DoFileEvents(False)
-                    Case clsFTP.FTPResults.EndeFehler
+                    Case clsFTP.FTPResults.AbgebrochenAutomatisch
                         MsgBox("Abbruch Fehler")
-                    Case clsFTP.FTPResults.EndeUserabort
+                    Case clsFTP.FTPResults.AbgebrochenUser
                         MsgBox("Abbruch User")
-                    Case clsFTP.FTPResults.EndeErfolgreich
+                    Case clsFTP.FTPResults.Erfolgreich
                         _Testsuccess = True
                 End Select
             End If
@@ -171,11 +171,11 @@ Public Class CheckFunctionalityvb
             If CreateFile(strTempFile, 1000 * 1000 * 1000) Then
                 _ftp.AddFileToUpload("uploadtest", strTempFile, "", "")
                 Select Case _ftp.DoFileEvents(False)
-                    Case clsFTP.FTPResults.EndeFehler
+                    Case clsFTP.FTPResults.AbgebrochenAutomatisch
                         MsgBox("Abbruch Fehler")
-                    Case clsFTP.FTPResults.EndeUserabort
+                    Case clsFTP.FTPResults.AbgebrochenUser
                         MsgBox("Abbruch User")
-                    Case clsFTP.FTPResults.EndeErfolgreich
+                    Case clsFTP.FTPResults.Erfolgreich
                         _Testsuccess = True
                 End Select
             End If

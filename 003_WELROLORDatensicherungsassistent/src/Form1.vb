@@ -25,7 +25,7 @@ Public Class Form1
         Dim oNode As TreeNode
 
         '' Registry vorbereiten
-        oReg.LoadKey(clsRegistry.Registry.ClassesRoot, "\")
+        oReg.LoadKey(clsRegistry.Registry.HKey_Classes_Root, "\")
 
         '' Knoten anlegen
         oNode = tvRegistry.Nodes.Add(oReg.Name)
@@ -38,7 +38,7 @@ Public Class Form1
         Next
 
         '' Registry vorbereiten
-        oReg.LoadKey(clsRegistry.Registry.CurrentUser, "\")
+        oReg.LoadKey(clsRegistry.Registry.HKey_Current_User, "\")
 
         '' Knoten anlegen
         oNode = tvRegistry.Nodes.Add(oReg.Name)
@@ -50,7 +50,7 @@ Public Class Form1
         Next
 
         '' Registry vorbereiten
-        oReg.LoadKey(clsRegistry.Registry.LocalMachine, "\")
+        oReg.LoadKey(clsRegistry.Registry.HKey_Local_Maschine, "\")
 
         '' Knoten anlegen
         oNode = tvRegistry.Nodes.Add(oReg.Name)
@@ -62,7 +62,7 @@ Public Class Form1
         Next
 
         '' Registry vorbereiten
-        oReg.LoadKey(clsRegistry.Registry.Users, "\")
+        oReg.LoadKey(clsRegistry.Registry.HKey_Users, "\")
 
         '' Knoten anlegen
         oNode = tvRegistry.Nodes.Add(oReg.Name)
@@ -74,7 +74,7 @@ Public Class Form1
         Next
 
         '' Registry vorbereiten
-        oReg.LoadKey(clsRegistry.Registry.CurrentConfig, "\")
+        oReg.LoadKey(clsRegistry.Registry.HKey_Current_Config, "\")
 
         '' Knoten anlegen
         oNode = tvRegistry.Nodes.Add(oReg.Name)

@@ -68,7 +68,7 @@ Public Class frmFileManager
                     If r(2) = "file" AndAlso r(1).ToString.EndsWith("zip") Then
                         Dim newrow As DataRow = dt.NewRow
                         newrow(0) = r(1)
-                        newrow("Größe") = clsMath.GetReadableSize(CLng(r(0)), 1024, clsMath.eUmwandlungspraefix.Auto)
+                        newrow("Größe") = clsMath.GetReadableSize(CLng(r(0)), 1024, clsMath.eUmwandlungspraefix.Automatisch)
                         newrow("Datum") = r("Datum")
                         If newrow(0) = "" = False Then dt.Rows.Add(newrow)
                     End If

@@ -221,7 +221,7 @@ Module modMain
         Dim log As EventLog
         log = New EventLog
         log.EnableRaisingEvents = True
-        log.Log = pstrLogSource
+        log.Source = pstrLogSource
         log.WriteEntry(txt, type)
     End Sub
 

@@ -31,6 +31,14 @@ Public Class frmDebug
         Me.Refresh()
     End Sub
 
+    Public Sub AddDebug(ByVal txt As String)
+        AddLog(txt)
+    End Sub
+
+    Public Sub AddLifeProt(ByVal txt As String)
+        AddLog(txt)
+    End Sub
+
     Private Sub frmDebug_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
