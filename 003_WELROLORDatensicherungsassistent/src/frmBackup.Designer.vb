@@ -58,7 +58,7 @@ Partial Class frmBackup
         Me.lblMandanten.Name = "lblMandanten"
         Me.lblMandanten.AutoSize = True
         Me.lblMandanten.Text = "X5 Mandanten"
-        Me.Me.Controls.Add(Me.lblMandanten)
+        Me.Controls.Add(Me.lblMandanten)
         '
         'clbMandanten
         '
@@ -66,7 +66,7 @@ Partial Class frmBackup
         Me.clbMandanten.Name = "clbMandanten"
         Me.clbMandanten.Size = New System.Drawing.Size(300, 94)
         Me.clbMandanten.CheckOnClick = True
-        Me.Me.Controls.Add(Me.clbMandanten)
+        Me.Controls.Add(Me.clbMandanten)
         '
         'lblKassen
         '
@@ -74,7 +74,7 @@ Partial Class frmBackup
         Me.lblKassen.Name = "lblKassen"
         Me.lblKassen.AutoSize = True
         Me.lblKassen.Text = "Kassen"
-        Me.Me.Controls.Add(Me.lblKassen)
+        Me.Controls.Add(Me.lblKassen)
         '
         'clbKassen
         '
@@ -82,7 +82,7 @@ Partial Class frmBackup
         Me.clbKassen.Name = "clbKassen"
         Me.clbKassen.Size = New System.Drawing.Size(300, 64)
         Me.clbKassen.CheckOnClick = True
-        Me.Me.Controls.Add(Me.clbKassen)
+        Me.Controls.Add(Me.clbKassen)
         '
         'lblOrdner
         '
@@ -90,14 +90,14 @@ Partial Class frmBackup
         Me.lblOrdner.Name = "lblOrdner"
         Me.lblOrdner.AutoSize = True
         Me.lblOrdner.Text = "Weitere Ordner"
-        Me.Me.Controls.Add(Me.lblOrdner)
+        Me.Controls.Add(Me.lblOrdner)
         '
         'lstOrdner
         '
         Me.lstOrdner.Location = New System.Drawing.Point(12, 227)
         Me.lstOrdner.Name = "lstOrdner"
         Me.lstOrdner.Size = New System.Drawing.Size(300, 69)
-        Me.Me.Controls.Add(Me.lstOrdner)
+        Me.Controls.Add(Me.lstOrdner)
         '
         'cmdOrdnerHinzu
         '
@@ -105,7 +105,7 @@ Partial Class frmBackup
         Me.cmdOrdnerHinzu.Name = "cmdOrdnerHinzu"
         Me.cmdOrdnerHinzu.Size = New System.Drawing.Size(95, 23)
         Me.cmdOrdnerHinzu.Text = "Hinzufügen"
-        Me.Me.Controls.Add(Me.cmdOrdnerHinzu)
+        Me.Controls.Add(Me.cmdOrdnerHinzu)
         '
         'cmdOrdnerWeg
         '
@@ -113,7 +113,7 @@ Partial Class frmBackup
         Me.cmdOrdnerWeg.Name = "cmdOrdnerWeg"
         Me.cmdOrdnerWeg.Size = New System.Drawing.Size(95, 23)
         Me.cmdOrdnerWeg.Text = "Entfernen"
-        Me.Me.Controls.Add(Me.cmdOrdnerWeg)
+        Me.Controls.Add(Me.cmdOrdnerWeg)
         '
         'chkPrintserver
         '
@@ -121,7 +121,7 @@ Partial Class frmBackup
         Me.chkPrintserver.Name = "chkPrintserver"
         Me.chkPrintserver.AutoSize = True
         Me.chkPrintserver.Text = "Dokumente (Printserver) mitsichern"
-        Me.Me.Controls.Add(Me.chkPrintserver)
+        Me.Controls.Add(Me.chkPrintserver)
         '
         'chkEncrypt
         '
@@ -129,7 +129,7 @@ Partial Class frmBackup
         Me.chkEncrypt.Name = "chkEncrypt"
         Me.chkEncrypt.AutoSize = True
         Me.chkEncrypt.Text = "Archiv verschlüsseln"
-        Me.Me.Controls.Add(Me.chkEncrypt)
+        Me.Controls.Add(Me.chkEncrypt)
         '
         'grpZiel
         '
@@ -137,7 +137,7 @@ Partial Class frmBackup
         Me.grpZiel.Name = "grpZiel"
         Me.grpZiel.Size = New System.Drawing.Size(298, 255)
         Me.grpZiel.Text = "Sicherungsziel"
-        Me.Me.Controls.Add(Me.grpZiel)
+        Me.Controls.Add(Me.grpZiel)
         '
         'rbDisk
         '
@@ -254,14 +254,14 @@ Partial Class frmBackup
         Me.lblStatus.Name = "lblStatus"
         Me.lblStatus.Size = New System.Drawing.Size(616, 15)
         Me.lblStatus.Text = ""
-        Me.Me.Controls.Add(Me.lblStatus)
+        Me.Controls.Add(Me.lblStatus)
         '
         'prgGesamt
         '
         Me.prgGesamt.Location = New System.Drawing.Point(12, 403)
         Me.prgGesamt.Name = "prgGesamt"
         Me.prgGesamt.Size = New System.Drawing.Size(616, 20)
-        Me.Me.Controls.Add(Me.prgGesamt)
+        Me.Controls.Add(Me.prgGesamt)
         '
         'lblDatei
         '
@@ -269,14 +269,14 @@ Partial Class frmBackup
         Me.lblDatei.Name = "lblDatei"
         Me.lblDatei.Size = New System.Drawing.Size(616, 15)
         Me.lblDatei.Text = ""
-        Me.Me.Controls.Add(Me.lblDatei)
+        Me.Controls.Add(Me.lblDatei)
         '
         'prgDatei
         '
         Me.prgDatei.Location = New System.Drawing.Point(12, 446)
         Me.prgDatei.Name = "prgDatei"
         Me.prgDatei.Size = New System.Drawing.Size(616, 20)
-        Me.Me.Controls.Add(Me.prgDatei)
+        Me.Controls.Add(Me.prgDatei)
         '
         'cmdLaden
         '
@@ -284,7 +284,7 @@ Partial Class frmBackup
         Me.cmdLaden.Name = "cmdLaden"
         Me.cmdLaden.Size = New System.Drawing.Size(75, 23)
         Me.cmdLaden.Text = "Laden"
-        Me.Me.Controls.Add(Me.cmdLaden)
+        Me.Controls.Add(Me.cmdLaden)
         '
         'cmdSpeichern
         '
@@ -292,7 +292,7 @@ Partial Class frmBackup
         Me.cmdSpeichern.Name = "cmdSpeichern"
         Me.cmdSpeichern.Size = New System.Drawing.Size(75, 23)
         Me.cmdSpeichern.Text = "Speichern"
-        Me.Me.Controls.Add(Me.cmdSpeichern)
+        Me.Controls.Add(Me.cmdSpeichern)
         '
         'cmdStart
         '
@@ -300,7 +300,7 @@ Partial Class frmBackup
         Me.cmdStart.Name = "cmdStart"
         Me.cmdStart.Size = New System.Drawing.Size(75, 23)
         Me.cmdStart.Text = "Starten"
-        Me.Me.Controls.Add(Me.cmdStart)
+        Me.Controls.Add(Me.cmdStart)
         '
         'cmdClose
         '
@@ -308,7 +308,7 @@ Partial Class frmBackup
         Me.cmdClose.Name = "cmdClose"
         Me.cmdClose.Size = New System.Drawing.Size(75, 23)
         Me.cmdClose.Text = "Schließen"
-        Me.Me.Controls.Add(Me.cmdClose)
+        Me.Controls.Add(Me.cmdClose)
         '
         'frmBackup
         '

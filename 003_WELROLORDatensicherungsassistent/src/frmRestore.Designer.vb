@@ -56,14 +56,14 @@ Partial Class frmRestore
         Me.lblArchiv.Name = "lblArchiv"
         Me.lblArchiv.AutoSize = True
         Me.lblArchiv.Text = "Sicherungsarchiv"
-        Me.Me.Controls.Add(Me.lblArchiv)
+        Me.Controls.Add(Me.lblArchiv)
         '
         'txtArchiv
         '
         Me.txtArchiv.Location = New System.Drawing.Point(12, 25)
         Me.txtArchiv.Name = "txtArchiv"
         Me.txtArchiv.Size = New System.Drawing.Size(530, 20)
-        Me.Me.Controls.Add(Me.txtArchiv)
+        Me.Controls.Add(Me.txtArchiv)
         '
         'cmdArchiv
         '
@@ -71,7 +71,7 @@ Partial Class frmRestore
         Me.cmdArchiv.Name = "cmdArchiv"
         Me.cmdArchiv.Size = New System.Drawing.Size(30, 23)
         Me.cmdArchiv.Text = "..."
-        Me.Me.Controls.Add(Me.cmdArchiv)
+        Me.Controls.Add(Me.cmdArchiv)
         '
         'chkEncrypt
         '
@@ -79,7 +79,7 @@ Partial Class frmRestore
         Me.chkEncrypt.Name = "chkEncrypt"
         Me.chkEncrypt.AutoSize = True
         Me.chkEncrypt.Text = "Archiv ist verschlüsselt"
-        Me.Me.Controls.Add(Me.chkEncrypt)
+        Me.Controls.Add(Me.chkEncrypt)
         '
         'cmdPruefen
         '
@@ -87,7 +87,7 @@ Partial Class frmRestore
         Me.cmdPruefen.Name = "cmdPruefen"
         Me.cmdPruefen.Size = New System.Drawing.Size(100, 23)
         Me.cmdPruefen.Text = "Archiv lesen"
-        Me.Me.Controls.Add(Me.cmdPruefen)
+        Me.Controls.Add(Me.cmdPruefen)
         '
         'lblSaetze
         '
@@ -95,7 +95,7 @@ Partial Class frmRestore
         Me.lblSaetze.Name = "lblSaetze"
         Me.lblSaetze.AutoSize = True
         Me.lblSaetze.Text = "Sicherungssätze"
-        Me.Me.Controls.Add(Me.lblSaetze)
+        Me.Controls.Add(Me.lblSaetze)
         '
         'clbSaetze
         '
@@ -103,7 +103,7 @@ Partial Class frmRestore
         Me.clbSaetze.Name = "clbSaetze"
         Me.clbSaetze.Size = New System.Drawing.Size(275, 109)
         Me.clbSaetze.CheckOnClick = True
-        Me.Me.Controls.Add(Me.clbSaetze)
+        Me.Controls.Add(Me.clbSaetze)
         '
         'lblOrdner
         '
@@ -111,14 +111,14 @@ Partial Class frmRestore
         Me.lblOrdner.Name = "lblOrdner"
         Me.lblOrdner.AutoSize = True
         Me.lblOrdner.Text = "Weitere Ordner im Archiv"
-        Me.Me.Controls.Add(Me.lblOrdner)
+        Me.Controls.Add(Me.lblOrdner)
         '
         'lstOrdner
         '
         Me.lstOrdner.Location = New System.Drawing.Point(303, 96)
         Me.lstOrdner.Name = "lstOrdner"
         Me.lstOrdner.Size = New System.Drawing.Size(275, 108)
-        Me.Me.Controls.Add(Me.lstOrdner)
+        Me.Controls.Add(Me.lstOrdner)
         '
         'grpSQL
         '
@@ -126,7 +126,7 @@ Partial Class frmRestore
         Me.grpSQL.Name = "grpSQL"
         Me.grpSQL.Size = New System.Drawing.Size(275, 125)
         Me.grpSQL.Text = "SQL Server"
-        Me.Me.Controls.Add(Me.grpSQL)
+        Me.Controls.Add(Me.grpSQL)
         '
         'lblDBServer
         '
@@ -188,7 +188,7 @@ Partial Class frmRestore
         Me.grpClient.Name = "grpClient"
         Me.grpClient.Size = New System.Drawing.Size(275, 125)
         Me.grpClient.Text = "Clientkonfiguration"
-        Me.Me.Controls.Add(Me.grpClient)
+        Me.Controls.Add(Me.grpClient)
         '
         'chkAutoClient
         '
@@ -243,14 +243,14 @@ Partial Class frmRestore
         Me.lblKasse.Name = "lblKasse"
         Me.lblKasse.AutoSize = True
         Me.lblKasse.Text = "Kasse für die Rücksicherung"
-        Me.Me.Controls.Add(Me.lblKasse)
+        Me.Controls.Add(Me.lblKasse)
         '
         'cboKasse
         '
         Me.cboKasse.Location = New System.Drawing.Point(180, 348)
         Me.cboKasse.Name = "cboKasse"
         Me.cboKasse.Size = New System.Drawing.Size(200, 21)
-        Me.Me.Controls.Add(Me.cboKasse)
+        Me.Controls.Add(Me.cboKasse)
         '
         'lblStatus
         '
@@ -258,21 +258,21 @@ Partial Class frmRestore
         Me.lblStatus.Name = "lblStatus"
         Me.lblStatus.Size = New System.Drawing.Size(566, 15)
         Me.lblStatus.Text = ""
-        Me.Me.Controls.Add(Me.lblStatus)
+        Me.Controls.Add(Me.lblStatus)
         '
         'prgGesamt
         '
         Me.prgGesamt.Location = New System.Drawing.Point(12, 398)
         Me.prgGesamt.Name = "prgGesamt"
         Me.prgGesamt.Size = New System.Drawing.Size(566, 20)
-        Me.Me.Controls.Add(Me.prgGesamt)
+        Me.Controls.Add(Me.prgGesamt)
         '
         'prgDatei
         '
         Me.prgDatei.Location = New System.Drawing.Point(12, 424)
         Me.prgDatei.Name = "prgDatei"
         Me.prgDatei.Size = New System.Drawing.Size(566, 20)
-        Me.Me.Controls.Add(Me.prgDatei)
+        Me.Controls.Add(Me.prgDatei)
         '
         'cmdStart
         '
@@ -280,7 +280,7 @@ Partial Class frmRestore
         Me.cmdStart.Name = "cmdStart"
         Me.cmdStart.Size = New System.Drawing.Size(75, 23)
         Me.cmdStart.Text = "Rücksichern"
-        Me.Me.Controls.Add(Me.cmdStart)
+        Me.Controls.Add(Me.cmdStart)
         '
         'cmdClose
         '
@@ -288,7 +288,7 @@ Partial Class frmRestore
         Me.cmdClose.Name = "cmdClose"
         Me.cmdClose.Size = New System.Drawing.Size(75, 23)
         Me.cmdClose.Text = "Schließen"
-        Me.Me.Controls.Add(Me.cmdClose)
+        Me.Controls.Add(Me.cmdClose)
         '
         'frmRestore
         '

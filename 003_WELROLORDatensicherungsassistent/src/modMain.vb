@@ -190,11 +190,10 @@ Module modMain
         Try
             If Tools.clsPath.CheckWELROLORPath() Then
                 If System.IO.Directory.Exists(Tools.clsPath.WELROLORLog) Then
-                    ' Windows paths ignore case, so "Dasi" and "DaSi" name the same folder.
-                    If Not System.IO.Directory.Exists(Tools.clsPath.WELROLORLog & "\Dasi") Then
-                        System.IO.Directory.CreateDirectory(Tools.clsPath.WELROLORLog & "\Dasi")
+                    If Not System.IO.Directory.Exists(Tools.clsPath.WELROLORLog & "\DaSi") Then
+                        System.IO.Directory.CreateDirectory(Tools.clsPath.WELROLORLog & "\DaSi")
                     End If
-                    If System.IO.Directory.Exists(Tools.clsPath.WELROLORLog & "\Dasi") Then
+                    If System.IO.Directory.Exists(Tools.clsPath.WELROLORLog & "\DaSi") Then
                         Dim ow As New System.IO.StreamWriter(Tools.clsPath.WELROLORLog & "\DaSi\DatenruecksicherungLog_" & _
                                                             DateTime.Now.ToString.Replace(".", "_").Replace(":", "_") & ".txt")
                         Dim z As String
@@ -223,6 +222,7 @@ Module modMain
         log.EnableRaisingEvents = True
         log.Source = pstrLogSource
         log.WriteEntry(txt, type)
+        log.Close()
     End Sub
 
     Private Sub ParseCommands()
