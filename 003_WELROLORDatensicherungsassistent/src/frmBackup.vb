@@ -65,7 +65,7 @@ Public Class frmBackup
                 clbMandanten.SetItemChecked(i, Enthalten(.X5Catalogs, mdtMandanten.Rows(i)("ID")))
             Next
             For i As Integer = 0 To clbKassen.Items.Count - 1
-                clbKassen.SetItemChecked(i, Enthalten(.X5KasseDB, i))
+                clbKassen.SetItemChecked(i, Enthalten(.X5KasseDB, mdtKassen.Rows(i)(1)))
             Next
             lstOrdner.Items.Clear()
             For Each strOrdner As String In .OtherFolders
@@ -96,7 +96,7 @@ Public Class frmBackup
             Next
             .X5KasseDB.Clear()
             For Each i As Integer In clbKassen.CheckedIndices
-                .X5KasseDB.Add(i)
+                .X5KasseDB.Add(mdtKassen.Rows(i)(1))
             Next
             .OtherFolders.Clear()
             For Each strOrdner As String In lstOrdner.Items
