@@ -26,9 +26,9 @@ id "$FTPUSER" >/dev/null 2>&1 || useradd -d "$FTPROOT" -s /bin/bash "$FTPUSER"
 echo "$FTPUSER:$FTPPASS" | chpasswd
 mkdir -p "$FTPROOT/users/$FTPUSER"
 chown -R "$FTPUSER:" "$FTPROOT"
-mkdir -p /var/run/vsftpd/empty
 
-cat >/etc/vsftpd-welrolor.conf <<EOF
+conf="$(mktemp)"
+cat >"$conf" <<EOF
 listen=YES
 listen_address=127.0.0.1
 listen_port=21
@@ -54,11 +54,16 @@ force_local_logins_ssl=NO
 force_local_data_ssl=NO
 require_ssl_reuse=NO
 xferlog_enable=YES
-vsftpd_log_file=/var/log/vsftpd-welrolor.log
 EOF
+# Debian's own config file and init script; a changed config (or the package's default) means a restart
+if ! cmp -s "$conf" /etc/vsftpd.conf; then
+    cp "$conf" /etc/vsftpd.conf
+    /etc/init.d/vsftpd stop >/dev/null 2>&1 || true
+fi
+rm -f "$conf"
+/etc/init.d/vsftpd start >/dev/null
 
 listening() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
-listening 21 || { setsid /usr/sbin/vsftpd /etc/vsftpd-welrolor.conf </dev/null >/dev/null 2>&1 & }
 
 mkdir -p "$WWW"
 listening 80 || { setsid python3 -m http.server 80 --bind 127.0.0.1 --directory "$WWW" </dev/null >/var/log/welrolor-http.log 2>&1 & }
