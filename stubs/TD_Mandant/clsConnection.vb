@@ -3,19 +3,13 @@
 Imports System.Text.RegularExpressions
 
 Public Class clsConnection
-    Private ReadOnly msDBName As String
-
     Public Property LastErrorMsg As String = ""
 
     Friend Sub New(ByVal DBName As String)
-        msDBName = DBName
+        Me.DBName = DBName
     End Sub
 
     Friend ReadOnly Property DBName As String
-        Get
-            Return msDBName
-        End Get
-    End Property
 
     ''' <summary>Runs "BACKUP DATABASE "db" TO DISK = 'file' ..." or "UPDATE t SET c = 'v'".</summary>
     Public Function ExecuteSQL(ByVal SQL As String) As Boolean
@@ -30,7 +24,7 @@ Public Class clsConnection
             End If
             m = Regex.Match(SQL, "^\s*UPDATE\s+(\w+)\s+SET\s+(\w+)\s*=\s*'((?:[^']|'')*)'\s*$", RegexOptions.IgnoreCase)
             If Not m.Success Then Throw New Exception("SQL wird nicht unterstützt: " & SQL)
-            For Each r As DataRow In Tabelle(ds, msDBName, m.Groups(1).Value).Rows
+            For Each r As DataRow In Tabelle(ds, DBName, m.Groups(1).Value).Rows
                 r(m.Groups(2).Value) = m.Groups(3).Value.Replace("''", "'")
             Next
             Speichern(ds)
