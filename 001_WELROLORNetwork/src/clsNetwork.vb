@@ -56,6 +56,8 @@ Public Class clsNetwork
 
     <Description("Startet einen Befehl, wartet auf sein Ende und gibt seine Ausgabe zurück"), Category("Netzwerk")>
     Private Shared Function Ausfuehren(ByVal sBefehl As String, ByVal sParameter As String) As String
+        ' Mono teilt die Parameter wie eine Shell, ein "\" maskiert dort das folgende Zeichen
+        If Environment.OSVersion.Platform = PlatformID.Unix Then sParameter = sParameter.Replace("\", "\\")
         Dim psi As New ProcessStartInfo(sBefehl, sParameter)
         psi.UseShellExecute = False
         psi.CreateNoWindow = True
