@@ -120,6 +120,8 @@ Public Class dlgInput
             Me.Visible = True
             Me.SetControls()
             Me.Visible = False
+            ' Unter Mono sperrt ShowDialog jedes offene Formular, auch dieses, solange sein Handle besteht.
+            Me.DestroyHandle()
             ' The entry text is returned whether the dialog closed with OK or Abort.
             Me.ShowDialog(parent)
         Catch ex As Exception
