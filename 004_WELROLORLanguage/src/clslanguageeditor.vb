@@ -106,7 +106,7 @@ Friend Class clsLanguageEditor
            Dim str As String = ""
            Dim cSplit As Char
            ' A Char keeps only the first character of NewLine, so every piece after the first
-           ' still starts with the second one, which Substring(1) strips.
+           ' still starts with the rest of NewLine (the LF of CRLF), which the Substring strips.
            cSplit = Environment.NewLine
            Try
                str = Clipboard.GetText
@@ -118,7 +118,7 @@ Friend Class clsLanguageEditor
                            If i = 0 Then
                                modtLanguage.Rows(i).Item(1) = str.Split(cSplit)(i).ToString.Replace("<newline>", Environment.NewLine)
                            Else
-                               modtLanguage.Rows(i).Item(1) = str.Split(cSplit)(i).ToString.Replace("<newline>", Environment.NewLine).Substring(1)
+                               modtLanguage.Rows(i).Item(1) = str.Split(cSplit)(i).ToString.Replace("<newline>", Environment.NewLine).Substring(Environment.NewLine.Length - 1)
                            End If
                        Next
                    End If

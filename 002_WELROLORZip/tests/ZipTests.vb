@@ -1,0 +1,49 @@
+Imports WELROLOR.Zip
+Imports System.IO
+
+Public Class ZipTests
+    Implements IDisposable
+
+    Private ReadOnly mstrTemp As String = Path.Combine(Path.GetTempPath, "WELROLORZipTests" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly mstrQuelle As String = Path.Combine(mstrTemp, "Quelle")
+    Private ReadOnly mstrZip As String = mstrTemp & "\dasi.zip"
+
+    Public Sub New()
+        Directory.CreateDirectory(mstrQuelle & "\Unter")
+        File.WriteAllText(mstrQuelle & "\mandant.conf", "Mandant=PP32")
+        File.WriteAllText(mstrQuelle & "\Unter\daten.txt", "Daten")
+        Dim oZip As New clsZip
+        oZip.AddDirectory(mstrQuelle, True, True)
+        oZip.ZipFile = mstrZip
+        oZip.Password = "geheim"
+        Assert.True(oZip.Compress())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(mstrTemp, True)
+    End Sub
+
+    <Fact>
+    Public Sub CompressBrowseAndDeCompressWithPassword()
+        Dim arEintraege = (New clsZip).Browse(mstrZip)
+        Assert.Equal({"mandant.conf", "Unter/daten.txt"}, arEintraege.Cast(Of String).OrderBy(Function(s) s).ToArray)
+
+        Dim oZip As New clsZip With {.ZipFile = mstrZip, .Password = "geheim"}
+        Assert.True(oZip.DeCompress(mstrTemp & "\Ziel"))
+        Assert.Equal("Mandant=PP32", File.ReadAllText(mstrTemp & "\Ziel\mandant.conf"))
+        Assert.Equal("Daten", File.ReadAllText(mstrTemp & "\Ziel\Unter\daten.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub DeCompressFilesExtractsOnlyTheChosenEntries()
+        Dim oZip As New clsZip With {.Password = "geheim"}
+        Assert.True(oZip.DeCompressFiles(mstrZip, mstrTemp & "\Dasi", New ArrayList From {"mandant.conf"}))
+        Assert.Equal({mstrTemp & "/Dasi/mandant.conf"}, Directory.GetFileSystemEntries(mstrTemp & "/Dasi"))
+    End Sub
+
+    <Fact>
+    Public Sub DeCompressWithWrongPasswordFails()
+        Dim oZip As New clsZip With {.ZipFile = mstrZip, .Password = "falsch"}
+        Assert.False(oZip.DeCompress(mstrTemp & "\Ziel"))
+    End Sub
+End Class

@@ -1,0 +1,102 @@
+Imports WELROLOR.Language
+Imports System.IO
+
+Public Class LanguageTests
+    Implements IDisposable
+
+    Private ReadOnly mstrTemp As String = Path.Combine(Path.GetTempPath, "WELROLORLanguageTests" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly moForm As New Form With {.Text = "frmMain"}
+    Private ReadOnly moButton As New Button With {.Text = "btnOk"}
+    Private ReadOnly moLabel As New Label With {.Text = "lblInfo"}
+
+    Public Sub New()
+        Directory.CreateDirectory(mstrTemp & "/std")
+        Directory.CreateDirectory(mstrTemp & "/language")
+        SchreibeSprache("german", {"btnOk", "OK", "lblInfo", "Bitte warten", "endtext", "Wollen Sie beenden?"})
+        SchreibeSprache("englisch", {"btnOk", "OK", "lblInfo", "Please wait", "endtext", "Do you want to quit?"})
+        Dim grp As New GroupBox With {.Text = "grpLizenz"}
+        grp.Controls.Add(moLabel)
+        moForm.Controls.AddRange({moButton, grp})
+    End Sub
+
+    Private Sub SchreibeSprache(name As String, paare As String())
+        Dim dt As New DataTable(name)
+        dt.Columns.Add("Key")
+        dt.Columns.Add("realtext")
+        For i As Integer = 0 To paare.Length - 1 Step 2
+            dt.Rows.Add(paare(i), paare(i + 1))
+        Next
+        dt.WriteXml(mstrTemp & "/std/" & name & ".lng")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moForm.Dispose()
+        Directory.Delete(mstrTemp, True)
+    End Sub
+
+    <Fact>
+    Public Sub TranslateWindowTakesTheStandardFileAndChangeLanguageSwitches()
+        Dim oLanguage As New clsLanguage(moForm, "german", mstrTemp & "\language", mstrTemp & "\std")
+        Dim strGewechselt As String = ""
+        AddHandler oLanguage.LanguageChanged, Sub(neu, alt) strGewechselt = alt & ">" & neu
+
+        Assert.True(oLanguage.translateWindow(Nothing, False, False))
+        Assert.Equal("Bitte warten", moLabel.Text)
+        Assert.True(File.Exists(mstrTemp & "/language/german.lng"))
+        Assert.Equal("Wollen Sie beenden?", oLanguage.Translatetext("endtext"))
+        Assert.Equal("unbekannt", oLanguage.Translatetext("unbekannt"))
+
+        oLanguage.ChangeLanguage("englisch")
+        Assert.Equal("german>englisch", strGewechselt)
+        Assert.Equal("Please wait", moLabel.Text)
+        Assert.Equal("Do you want to quit?", oLanguage.Translatetext("endtext"))
+    End Sub
+
+    <Fact>
+    Public Sub TranslateWindowWithoutAnyFileThrows()
+        Dim oLanguage As New clsLanguage(moForm, "french", mstrTemp & "\language", mstrTemp & "\language")
+        Assert.ThrowsAny(Of Exception)(Function() oLanguage.translateWindow())
+        Assert.Equal("lblInfo", moLabel.Text)
+    End Sub
+
+    <Fact>
+    Public Sub EditorEditsAddsAndSavesRows()
+        Dim oEditor As New clsLanguageEditor(mstrTemp & "\language", mstrTemp & "\std")
+        Dim dt = oEditor.Readfile(mstrTemp & "\std\englisch.lng")
+        dt.Rows(1).Item(1) = "Wait please"
+
+        Dim tmr As New Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 For Each frm As frmEingabe In Application.OpenForms.OfType(Of frmEingabe).Where(Function(f) f.Visible).ToList
+                                     tmr.Stop()
+                                     frm.txtstandart.Text = "infoAntivirus"
+                                     frm.txtlang.Text = "Virus scanner found"
+                                     frm.Button1.PerformClick()
+                                     frm.txtstandart.Text = "endheader"
+                                     frm.Button1.PerformClick()
+                                     frm.Button2.PerformClick()
+                                 Next
+                             End Sub
+        tmr.Start()
+        oEditor.AddDatensatz()
+
+        Assert.True(oEditor.SaveFile(mstrTemp & "/language/englisch"))
+        Dim oLanguage As New clsLanguage(Nothing, "englisch", mstrTemp & "\language", "")
+        oLanguage.translateWindow()
+        Assert.Equal("Wait please", oLanguage.Translatetext("lblInfo"))
+        Assert.Equal("Virus scanner found", oLanguage.Translatetext("infoAntivirus"))
+        Assert.Equal("endheader", oLanguage.Translatetext("endheader"))
+    End Sub
+
+    <Fact>
+    Public Sub EditorCopiesAndPastesTheWholeFile()
+        Dim oEditor As New clsLanguageEditor(mstrTemp & "\language", mstrTemp & "\std")
+        oEditor.Readfile(mstrTemp & "\std\german.lng")
+        oEditor.CopyGermanToClipboard()
+        Assert.Equal({"OK", "Bitte warten", "Wollen Sie beenden?", ""}, Clipboard.GetText.Split({Environment.NewLine}, StringSplitOptions.None))
+
+        Clipboard.SetText(String.Join(Environment.NewLine, {"Oui", "Attendez", "Quitter?"}))
+        oEditor.CopyLanguagedFromClipboard()
+        Assert.Equal({"Oui", "Attendez", "Quitter?"}, oEditor.LanguageTable.Rows.Cast(Of DataRow).Select(Function(r) r(1).ToString).ToArray)
+    End Sub
+End Class
