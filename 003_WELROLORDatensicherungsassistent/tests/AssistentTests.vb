@@ -125,4 +125,121 @@ Public Class AssistentTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Startet das Programm wie ein Benutzer (mono exe Schalter) aus einer Kopie ohne Schalter im Pfad.
+    ''' </summary>
+    Private Function Starte(ByVal Parameter As String) As Process
+        Dim sProg As String = Directory.CreateDirectory(Path.Combine(msStamm, "prog")).FullName
+        For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
+            If f.EndsWith(".dll") OrElse f.EndsWith(".exe") Then File.Copy(f, Path.Combine(sProg, Path.GetFileName(f)), True)
+        Next
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(sProg, "WELROLORDatensicherungsassistent.exe") & """ " & Parameter)
+        psi.UseShellExecute = False
+        psi.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & Path.Combine(msStamm, "eventlog")
+        Return Process.Start(psi)
+    End Function
+
+    Private Function Ereignisse() As String
+        Dim s As String = Path.Combine(msStamm, "eventlog")
+        If Not Directory.Exists(s) Then Return ""
+        Return String.Join("", Directory.GetFiles(s, "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
+    End Function
+
+    <Fact>
+    Public Sub Run_SichertNachAuftrag_MitLogEreignisUndDateiverknuepfung()
+        Dim oAuftrag As New clsOption
+        oAuftrag.OtherFolders.Add(msDaten)
+        oAuftrag.Encrypt = False
+        oAuftrag.BackupPath = msZiel
+        oAuftrag.SaveOptions(msStamm, "auftrag.buj")
+        Using p As Process = Starte("/run /config=" & Path.Combine(msStamm, "auftrag.buj"))
+            Assert.True(p.WaitForExit(60000))
+            Assert.Equal(0, p.ExitCode)
+        End Using
+        Assert.True(File.Exists(msZiel))
+        Assert.Single(LogDateien)
+        Assert.Contains("im Verbose Mode ausgeführt", Ereignisse)
+        ' jeder Start verknüpft .buj mit diesem Programm
+        Assert.Equal("tdDatensicherungsassistent", Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(".buj").GetValue(""))
+        Assert.Contains(Path.Combine(msStamm, "prog"), Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("tdDatensicherungsassistent\shell\open\command").GetValue("").ToString)
+
+        ' ohne Auftrag: Eintrag im Ereignisprotokoll, dann die Fehlermeldung
+        Using p As Process = Starte("/verbose")
+            Fenster.Warte(Function() Ereignisse.Contains("101600000001"))
+            Assert.False(p.HasExited)
+            p.Kill()
+        End Using
+        Assert.Contains("Es wurde keine Datei angegeben", Ereignisse)
+    End Sub
+
+    <Fact>
+    Public Sub Tresor_ListetUndLoeschtEineSicherung()
+        Dim sName As String = "sicherung-" & Guid.NewGuid.ToString("N") & ".zip"
+        Dim sDatei As String = Path.Combine("/srv/welrolor-ftp/users/welrolor", sName)
+        File.WriteAllText(sDatei, "zip")
+        Try
+            ImThread(Sub()
+                         Dim ofrm As New frmFileManager
+                         ofrm.Show()
+                         CType(Feld(ofrm, "txtUser"), TextBox).Text = "welrolor"
+                         CType(Feld(ofrm, "txtPassword"), TextBox).Text = "welrolor"
+                         CType(Feld(ofrm, "Button1"), Button).PerformClick()
+                         Dim dgv As DataGridView = Feld(ofrm, "dgvData")
+                         Dim oZeile As DataGridViewRow = dgv.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = sName)
+                         dgv.ClearSelection()
+                         oZeile.Selected = True
+                         Assert.Single(Beantworte(DialogResult.Yes, Sub() CType(Feld(ofrm, "SicherungEntfernenToolStripMenuItem"), ToolStripMenuItem).PerformClick()))
+                         Assert.DoesNotContain(sName, dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)))
+                         ofrm.Close()
+                     End Sub)
+            Assert.False(File.Exists(sDatei))
+        Finally
+            File.Delete(sDatei)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Check_PrueftDieFTPVerbindung()
+        ImThread(Sub()
+                     Dim ofrm As New CheckFunctionalityvb
+                     ofrm.Show()
+                     CType(Feld(ofrm, "txtFTPServer"), TextBox).Text = "localhost"
+                     CType(Feld(ofrm, "txtFTPUser"), TextBox).Text = "welrolor"
+                     CType(Feld(ofrm, "txtFTPPW"), TextBox).Text = "falsch"
+                     Dim cmd As Button = Feld(ofrm, "cmdCheckFTP")
+                     Assert.NotEmpty(Beantworte(DialogResult.OK, Sub() cmd.PerformClick()))
+                     Assert.False(CType(Feld(ofrm, "txtFTPPath"), TextBox).Enabled)
+                     CType(Feld(ofrm, "txtFTPPW"), TextBox).Text = "welrolor"
+                     Assert.Empty(Beantworte(DialogResult.OK, Sub() cmd.PerformClick()))
+                     Assert.True(CType(Feld(ofrm, "txtFTPPath"), TextBox).Enabled)
+                     Assert.Equal("/", CType(Feld(ofrm, "txtFTPPath"), TextBox).Text)
+                     ofrm.Close()
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Registryleser_ZeigtDieWerteEinesSchluessels()
+        Const sPfad As String = "Software\WELROLOR Assistent Test"
+        Using k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sPfad & "\Einstellungen")
+            k.SetValue("Sprache", "Deutsch")
+        End Using
+        Try
+            ImThread(Sub()
+                         Dim ofrm As New Form1
+                         ofrm.Show()
+                         Dim tv As TreeView = Feld(ofrm, "tvRegistry")
+                         Assert.Equal(5, tv.Nodes.Count)
+                         Dim oKnoten As TreeNode = tv.Nodes(1)
+                         For Each sTeil As String In sPfad.Split("\"c).Concat({"Einstellungen"})
+                            oKnoten = oKnoten.Nodes.Cast(Of TreeNode).First(Function(n) String.Equals(n.Text, sTeil, StringComparison.OrdinalIgnoreCase))
+                            ofrm.GetType.GetMethod("LoadKey", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(ofrm, {oKnoten})
+                         Next
+                         Assert.Equal({"Sprache Deutsch"}, CType(Feld(ofrm, "lstView"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                         ofrm.Close()
+                     End Sub)
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sPfad)
+        End Try
+    End Sub
+
 End Class
