@@ -12,9 +12,9 @@ Public Class frmFileManager
     Private mblnShowFiles As Boolean = False
     Private WithEvents mobackup As New clsBackup("WELROLOR X5")
     Private Sub cmdclose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdclose.Click
-        ' ControlBox is off, so this button is the only way out. Hiding a modal form ends
+        ' ControlBox is off, so this button is the only way out. Closing a modal form ends
         ' ShowDialog without disposing it.
-        Me.Visible = False
+        Me.Close()
     End Sub
 
     Public Overloads Function ShowDialog() As Object

@@ -33,9 +33,9 @@ Public Class frmGetUSB
 
         mstrUSBPath = GetUSBPath()
 
-        ' Any non-empty path counts as found, and hiding the modal form ends ShowDialog.
+        ' Any non-empty path counts as found, and closing the modal form ends ShowDialog.
         If mstrUSBPath.Length Then
-            Me.Visible = False
+            Me.Close()
         End If
 
 

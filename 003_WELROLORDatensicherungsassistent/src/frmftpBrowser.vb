@@ -112,14 +112,14 @@ Public Class frmftpBrowser
         If mstrFolder.Length = 0 Then
             MessageBox.Show("Sie müssen ein Ordner auswählen!", "FTP Ordner Einstellung")
         Else
-            ' Hiding the modal form ends ShowDialog.
-            Me.Visible = False
+            ' Closing the modal form ends ShowDialog without disposing it.
+            Me.Close()
         End If
     End Sub
 
     Private Sub cmdAbort_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAbort.Click
         mstrFolder = ""
-        Me.Visible = False
+        Me.Close()
     End Sub
 
     Private Sub DatensicherungEntfernenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DatensicherungEntfernenToolStripMenuItem.Click
