@@ -7,6 +7,10 @@ Module Main
     Private mstrLanguage As String = "german"
     Private dtDVDInfo As DataTable
     <STAThread()> _
+    Sub Main()
+        Run()
+    End Sub
+    <STAThread()> _
     Sub Run()
         Dim tmp As New frmMain
 

@@ -109,7 +109,7 @@ Partial Public Class frmMain
         moLanguage.translateWindow(Nothing, False, False)
 
         Dim lngZaehler As Integer = 0
-        For Each foundFile As String In System.IO.Directory.GetFiles(StartupPath() & "\Language")
+        For Each foundFile As String In System.IO.Directory.GetFiles(StartupPath() & "language")
             Dim myFile As System.IO.FileInfo = New System.IO.FileInfo(foundFile)
             lngZaehler += 1
 
