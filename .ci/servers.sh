@@ -57,6 +57,12 @@ xferlog_enable=YES
 vsftpd_log_file=/var/log/vsftpd-welrolor.log
 EOF
 
+# 006 installer: the web installation of the sample install medium (CD 24): a newer DVDinfo.xml and the medium's setups
+REPO="$(cd "$(dirname "$0")/.." && pwd)"
+mkdir -p "$WWW/webinstallation/24"
+cp "$REPO/stubs/webinstallation/24/DVDinfo.xml" "$WWW/webinstallation/24/"
+ln -sfn "$REPO/stubs/InstallMedium/install" "$WWW/webinstallation/24/install"
+
 listening() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 listening 21 || { setsid /usr/sbin/vsftpd /etc/vsftpd-welrolor.conf </dev/null >/dev/null 2>&1 & }
 

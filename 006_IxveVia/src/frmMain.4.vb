@@ -102,7 +102,7 @@ Partial Public Class frmMain
             Dim bVerbindung As Boolean = False
             Try
                 Dim iCurrentStep As Integer = 1
-                bVerbindung = CheckSQLServerVerbindung("localhost\welrolorX5", "sa", "<SA_PASSWORD_1>")
+                bVerbindung = CheckSQLServerVerbindung("localhost\TERRAX5", "sa", "<SA_PASSWORD_1>")
                 ' Index 1 of imgState marks a reached server, index 0 an unreachable one.
                 rowNew.Item("Erfolg") = imgState.Images.Item(1)
                 rowNew.Item("Erfolgreich") = bVerbindung
@@ -115,7 +115,7 @@ Partial Public Class frmMain
             Catch ex As Exception
                 Try
                     Dim iCurrentStep As Integer = 2
-                    bVerbindung = CheckSQLServerVerbindung("localhost\welrolorX5", "sa", "<SA_PASSWORD_2>")
+                    bVerbindung = CheckSQLServerVerbindung("localhost\TERRAX5", "sa", "<SA_PASSWORD_2>")
                     rowNew.Item("Erfolg") = imgState.Images.Item(1)
                     rowNew.Item("Erfolgreich") = bVerbindung
                     prgSyscheck.Value = 40 + ((iCurrentStep * 20) / 3)
@@ -127,7 +127,7 @@ Partial Public Class frmMain
                         ' The third attempt requests a trusted connection. When it succeeds, the
                         ' standard login is taken as rejected and the panel is shown prefilled for
                         ' manual entry.
-                        If CheckSQLServerVerbindung("localhost\welrolorX5", "sa", "<SA_PASSWORD_3>", "", True) Then
+                        If CheckSQLServerVerbindung("localhost\TERRAX5", "sa", "<SA_PASSWORD_3>", "", True) Then
                             rowNew.Item("Erfolg") = imgState.Images.Item(1)
                             rowNew.Item("Erfolgreich") = bVerbindung
                             rowNew.Item("Erforderliche Lösung") = "Der Installationsassistent konnte sich nicht mit den Standart WELROLOR Logindaten am Lokalen SQL Server Anmelden."
@@ -166,11 +166,11 @@ Partial Public Class frmMain
         ' A present config file takes precedence and the registry is not read. If reading it
         ' fails, arMandanten stays Nothing and the per-mandant checks are skipped. The registry
         ' path always yields a list, possibly empty.
-        If System.IO.File.Exists(clsPath.GemeinsameDokumente & "\Welrolor\PelmeVexConfig.ini") Then
+        If System.IO.File.Exists(clsPath.GemeinsameDokumente & "\Welrolor\WELROLORDataConfig.ini") Then
             AddLog("X5 Konfiguration gefunden")
             Try
-                AddLog("Lade X5 Konfiguration: " & clsPath.GemeinsameDokumente & "\Welrolor\PelmeVexConfig.ini")
-                Dim objReader As System.IO.TextReader = System.IO.File.OpenText(clsPath.GemeinsameDokumente & "\Welrolor\PelmeVexConfig.ini")
+                AddLog("Lade X5 Konfiguration: " & clsPath.GemeinsameDokumente & "\Welrolor\WELROLORDataConfig.ini")
+                Dim objReader As System.IO.TextReader = System.IO.File.OpenText(clsPath.GemeinsameDokumente & "\Welrolor\WELROLORDataConfig.ini")
                 Do
                     strLoadedFile = objReader.ReadLine()
                     ' Empty lines are kept; only the end of the file (Nothing) stops the loop.
@@ -273,7 +273,7 @@ Partial Public Class frmMain
         Dim arFile As ArrayList = Nothing
 
         Try
-            If oReg.LoadKey("HKEY_LOCAL_MACHINE\software\PelmeVex gmbh") = True Then
+            If oReg.LoadKey("HKEY_LOCAL_MACHINE\software\Welrolor Data gmbh") = True Then
 
                 For Each strMandatntenData As String In ReadSubReg(oReg)
                     If arFile Is Nothing = True Then
@@ -288,7 +288,7 @@ Partial Public Class frmMain
             ' HKCU lines are appended after the HKLM lines. GetMandantDaten scans all lines, so
             ' for the same ID the HKCU values overwrite the HKLM ones, and an ID listed in both
             ' hives yields two entries.
-            If oReg.LoadKey("HKEY_CURRENT_USER\software\PelmeVex gmbh") = True Then
+            If oReg.LoadKey("HKEY_CURRENT_USER\software\Welrolor Data gmbh") = True Then
 
                 For Each strMandatntenData As String In ReadSubReg(oReg)
                     If arFile Is Nothing = True Then
@@ -387,10 +387,8 @@ Partial Public Class frmMain
                     Application.DoEvents()
 
                     ' Kopie der Registry
-                    If strFileLine.StartsWith("SOFTWARE\PelmeVex GmbH\") Then
-                        ' The prefix test above is case-sensitive, while GetMandantDaten matches
-                        ' in lowercase.
-                        strUsingMandant = strFileLine.Replace("SOFTWARE\PelmeVex GmbH\", "")
+                    If strFileLine.ToLower.StartsWith("software\welrolor data gmbh\") Then
+                        strUsingMandant = strFileLine.Substring("software\welrolor data gmbh\".Length)
 
 
                         ' Entries whose remainder begins with "all" are never parsed as mandants.
@@ -485,20 +483,20 @@ Partial Public Class frmMain
             For Each strFileLine As String In arFile
 
                 ' Kopie der Registry
-                If strFileLine.ToLower.StartsWith("software\pelmevex gmbh\pp32") = True Then
+                If strFileLine.ToLower.StartsWith("software\welrolor data gmbh\pp32") = True Then
                     strID = id
                     ' The loop only prepends zeros, so id must have at most three digits; 7
                     ' becomes "007".
                     Do Until strID.Length = 3
                         strID = "0" & strID
                     Loop
-                    If strFileLine.ToLower.StartsWith("software\pelmevex gmbh\pp32" & strID & "\") Then
+                    If strFileLine.ToLower.StartsWith("software\welrolor data gmbh\pp32" & strID & "\") Then
                         ' Only lines under the dbres subkey lose their prefix. Any other line
-                        ' keeps its full path and matches no Case. Example: "software\pelmevex
+                        ' keeps its full path and matches no Case. Example: "software\welrolor data
                         ' gmbh\pp32001\dbres\dbname=x5" becomes "dbname=x5". Values arrive
                         ' lowercased, the password included, because the whole line was
                         ' lowercased.
-                        strFileLine = strFileLine.ToLower.Replace("software\pelmevex gmbh\pp32" & strID & "\dbres\", "")
+                        strFileLine = strFileLine.ToLower.Replace("software\welrolor data gmbh\pp32" & strID & "\dbres\", "")
                         If strFileLine.Split("=").Length >= 1 Then
                             If aMandant Is Nothing Then
                                 aMandant = New clsMandant

@@ -63,11 +63,10 @@ Partial Public Class frmMain
                     drTarget("requireFor") = 0
                     drTarget("AdditionalFor") = 0
                     drTarget("Licensenumber") = 0
-                    Dim EXEName As String = ""
+                    Dim EXEName As String = drTarget("programnameshort")
                     If drTarget("programnameshort") = "MSSQLE2008" Or drTarget("programnameshort") = "MSSQLE2008CL" Then
                         EXEName = "TERRAX5"
                     End If
-                    EXEName = drTarget("programnameshort")
 
                     If ProgramExist(ProgramsRowArray(2), EXEName).Length Then
                         drTarget("IsInstalled") = True

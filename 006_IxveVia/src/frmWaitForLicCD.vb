@@ -48,7 +48,7 @@ Public Class frmWaitForLicCD
                         Loop Until File.Exists(Main.StartupPath & "programs.conf")
 
                         mblnOK = True
-                        Me.Visible = False
+                        Me.Close()
                         mblnLicCDwasInserted = True
                     End If
                 End If
@@ -60,6 +60,6 @@ Public Class frmWaitForLicCD
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         tmrWait.Enabled = False
-        Me.Visible = False
+        Me.Close()
     End Sub
 End Class
