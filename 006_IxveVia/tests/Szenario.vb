@@ -278,7 +278,8 @@ Public Module Szenario
                                         "Microsoft SQL Server/MSSQL10.TERRAX5/MSSQL/Binn/sqlservr.exe"}
             Assert.True(File.Exists(Path.Combine(Programme, strDatei)), strDatei)
         Next
-        Assert.Contains("DBServerName=" & Environment.MachineName & "\terrax5", File.ReadAllText(Path.Combine(clsPath.GemeinsameDokumente, "Welrolor", "WELROLORDataConfig.ini")))
+        Assert.Contains("DBServerName=" & WELROLOR.Network.clsNetwork.GetHostName & "\terrax5", File.ReadAllText(Path.Combine(clsPath.GemeinsameDokumente, "Welrolor", "WELROLORDataConfig.ini")))
+        Assert.Contains("<MandantenName>X5 Testdaten</MandantenName>", File.ReadAllText(Environment.GetEnvironmentVariable("X5_MANDANTEN_DATEI")))
         Dim strFirewall As String = Zustand("firewall.txt")
         For Each strRegel As String In {"name=WELROLOR SQL Server", "localport=11433", "name=WELROLORDatensicherungsassistent"}
             Assert.Contains(strRegel, strFirewall)

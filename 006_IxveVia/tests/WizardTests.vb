@@ -19,6 +19,7 @@ Public Class WizardTests
         psi.EnvironmentVariables("WELROLOR_STUBS_STATE") = Path.Combine(strTemp, "state")
         psi.EnvironmentVariables("HOME") = Path.Combine(strTemp, "home")
         psi.EnvironmentVariables("TMPDIR") = Path.Combine(strTemp, "tmp")
+        psi.EnvironmentVariables("X5_MANDANTEN_DATEI") = Path.Combine(strTemp, "X5Mandanten.xml")
         Try
             Using p As Process = Process.Start(psi)
                 Dim tAusgabe = p.StandardOutput.ReadToEndAsync
