@@ -63,6 +63,12 @@ fi
 rm -f "$conf"
 /etc/init.d/vsftpd start >/dev/null
 
+# 006 installer: the web installation of the sample install medium (CD 24): a newer DVDinfo.xml and the medium's setups
+REPO="$(cd "$(dirname "$0")/.." && pwd)"
+mkdir -p "$WWW/webinstallation/24"
+cp "$REPO/stubs/webinstallation/24/DVDinfo.xml" "$WWW/webinstallation/24/"
+ln -sfn "$REPO/stubs/InstallMedium/install" "$WWW/webinstallation/24/install"
+
 listening() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 
 mkdir -p "$WWW"
