@@ -5,11 +5,16 @@
 # The fixed host names the code uses point at 127.0.0.1 through /etc/hosts. Safe to run again.
 set -euo pipefail
 FTPUSER=welrolor FTPPASS=welrolor FTPROOT=/srv/welrolor-ftp WWW=/srv/welrolor-www CERTDIR=/etc/ssl/welrolor
-HOSTS="backup3.datentresor.example download.example download2.installer.example faq.example"
+HOSTS="backup3.datentresor.example download.example download2.installer.example"
 
 for h in $HOSTS; do
     grep -Eq "^127\.0\.0\.1[[:space:]]+(.*[[:space:]])?$h([[:space:]]|\$)" /etc/hosts || echo "127.0.0.1 $h" >>/etc/hosts
 done
+
+# faq.example: brabeDex's error service stand-in (stubs/ErrorService) listens there on port 80, so it lies on
+# 127.0.0.2, apart from the web server on 127.0.0.1
+grep -v "[[:space:]]faq\.example\$" /etc/hosts >/tmp/hosts.welrolor || true
+echo "127.0.0.2 faq.example" >>/tmp/hosts.welrolor && cat /tmp/hosts.welrolor >/etc/hosts && rm /tmp/hosts.welrolor
 
 # TLS certificate naming localhost and the Tresor host, trusted by Mono for this user
 mkdir -p "$CERTDIR"
