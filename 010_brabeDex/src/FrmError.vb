@@ -248,13 +248,4 @@ Public Class frmError
         pnlwait.Visible = True
         Me.Refresh()
     End Sub
-
-    ''' <summary>
-    ''' Closing is cancelled and the form is only hidden. Hiding a modal form still ends ShowDialog,
-    ''' so ShowError returns and the instance stays usable.
-    ''' </summary>
-    Private Sub frmError_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        e.Cancel = True
-        Me.Visible = False
-    End Sub
 End Class
