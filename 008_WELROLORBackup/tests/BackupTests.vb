@@ -101,6 +101,39 @@ Public Class BackupTests
     End Sub
 
     <Fact>
+    Public Sub BrenntAufCD()
+        Dim sAbbild As String = Path.Combine(NeuerOrdner(), "brenner.iso")
+        Environment.SetEnvironmentVariable("WELROLOR_BRENNER", sAbbild)
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.OnDisk = False
+        b.Config.CD = True
+
+        ' ohne Medium wird gefragt; ohne "Wiederholen" endet die Sicherung erfolglos
+        b.BackItUp()
+        Assert.StartsWith("Bitte legen Sie ein beschreibbares Medium", mstrMeldung)
+        Assert.False(mblnEnde)
+
+        ' ein leeres Medium wird beschrieben
+        File.WriteAllBytes(sAbbild, {})
+        mblnEnde = Nothing
+        b.BackItUp()
+        Dim dEnde As Date = Now.AddSeconds(60)
+        While mblnEnde Is Nothing AndAlso Now < dEnde
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.True(mblnEnde)
+        Assert.True(New FileInfo(sAbbild).Length > 0)
+
+        ' nach dem Brennen meldet auch die nächste Sicherung desselben Objektes ihr Ende
+        mblnEnde = Nothing
+        b.Config.CD = False
+        b.Config.OnDisk = True
+        b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")
+        b.BackItUp()
+        Assert.True(mblnEnde)
+    End Sub
+
+    <Fact>
     Public Sub OhneLizenzWerdenKeineDatenbankenGesichert()
         Dim b As clsBackup = NeuesBackup()
         b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")
