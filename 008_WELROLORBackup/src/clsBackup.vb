@@ -1026,7 +1026,7 @@ Wiederholung:
                         AddLog("Dekomprimiere Datenbank aus Datensicherung")
 
                         zRestore.ZipFile = Tools.clsPath.Temp & "\WELROLOR\Dasi\POS" & kvpSich.Mandantenname & ".zip"
-                        zRestore.DeCompress(Tools.clsPath.Temp & "\WELROLOR\Dasi")
+                        bSuccess = zRestore.DeCompress(Tools.clsPath.Temp & "\WELROLOR\Dasi")
 
                         AddLog("Ermittel MDB Datei...")
 

@@ -153,18 +153,18 @@ Public Class BackupTests
 
     <Fact>
     Public Sub ListetDieKassenUndLaedtEine()
-        Const Schluessel As String = "SOFTWARE\WELROLOR Data GmbH\Kasse\7"
-        Dim sMdb As String = Path.Combine(NeuerOrdner(), "kasse7.mdb")
+        Const Schluessel As String = "SOFTWARE\WELROLOR Data GmbH\Kasse\9"
+        Dim sMdb As String = Path.Combine(NeuerOrdner(), "kasse9.mdb")
         Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(Schluessel)
             k.SetValue("Name", "Laden")
             k.SetValue("DBPath", sMdb)
         End Using
         Try
-            Dim r As DataRow = NeuesBackup().GetPosSystems().Select("ID = 7").Single
+            Dim r As DataRow = NeuesBackup().GetPosSystems().Select("ID = 9").Single
             Assert.Equal("Laden", r(0))
             Assert.Equal(sMdb, r(2))
             Dim oPos As New WELROLOR.Backup.X5POSBackup.X5PosInfo
-            Assert.Equal(sMdb, oPos.LoadPosMandant(7).DBPath)
+            Assert.Equal(sMdb, oPos.LoadPosMandant(9).DBPath)
             Assert.Throws(Of Exception)(Function() oPos.LoadPosMandant(8))
         Finally
             Registry.LocalMachine.DeleteSubKeyTree(Schluessel)

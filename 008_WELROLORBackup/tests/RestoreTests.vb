@@ -127,8 +127,8 @@ Public Class RestoreTests
 
     <Fact>
     Public Sub StelltEineKasseWiederHer()
-        Const Schluessel As String = "SOFTWARE\WELROLOR Data GmbH\Kasse\7"
-        Dim sMdb As String = Path.Combine(NeuerOrdner(), "kasse7.mdb")
+        Const Schluessel As String = "SOFTWARE\WELROLOR Data GmbH\Kasse\9"
+        Dim sMdb As String = Path.Combine(NeuerOrdner(), "kasse9.mdb")
         File.WriteAllText(sMdb, "alt")
         Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(Schluessel)
             k.SetValue("Name", "Laden")
@@ -145,6 +145,7 @@ Public Class RestoreTests
             b.RestoreIt("Laden")
 
             Assert.Equal("gesichert", File.ReadAllText(sMdb))
+            Assert.True(mblnEnde)
         Finally
             Registry.LocalMachine.DeleteSubKeyTree(Schluessel)
         End Try
