@@ -116,6 +116,7 @@ Public Class AssistentTests
                          Assert.Contains("Filiale", cbo.Items.Cast(Of String))
                          cbo.Text = "Filiale"
                          Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrm, "cmdStart"), Button).PerformClick()))
+                         Assert.Equal("Die Rücksicherung wurde erfolgreich beendet.", CType(Feld(ofrm, "lblStatus"), Label).Text)
                          ofrm.Close()
                      End Sub)
             Assert.Equal("neu", File.ReadAllText(sMdb))
