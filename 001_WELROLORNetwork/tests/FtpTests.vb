@@ -3,12 +3,18 @@ Imports WELROLOR.Network.FTP
 
 ' Against the vsftpd that .ci/servers.sh starts (user welrolor, password welrolor, see README).
 Public Class FtpTests
+    Implements IDisposable
     Private ReadOnly msOrdner As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString)
     Private ReadOnly msName As String = Guid.NewGuid.ToString("N") & ".zip"
 
     Public Sub New()
         Directory.CreateDirectory(msOrdner)
         File.WriteAllText(Path.Combine(msOrdner, msName), New String("x"c, 3000))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete("/srv/welrolor-ftp/users/welrolor/" & msName)
+        Directory.Delete(msOrdner, True)
     End Sub
 
     Private Function Neu() As clsFTP

@@ -4,12 +4,17 @@ Imports WELROLOR.Network
 ' HTTP against the python3 http.server of .ci/servers.sh (download.example -> 127.0.0.1, folder /srv/welrolor-www);
 ' firewall and shares through the stand-ins in stubs/bin (on the PATH), which keep their files in WELROLOR_STUBS_STATE.
 Public Class NetzwerkTests
+    Implements IDisposable
     Private ReadOnly msName As String = Guid.NewGuid.ToString("N") & ".xml"
     Private ReadOnly msInhalt As String = "<DVDinfo>" & String.Concat(Enumerable.Repeat("<Version><Patchlevel>7</Patchlevel></Version>", 60)) & "</DVDinfo>"
 
     Public Sub New()
         File.WriteAllText("/srv/welrolor-www/" & msName, msInhalt)
         Environment.SetEnvironmentVariable("WELROLOR_STUBS_STATE", Path.Combine(Path.GetTempPath, "welrolor-stubs-tests"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete("/srv/welrolor-www/" & msName)
     End Sub
 
     <Fact>
