@@ -2,7 +2,8 @@
 # Starts the local servers that the jobs and tests talk to (run as root): see README.md.
 # FTP: Debian's vsftpd on 127.0.0.1:21, plain FTP and explicit FTPS (AUTH TLS), user welrolor / welrolor,
 # chroot /srv/welrolor-ftp with /users/welrolor/. HTTP: python3 http.server on 127.0.0.1:80 serving /srv/welrolor-www.
-# The fixed host names the code uses point at 127.0.0.1 through /etc/hosts. Safe to run again.
+# The fixed host names the code uses point at this machine through /etc/hosts (faq.example at 127.0.0.2, where the
+# error service stand-in listens). Safe to run again.
 set -euo pipefail
 FTPUSER=welrolor FTPPASS=welrolor FTPROOT=/srv/welrolor-ftp WWW=/srv/welrolor-www CERTDIR=/etc/ssl/welrolor
 HOSTS="backup3.datentresor.example download.example download2.installer.example"
