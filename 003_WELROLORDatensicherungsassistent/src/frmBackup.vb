@@ -260,11 +260,6 @@ Public Class frmBackup
         MsgBox(lblStatus.Text, MsgBoxStyle.OkOnly, Me.Text)
     End Sub
 
-    Private Sub SetBalken(ByVal prg As ProgressBar, ByVal value As Integer, ByVal max As Integer)
-        prg.Maximum = Math.Max(max, 1)
-        prg.Value = Math.Max(0, Math.Min(value, prg.Maximum))
-    End Sub
-
 #End Region
 
 End Class

@@ -137,15 +137,14 @@ Public Class frmRestore
     End Sub
 
     Private Sub moBackup_Progress(ByVal value As Integer, ByVal Maximum As Integer, ByVal statustext As String) Handles moBackup.Progress
-        prgGesamt.Maximum = Math.Max(Maximum, 1)
-        prgGesamt.Value = Math.Max(0, Math.Min(value, prgGesamt.Maximum))
+        SetBalken(prgGesamt, value, Maximum)
         lblStatus.Text = statustext
         AddLifeProtokoll(statustext)
         Application.DoEvents()
     End Sub
 
     Private Sub moBackup_ZipFileProgress(ByVal percent As Double, ByVal speed As Integer) Handles moBackup.ZipFileProgress
-        prgDatei.Value = Math.Max(0, Math.Min(CInt(percent), 100))
+        SetBalken(prgDatei, CInt(percent), 100)
         Application.DoEvents()
     End Sub
 

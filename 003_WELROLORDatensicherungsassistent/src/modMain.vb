@@ -375,6 +375,14 @@ Module modMain
         End If
     End Sub
 
+    ''' <summary>
+    ''' Setzt einen Fortschrittsbalken der Fenster frmBackup und frmRestore; value wird in 0..max gehalten.
+    ''' </summary>
+    Public Sub SetBalken(ByVal prg As ProgressBar, ByVal value As Integer, ByVal max As Integer)
+        prg.Maximum = Math.Max(max, 1)
+        prg.Value = Math.Max(0, Math.Min(value, prg.Maximum))
+    End Sub
+
     Private Function CheckSystem() As Boolean
         Dim blnx5 As Boolean = False
         Dim blntd_mandant As Boolean = False
