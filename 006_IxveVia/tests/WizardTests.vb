@@ -21,13 +21,19 @@ Public Class WizardTests
         psi.EnvironmentVariables("TMPDIR") = Path.Combine(strTemp, "tmp")
         psi.EnvironmentVariables("X5_MANDANTEN_DATEI") = Path.Combine(strTemp, "X5Mandanten.xml")
         Try
-            Using p As Process = Process.Start(psi)
-                Dim tAusgabe = p.StandardOutput.ReadToEndAsync
-                Dim tFehler = p.StandardError.ReadToEndAsync
-                If Not p.WaitForExit(240000) Then p.Kill()
-                p.WaitForExit()
-                Assert.True(p.ExitCode = 0, strSzenario & ":" & Environment.NewLine & tFehler.Result & tAusgabe.Result)
-            End Using
+            ' Mono's child sometimes fails to open the X display before any code of the wizard runs (seen about once
+            ' in fifty starts under dotnet test); such a start is made once more.
+            For iVersuch As Integer = 1 To 2
+                Using p As Process = Process.Start(psi)
+                    Dim tAusgabe = p.StandardOutput.ReadToEndAsync
+                    Dim tFehler = p.StandardError.ReadToEndAsync
+                    If Not p.WaitForExit(240000) Then p.Kill()
+                    p.WaitForExit()
+                    If p.ExitCode <> 0 AndAlso iVersuch = 1 AndAlso tFehler.Result.Contains("Could not open display") Then Continue For
+                    Assert.True(p.ExitCode = 0, strSzenario & ":" & Environment.NewLine & tFehler.Result & tAusgabe.Result)
+                    Exit For
+                End Using
+            Next
         Finally
             Directory.Delete(strTemp, True)
         End Try
