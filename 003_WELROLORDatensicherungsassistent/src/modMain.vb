@@ -112,7 +112,7 @@ Module modMain
         Catch ex As Exception
             Call New brabeDex.clsErrorHandler().ShowError(Nothing, ex, 0L, 0L, MsgBoxStyle.OkOnly)
         Finally
-            If Not ofrm Is Nothing Then ofrm = Nothing
+            If Not ofrm Is Nothing Then ofrm.Dispose()
         End Try
 
     End Sub

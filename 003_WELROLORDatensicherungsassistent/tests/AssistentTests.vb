@@ -104,24 +104,45 @@ Public Class AssistentTests
         oSatz.Backuptype = clsSicherungsSatzConfig.eType.Kasse
         oSatz.save(Path.Combine(sInhalt, "Filiale.conf"))
         oFast.CreateZip(msZiel, sInhalt, False, "")
+        ' wie der Benutzer: Main öffnet das Fenster wie beim Start mit /restore
+        Dim oMain As Type = GetType(frmRestore).Assembly.GetType("WELROLOR.Datensicherungsassistent.modMain")
+        Const f As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic
+        Dim ofrm As frmRestore = Nothing
+        Dim oFehler As Exception = Nothing
         Try
+            oMain.GetField("mblnRestore", f).SetValue(Nothing, True)
             ImThread(Sub()
-                         Dim ofrm As New frmRestore
-                         ofrm.Show()
-                         CType(Feld(ofrm, "txtArchiv"), TextBox).Text = msZiel
-                         CType(Feld(ofrm, "chkEncrypt"), CheckBox).Checked = False
-                         Assert.True(ofrm.LeseArchiv())
-                         Assert.Equal({"Filiale (Kasse)"}, CType(Feld(ofrm, "clbSaetze"), CheckedListBox).CheckedItems.Cast(Of String))
-                         Dim cbo As ComboBox = Feld(ofrm, "cboKasse")
-                         Assert.Contains("Filiale", cbo.Items.Cast(Of String))
-                         cbo.Text = "Filiale"
-                         Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrm, "cmdStart"), Button).PerformClick()))
-                         Assert.Equal("Die Rücksicherung wurde erfolgreich beendet.", CType(Feld(ofrm, "lblStatus"), Label).Text)
-                         ofrm.Close()
+                         Dim t As New Windows.Forms.Timer With {.Interval = 200}
+                         AddHandler t.Tick, Sub()
+                                                ofrm = Application.OpenForms.OfType(Of frmRestore).FirstOrDefault
+                                                ' erst nach Load: es pumpt Nachrichten (moBackup_Progress), bevor es die Kassen listet
+                                                If ofrm Is Nothing OrElse CType(Feld(ofrm, "cboKasse"), ComboBox).Items.Count = 0 Then Exit Sub
+                                                t.Stop()
+                                                Try
+                                                    CType(Feld(ofrm, "txtArchiv"), TextBox).Text = msZiel
+                                                    CType(Feld(ofrm, "chkEncrypt"), CheckBox).Checked = False
+                                                    Assert.True(ofrm.LeseArchiv())
+                                                    Assert.Equal({"Filiale (Kasse)"}, CType(Feld(ofrm, "clbSaetze"), CheckedListBox).CheckedItems.Cast(Of String))
+                                                    Dim cbo As ComboBox = Feld(ofrm, "cboKasse")
+                                                    Assert.Contains("Filiale", cbo.Items.Cast(Of String))
+                                                    cbo.Text = "Filiale"
+                                                    Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrm, "cmdStart"), Button).PerformClick()))
+                                                    Assert.Equal("Die Rücksicherung wurde erfolgreich beendet.", CType(Feld(ofrm, "lblStatus"), Label).Text)
+                                                Catch ex As Exception
+                                                    oFehler = ex
+                                                End Try
+                                                CType(Feld(ofrm, "cmdClose"), Button).PerformClick()
+                                            End Sub
+                         t.Start()
+                         oMain.GetMethod("Main").Invoke(Nothing, Nothing)
                      End Sub)
+            If oFehler IsNot Nothing Then Throw New Exception(oFehler.Message, oFehler)
+            ' nach "Schließen" gibt Main das Fenster frei; sonst räumt es Monos Finalizer beim Beenden ab (Exitcode 255)
+            Assert.True(ofrm.IsDisposed)
             Assert.Equal("neu", File.ReadAllText(sMdb))
             Assert.Single(LogDateien)
         Finally
+            oMain.GetField("mblnRestore", f).SetValue(Nothing, False)
             Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(sSchluessel)
         End Try
     End Sub
