@@ -61,8 +61,8 @@ Friend Class clsLanguageEditor
            Try
                If Not modtLanguage Is Nothing Then
                    frm = New frmEingabe
-                   ' The dialog only hides itself, so ShowDialog returns with all rows saved so
-                   ' far, even after Abbrechen.
+                   ' The dialog closes itself without being disposed, so ShowDialog returns with
+                   ' all rows saved so far, even after Abbrechen.
                    frm.ShowDialog()
                    For Each er As DataRow In frm.Eingaben.Rows
                        dtr = modtLanguage.NewRow

@@ -24,7 +24,7 @@ Friend Class frmEingabe
 		SaveEingabe()
 		' With the box checked the dialog stays open and is cleared for the next entry.
 		If CheckBox1.Checked = False Then
-			Me.Visible = False
+			Me.Close()
         Else
             txtlang.Text = ""
             txtstandart.Text = ""
@@ -47,6 +47,6 @@ Friend Class frmEingabe
 	End Sub
 
 	Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-		Me.Visible = False
+		Me.Close()
 	End Sub
 End Class

@@ -61,10 +61,7 @@ Public Class LanguageTests
 
     <Fact>
     Public Sub EditorEditsAddsAndSavesRows()
-        Dim oEditor As New clsLanguageEditor(mstrTemp & "\language", mstrTemp & "\std")
-        Dim dt = oEditor.Readfile(mstrTemp & "\std\englisch.lng")
-        dt.Rows(1).Item(1) = "Wait please"
-
+        Dim blnBedienbar As Boolean
         Dim tmr As New Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
                                  For Each frm As frmEingabe In Application.OpenForms.OfType(Of frmEingabe).Where(Function(f) f.Visible).ToList
@@ -73,14 +70,29 @@ Public Class LanguageTests
                                      frm.txtlang.Text = "Virus scanner found"
                                      frm.Button1.PerformClick()
                                      frm.txtstandart.Text = "endheader"
+                                     frm.CheckBox1.Checked = False
                                      frm.Button1.PerformClick()
-                                     frm.Button2.PerformClick()
                                  Next
                              End Sub
-        tmr.Start()
-        oEditor.AddDatensatz()
+        ' der Editor ist selbst modal: bedient wird er, sobald er offen ist
+        Dim Bediene As EventHandler = Sub()
+                                          Dim frm = Application.OpenForms.OfType(Of frmLanguageEditorlinux).FirstOrDefault
+                                          If frm Is Nothing OrElse Not frm.Visible Then Return
+                                          RemoveHandler Application.Idle, Bediene
+                                          Dim oEditor As clsLanguageEditor = frm.GetType.GetProperty("moEditor", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm)
+                                          oEditor.Readfile(mstrTemp & "\std\englisch.lng").Rows(1).Item(1) = "Wait please"
+                                          tmr.Start()
+                                          frm.NeueZeilenEingebenToolStripMenuItem.PerformClick()
+                                          blnBedienbar = frm.Enabled
+                                          frm.GetType.GetField("mstrSaveFile", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(frm, mstrTemp & "/language/englisch")
+                                          frm.SprachdateiSpeichernToolStripMenuItem.PerformClick()
+                                          frm.Enabled = True ' ein gesperrter Editor hielte den Test sonst auf
+                                          frm.Close()
+                                      End Sub
+        AddHandler Application.Idle, Bediene
+        Call New clsLanguage(moForm, "englisch", mstrTemp & "\language", mstrTemp & "\std").ShowEdit(mstrTemp & "\language")
 
-        Assert.True(oEditor.SaveFile(mstrTemp & "/language/englisch"))
+        Assert.True(blnBedienbar)
         Dim oLanguage As New clsLanguage(Nothing, "englisch", mstrTemp & "\language", "")
         oLanguage.translateWindow()
         Assert.Equal("Wait please", oLanguage.Translatetext("lblInfo"))
