@@ -87,6 +87,9 @@ Public Class Form1
 
     End Sub
 
+    Private Sub BeendenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles BeendenToolStripMenuItem.Click
+        Me.Close()
+    End Sub
 
 #Region "Treeview"
 

@@ -236,7 +236,8 @@ Public Class AssistentTests
                             ofrm.GetType.GetMethod("LoadKey", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(ofrm, {oKnoten})
                          Next
                          Assert.Equal({"Sprache Deutsch"}, CType(Feld(ofrm, "lstView"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
-                         ofrm.Close()
+                         CType(Feld(ofrm, "BeendenToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+                         Assert.True(ofrm.IsDisposed)
                      End Sub)
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sPfad)
