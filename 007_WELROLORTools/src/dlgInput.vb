@@ -107,6 +107,7 @@ Public Class dlgInput
                               Optional ByVal Multiline As Boolean = False, Optional ByVal Touchstyle As Boolean = False) As String
 
         Try
+            Me.Text = Title
             Me.lblText.Text = Prompt
             Me.txtEingabe.Text = DefaultEingabe
             ' True here means OK is enabled even with an empty entry.

@@ -41,6 +41,7 @@ Public Class ToolsTests
         Assert.False(okLeer)
         Assert.True(okGefuellt)
         Assert.Equal(DialogResult.OK, dlg.DialogResult)
+        Assert.Equal("Titel", dlg.Text)
         Assert.Equal("Sicherung Montag", strEingabe)
     End Sub
 
