@@ -197,6 +197,7 @@ Public Class frmBackup
     Public Function SpeichereAuftrag(ByVal strDatei As String) As Boolean
         Try
             ConfigUebernehmen()
+            If rbTresor.Checked Then moBackup.CheckWELROLORTresor()
             Dim fi As New IO.FileInfo(strDatei)
             Return moBackup.Config.SaveOptions(fi.DirectoryName, fi.Name)
         Catch ex As Exception
@@ -208,6 +209,7 @@ Public Class frmBackup
         cmdStart.Enabled = False
         Try
             ConfigUebernehmen()
+            If rbTresor.Checked Then moBackup.CheckWELROLORTresor()
             moBackup.BackItUp()
         Catch ex As Exception
             WriteLog(moBackup.Log)

@@ -174,12 +174,28 @@ Public Class AssistentTests
     End Sub
 
     <Fact>
-    Public Sub Tresor_ListetUndLoeschtEineSicherung()
-        Dim sName As String = "sicherung-" & Guid.NewGuid.ToString("N") & ".zip"
+    Public Sub Tresor_SichertListetUndLoeschtEineSicherung()
+        Dim sName As String = "Datensicherung_von__" & Today.ToString("dd_MM_yyyy") & ".zip"
         Dim sDatei As String = Path.Combine("/srv/welrolor-ftp/users/welrolor", sName)
-        File.WriteAllText(sDatei, "zip")
+        Dim sAuftrag As String = Path.Combine(msStamm, "tresor.buj")
+        File.Delete(sDatei)
         Try
             ImThread(Sub()
+                         ' ohne "...": Starten und Speichern melden sich selbst am Tresor an
+                         Dim ofrmBackup As New frmBackup
+                         ofrmBackup.Show()
+                         CType(Feld(ofrmBackup, "lstOrdner"), ListBox).Items.Add(msDaten)
+                         CType(Feld(ofrmBackup, "rbTresor"), RadioButton).Checked = True
+                         CType(Feld(ofrmBackup, "txtUser"), TextBox).Text = "welrolor"
+                         CType(Feld(ofrmBackup, "txtPasswort"), TextBox).Text = "falsch"
+                         Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrmBackup, "cmdStart"), Button).PerformClick()))
+                         Assert.False(File.Exists(sDatei))
+                         CType(Feld(ofrmBackup, "txtPasswort"), TextBox).Text = "welrolor"
+                         Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrmBackup, "cmdStart"), Button).PerformClick()))
+                         Assert.Equal("Die Datensicherung wurde erfolgreich beendet.", CType(Feld(ofrmBackup, "lblStatus"), Label).Text)
+                         Assert.True(ofrmBackup.SpeichereAuftrag(sAuftrag))
+                         ofrmBackup.Close()
+
                          Dim ofrm As New frmFileManager
                          ofrm.Show()
                          CType(Feld(ofrm, "txtUser"), TextBox).Text = "welrolor"
@@ -194,6 +210,9 @@ Public Class AssistentTests
                          ofrm.Close()
                      End Sub)
             Assert.False(File.Exists(sDatei))
+            Dim oAuftrag As New clsOption
+            oAuftrag.LoadOptions(sAuftrag)
+            Assert.Equal("ftp://backup3.datentresor.example", oAuftrag.FTPServer)
         Finally
             File.Delete(sDatei)
         End Try

@@ -2313,7 +2313,7 @@ skipSicherungsConfig:
                 RaiseEvent Message("Sie können diese Funktion oder Funktionen in diesem Fenster nicht oder nur eingeschränkt ausführen, da Sie nicht über die erforderliche Lizenz verfügen. Wenn Sie der Meinung sind, die Lizenz bereits erworben zu haben, informieren Sie die WELROLOR Data in Musterstadt, Sie erhalten dann nach Prüfung umgehend eine neue Lizenzdatei. Möchten Sie diese Lizenz erwerben, wenden Sie sich an Ihren WELROLOR Data Systembetreuer oder direkt an WELROLOR Data Musterstadt.", lRes)
                 ' Without a full license, a message is raised and the function returns False.
                 ' The caller then throws.
-                RaiseEvent EndBackup(True)
+                RaiseEvent EndBackup(False)
 
             End If
         Catch ex As Exception

@@ -143,6 +143,7 @@ Public Class BackupTests
         Assert.Equal("Fehler bei der Sicherung der X5 Daten!", Assert.Throws(Of Exception)(Sub() b.BackItUp()).Message)
 
         Assert.Contains("nicht über die erforderliche Lizenz verfügen", mstrMeldung)
+        Assert.False(mblnEnde)
         Assert.Contains(b.Log, Function(s) s.EndsWith("Lizenz nicht vorhanden."))
         Assert.False(File.Exists(b.Config.BackupPath))
         Assert.Empty(Directory.GetFiles(WELROLOR.Tools.clsPath.Temp & "\WELROLOR\Dasi", "*.mdb"))
