@@ -590,7 +590,9 @@ Public Class clsZip
 
                         ElseIf Zentry.IsFile Then
                             Try
-                                fastz.ExtractZip(Zipfile, New IO.FileInfo(DestinationFolder & "\" & info.Name).Directory.ToString, Zentry.Name)
+                                ' FastZip's filter is a ";" list of regular expressions searched in the entry name:
+                                ' anchored and escaped, it matches this entry only.
+                                fastz.ExtractZip(Zipfile, New IO.FileInfo(DestinationFolder & "\" & info.Name).Directory.ToString, "^" & Text.RegularExpressions.Regex.Escape(Zentry.Name).Replace(";", "\;") & "$")
 
                             Catch ex As Exception
                                 Throw ex
@@ -741,9 +743,9 @@ Public Class clsZip
 
                                     fastz.Password = mstrPW
                                     If IsInsideFolder(Destinationfolder, Destinationfolder & "\" & Zentry.Name) Then
-                                        ' The filter here is the file name only, not the full
-                                        ' entry name.
-                                        fastz.ExtractZip(Zipfile, New IO.FileInfo(Destinationfolder & "\" & info.Name).Directory.ToString, New IO.FileInfo(Zentry.Name).Name)
+                                        ' FastZip's filter is a ";" list of regular expressions searched in the full
+                                        ' entry name: anchored and escaped, it matches this entry only.
+                                        fastz.ExtractZip(Zipfile, New IO.FileInfo(Destinationfolder & "\" & info.Name).Directory.ToString, "^" & Text.RegularExpressions.Regex.Escape(Zentry.Name).Replace(";", "\;") & "$")
                                     Else
                                         AddLog(101410000008 & ":" & Zentry.Name)
                                     End If

@@ -12,6 +12,10 @@ Public Class ZipTests
         Directory.CreateDirectory(mstrQuelle & "\Unter")
         File.WriteAllText(mstrQuelle & "\mandant.conf", "Mandant=PP32")
         File.WriteAllText(mstrQuelle & "\Unter\daten.txt", "Daten")
+        ' names that are no plain pattern for FastZip's file filter: "a.txt" lies within "data.txt", "(alt)" is a group
+        For Each s As String In {"a.txt", "data.txt", "DBMandant (alt).zip"}
+            File.WriteAllText(mstrQuelle & "\" & s, s)
+        Next
         Dim oZip As New clsZip
         oZip.AddDirectory(mstrQuelle, True, True)
         oZip.ZipFile = mstrZip
@@ -26,19 +30,20 @@ Public Class ZipTests
     <Fact>
     Public Sub CompressBrowseAndDeCompressWithPassword()
         Dim arEintraege = (New clsZip).Browse(mstrZip)
-        Assert.Equal({"mandant.conf", "Unter/daten.txt"}, arEintraege.Cast(Of String).OrderBy(Function(s) s).ToArray)
+        Assert.Equal({"DBMandant (alt).zip", "Unter/daten.txt", "a.txt", "data.txt", "mandant.conf"}, arEintraege.Cast(Of String).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray)
 
         Dim oZip As New clsZip With {.ZipFile = mstrZip, .Password = "geheim"}
         Assert.True(oZip.DeCompress(mstrTemp & "\Ziel"))
         Assert.Equal("Mandant=PP32", File.ReadAllText(mstrTemp & "\Ziel\mandant.conf"))
         Assert.Equal("Daten", File.ReadAllText(mstrTemp & "\Ziel\Unter\daten.txt"))
+        Assert.Equal("DBMandant (alt).zip", File.ReadAllText(mstrTemp & "\Ziel\DBMandant (alt).zip"))
     End Sub
 
     <Fact>
     Public Sub DeCompressFilesExtractsOnlyTheChosenEntries()
         Dim oZip As New clsZip With {.Password = "geheim"}
-        Assert.True(oZip.DeCompressFiles(mstrZip, mstrTemp & "\Dasi", New ArrayList From {"mandant.conf"}))
-        Assert.Equal({mstrTemp & "/Dasi/mandant.conf"}, Directory.GetFileSystemEntries(mstrTemp & "/Dasi"))
+        Assert.True(oZip.DeCompressFiles(mstrZip, mstrTemp & "\Dasi", New ArrayList From {"a.txt", "DBMandant (alt).zip"}))
+        Assert.Equal({"DBMandant (alt).zip", "a.txt"}, Directory.GetFileSystemEntries(mstrTemp & "/Dasi").Select(AddressOf Path.GetFileName).OrderBy(Function(s) s, StringComparer.Ordinal))
     End Sub
 
     <Fact>
