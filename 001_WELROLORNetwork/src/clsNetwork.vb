@@ -51,6 +51,11 @@ Public Class clsNetwork
 
     <Description("Eine Freigabe als Netzlaufwerk verbinden"), Category("Freigaben")>
     Public Shared Sub MapNetworkDevice(ByVal sLaufwerk As String, ByVal sUNCPfad As String)
+        ' Ein Laufwerk, das schon für diesen Pfad steht, gilt als verbunden: "net use X:" nennt seinen Remotenamen (sonst Fehler 2250)
+        Try
+            If Ausfuehren("net", "use " & sLaufwerk.TrimEnd(":"c) & ":").Split(New Char() {ControlChars.Cr, ControlChars.Lf}).Any(Function(s) s.TrimEnd.EndsWith(" " & sUNCPfad, StringComparison.OrdinalIgnoreCase)) Then Return
+        Catch ex As Exception
+        End Try
         Ausfuehren("net", "use " & sLaufwerk.TrimEnd(":"c) & ": """ & sUNCPfad & """ /PERSISTENT:YES")
     End Sub
 

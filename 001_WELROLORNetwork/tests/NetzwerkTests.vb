@@ -2,7 +2,7 @@ Imports System.IO
 Imports WELROLOR.Network
 
 ' HTTP against the python3 http.server of .ci/servers.sh (download.example -> 127.0.0.1, folder /srv/welrolor-www);
-' firewall and shares through the stand-ins in stubs/bin (on the PATH), which keep their files in WELROLOR_STUBS_STATE.
+' firewall, shares and drives through the stand-ins in stubs/bin (on the PATH), which keep their files in WELROLOR_STUBS_STATE.
 Public Class NetzwerkTests
     Implements IDisposable
     Private ReadOnly msName As String = Guid.NewGuid.ToString("N") & ".xml"
@@ -39,6 +39,16 @@ Public Class NetzwerkTests
         Assert.Equal("C:\Daten\X5", dr("Path"))
         clsNetwork.DeleteShare(sName)
         Assert.Empty(clsNetwork.GetShared(clsNetwork.GetHostName).Select("Name = '" & sName & "'"))
+    End Sub
+
+    <Fact>
+    Public Sub Netzlaufwerk_DerselbePfadGiltAlsVerbundenEinAndererNicht()
+        Dim sDatei As String = Path.Combine(Environment.GetEnvironmentVariable("WELROLOR_STUBS_STATE"), "drives.txt")
+        File.Delete(sDatei)
+        clsNetwork.MapNetworkDevice("X", "\\server1\X5Database")
+        clsNetwork.MapNetworkDevice("X:", "\\SERVER1\X5Database")
+        Assert.Contains("System error 85", Assert.Throws(Of Exception)(Sub() clsNetwork.MapNetworkDevice("X", "\\server1\X5Filiale")).Message)
+        Assert.Equal({"X:" & vbTab & "\\server1\X5Database"}, File.ReadAllLines(sDatei))
     End Sub
 
     <Fact>

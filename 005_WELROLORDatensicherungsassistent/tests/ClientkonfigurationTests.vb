@@ -30,7 +30,7 @@ Public Class ClientkonfigurationTests
     End Sub
 
     ''' <summary>
-    ''' Die Datei, wie die Rücksicherung sie schreibt (Tabelle ClientConfig), mit zwei Mandanten.
+    ''' Die Datei, wie die Rücksicherung sie schreibt (Tabelle ClientConfig), mit zwei Mandanten auf demselben Laufwerk.
     ''' </summary>
     Private Sub SchreibeKonfig()
         Dim dt As New DataTable("ClientConfig")
@@ -38,7 +38,7 @@ Public Class ClientkonfigurationTests
             dt.Columns.Add(s, GetType(String))
         Next
         dt.Rows.Add("Muster", "server1\terrax5", "sa", "geheim", "X5_Muster", "T", "\\server1\X5Database")
-        dt.Rows.Add("Filiale", "server1\terrax5", "sa", "geheim", "X5_Filiale", "U", "\\server1\X5Filiale")
+        dt.Rows.Add("Filiale", "server1\terrax5", "sa", "geheim", "X5_Filiale", "T", "\\server1\X5Database")
         Dim ds As New DataSet
         ds.Tables.Add(dt)
         ds.WriteXml(msKonfig)
@@ -67,8 +67,7 @@ Public Class ClientkonfigurationTests
         ds.ReadXml(Path.Combine(msStamm, "X5Mandanten.xml"))
         Assert.Equal({"PP32|Muster|X5_Muster|server1\terrax5|sa|geheim", "PP32|Filiale|X5_Filiale|server1\terrax5|sa|geheim"},
                      ds.Tables("Mandant").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Take(6))).ToArray)
-        Assert.Equal({"T:" & vbTab & "\\server1\X5Database", "U:" & vbTab & "\\server1\X5Filiale"},
-                     File.ReadAllLines(Path.Combine(msStamm, "stubs", "drives.txt")))
+        Assert.Equal({"T:" & vbTab & "\\server1\X5Database"}, File.ReadAllLines(Path.Combine(msStamm, "stubs", "drives.txt")))
     End Sub
 
     <Fact>
