@@ -195,12 +195,28 @@ Public Class AssistentTests
     End Sub
 
     <Fact>
-    Public Sub Tresor_ListetUndLoeschtEineSicherung()
-        Dim sName As String = "sicherung-" & Guid.NewGuid.ToString("N") & ".zip"
+    Public Sub Tresor_SichertListetUndLoeschtEineSicherung()
+        Dim sName As String = "Datensicherung_von__" & Today.ToString("dd_MM_yyyy") & ".zip"
         Dim sDatei As String = Path.Combine("/srv/welrolor-ftp/users/welrolor", sName)
-        File.WriteAllText(sDatei, "zip")
+        Dim sAuftrag As String = Path.Combine(msStamm, "tresor.buj")
+        File.Delete(sDatei)
         Try
             ImThread(Sub()
+                         ' ohne "...": Starten und Speichern melden sich selbst am Tresor an
+                         Dim ofrmBackup As New frmBackup
+                         ofrmBackup.Show()
+                         CType(Feld(ofrmBackup, "lstOrdner"), ListBox).Items.Add(msDaten)
+                         CType(Feld(ofrmBackup, "rbTresor"), RadioButton).Checked = True
+                         CType(Feld(ofrmBackup, "txtUser"), TextBox).Text = "welrolor"
+                         CType(Feld(ofrmBackup, "txtPasswort"), TextBox).Text = "falsch"
+                         Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrmBackup, "cmdStart"), Button).PerformClick()))
+                         Assert.False(File.Exists(sDatei))
+                         CType(Feld(ofrmBackup, "txtPasswort"), TextBox).Text = "welrolor"
+                         Assert.Single(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrmBackup, "cmdStart"), Button).PerformClick()))
+                         Assert.Equal("Die Datensicherung wurde erfolgreich beendet.", CType(Feld(ofrmBackup, "lblStatus"), Label).Text)
+                         Assert.True(ofrmBackup.SpeichereAuftrag(sAuftrag))
+                         ofrmBackup.Close()
+
                          Dim ofrm As New frmFileManager
                          ofrm.Show()
                          CType(Feld(ofrm, "txtUser"), TextBox).Text = "welrolor"
@@ -215,6 +231,9 @@ Public Class AssistentTests
                          ofrm.Close()
                      End Sub)
             Assert.False(File.Exists(sDatei))
+            Dim oAuftrag As New clsOption
+            oAuftrag.LoadOptions(sAuftrag)
+            Assert.Equal("ftp://backup3.datentresor.example", oAuftrag.FTPServer)
         Finally
             File.Delete(sDatei)
         End Try
@@ -257,7 +276,8 @@ Public Class AssistentTests
                             ofrm.GetType.GetMethod("LoadKey", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(ofrm, {oKnoten})
                          Next
                          Assert.Equal({"Sprache Deutsch"}, CType(Feld(ofrm, "lstView"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
-                         ofrm.Close()
+                         CType(Feld(ofrm, "BeendenToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+                         Assert.True(ofrm.IsDisposed)
                      End Sub)
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sPfad)
