@@ -1,9 +1,6 @@
 Imports System.IO
 Imports ICSharpCode.SharpZipLib.Zip
 
-' Die Tests teilen den temporären Ordner der Sicherung, die Registry und die Stand-ins.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 Module Hilfen
     Private ReadOnly mstrStamm As String = Path.Combine(Path.GetTempPath, "welrolor-backup-tests")
 
