@@ -590,9 +590,7 @@ Public Class clsZip
 
                         ElseIf Zentry.IsFile Then
                             Try
-                                ' FastZip's filter is a ";" list of regular expressions searched in the entry name:
-                                ' anchored and escaped, it matches this entry only.
-                                fastz.ExtractZip(Zipfile, New IO.FileInfo(DestinationFolder & "\" & info.Name).Directory.ToString, "^" & Text.RegularExpressions.Regex.Escape(Zentry.Name).Replace(";", "\;") & "$")
+                                fastz.ExtractZip(Zipfile, New IO.FileInfo(DestinationFolder & "\" & info.Name).Directory.ToString, ExactEntryFilter(Zentry.Name))
 
                             Catch ex As Exception
                                 Throw ex
@@ -743,9 +741,7 @@ Public Class clsZip
 
                                     fastz.Password = mstrPW
                                     If IsInsideFolder(Destinationfolder, Destinationfolder & "\" & Zentry.Name) Then
-                                        ' FastZip's filter is a ";" list of regular expressions searched in the full
-                                        ' entry name: anchored and escaped, it matches this entry only.
-                                        fastz.ExtractZip(Zipfile, New IO.FileInfo(Destinationfolder & "\" & info.Name).Directory.ToString, "^" & Text.RegularExpressions.Regex.Escape(Zentry.Name).Replace(";", "\;") & "$")
+                                        fastz.ExtractZip(Zipfile, New IO.FileInfo(Destinationfolder & "\" & info.Name).Directory.ToString, ExactEntryFilter(Zentry.Name))
                                     Else
                                         AddLog(101410000008 & ":" & Zentry.Name)
                                     End If
@@ -920,6 +916,13 @@ Public Class clsZip
 
         End Select
         Return fullFormatedSize
+    End Function
+    ''' <summary>
+    ''' FastZip's file filter is a ";" list of regular expressions searched in the full entry name:
+    ''' anchored and escaped, it matches exactly the entry of that name.
+    ''' </summary>
+    Private Function ExactEntryFilter(ByVal EntryName As String) As String
+        Return "^" & Text.RegularExpressions.Regex.Escape(EntryName).Replace(";", "\;") & "$"
     End Function
     ''' <summary>
     ''' The trailing separator keeps C:\out from matching C:\outside\x. Both paths are resolved
