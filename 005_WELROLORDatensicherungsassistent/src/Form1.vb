@@ -63,8 +63,8 @@ Public Class Form1
             mdt.Rows.Add(dr)
             UpdateDatagrid()
 
-            ' With the minimum 1,7,0, any file whose major part is 1 or higher counts as OK,
-            ' because a private part is never below 0.
+            ' With the minimum 1,7,0, any file from version 1.7 on counts as OK, because a
+            ' private part is never below 0.
             eCheck = CheckProgramm("Mandantendaten", clsPath.SystemOrdner & "\td_mandant.dll", 1, 7, 0) ' Mandantenverwaltung ist ja PP32 nachdem letzten Update
 
             dr = mdt.NewRow
@@ -142,12 +142,12 @@ Public Class Form1
             If f.Exists Then
                 bFile_Exist = True
                 VersionInfo = FileVersionInfo.GetVersionInfo(f.FullName)
-                ' The major part must reach minMajor, and the private part is compared only when
-                ' the minor part equals minMinor. Any other minor part passes. With 3,0,510,
-                ' versions 3.0.509 and 4.0.100 give FalscheVersion, while 3.1.0 gives OK.
+                ' Major, minor and private part are compared in that order; a later part counts
+                ' only when the earlier ones equal the minimum. With 3,0,510, versions 3.0.509
+                ' and 2.9.600 give FalscheVersion, while 3.0.510, 3.1.0 and 4.0.100 give OK.
                 If VersionInfo.FileMajorPart >= minMajor Then
-                    If VersionInfo.FileMinorPart = minMinor Then
-                        If VersionInfo.FilePrivatePart >= minPrivate Then
+                    If VersionInfo.FileMajorPart = minMajor And VersionInfo.FileMinorPart <= minMinor Then
+                        If VersionInfo.FileMinorPart = minMinor And VersionInfo.FilePrivatePart >= minPrivate Then
                             eState = eFileState.OK
                         Else
                             eState = Form1.eFileState.FalscheVersion
@@ -215,9 +215,12 @@ Public Class Form1
                     myMandantendaten.DBServerName = dr("sqlserver")
                     myMandantendaten.DBUser = dr("sqluser")
                     myMandantendaten.MandantenName = dr("Mandantname")
+                    ' A client that cannot be created stops the configuration before its drive is
+                    ' mapped, and the window stays open.
                     If Not myMandantenDialog.CreateMandant(myMandantendaten, "PP32") Then
+                        MessageBox.Show("Der Mandant " & dr("Mandantname") & " konnte nicht angelegt werden:" & Environment.NewLine & myMandantenDialog.LastErrorMsg)
+                        Exit Sub
                     End If
-                    ' The drive is mapped whatever CreateMandant returned.
                     WELROLOR.Network.clsNetwork.MapNetworkDevice(dr("Laufwerk"), dr("UNCPath"))
                 End If
 

@@ -86,6 +86,52 @@ Public Class ClientkonfigurationTests
     End Sub
 
     <Fact>
+    Public Sub MandantNichtAngelegtVerbindetKeinLaufwerkUndMeldetKeinEnde()
+        SchreibeKonfig()
+        ' die Mandantenliste des X5 Stand-ins liegt in einem fehlenden Ordner: CreateMandant gibt False
+        Environment.SetEnvironmentVariable("X5_MANDANTEN_DATEI", Path.Combine(msStamm, "fehlt", "X5Mandanten.xml"))
+        ImThread(Sub()
+                     Dim ofrm As New Form1
+                     ofrm.Show()
+                     Warte(Function() Not CType(Feld(ofrm, "Timer1"), Timer).Enabled)
+                     Dim cmd As Button = Feld(ofrm, "cmdConfigure")
+                     Assert.Single(Beantworte(DialogResult.OK, Sub() cmd.PerformClick()))
+                     Assert.True(ofrm.Visible)
+                     ofrm.Close()
+                 End Sub)
+        Assert.False(File.Exists(Path.Combine(msStamm, "stubs", "drives.txt")))
+    End Sub
+
+    ''' <summary>
+    ''' Eine leere Assembly mit der Dateiversion sVersion als Datei sDatei.
+    ''' </summary>
+    Private Shared Sub SchreibeVersion(ByVal sDatei As String, ByVal sVersion As String)
+        Dim ab = AppDomain.CurrentDomain.DefineDynamicAssembly(New Reflection.AssemblyName(Path.GetFileNameWithoutExtension(sDatei)),
+                                                               Reflection.Emit.AssemblyBuilderAccess.Save, Path.GetDirectoryName(sDatei))
+        ab.SetCustomAttribute(New Reflection.Emit.CustomAttributeBuilder(GetType(Reflection.AssemblyFileVersionAttribute).GetConstructor({GetType(String)}), {sVersion}))
+        ab.DefineDynamicModule(Path.GetFileName(sDatei), Path.GetFileName(sDatei))
+        ab.DefineVersionInfoResource()
+        File.Delete(sDatei)
+        ab.Save(Path.GetFileName(sDatei))
+    End Sub
+
+    <Fact>
+    Public Sub NeuereVersionGiltUndAeltereNicht()
+        ' X5 4.0.100 gegen mindestens 3.0.510, td_mandant.dll 1.5 gegen mindestens 1.7
+        SchreibeVersion(Path.Combine(msStamm, "Program Files", "WELROLOR", "X5ProPlus", "WELROLORProPlusX5.exe"), "4.0.0.100")
+        SchreibeVersion(Path.Combine(msStamm, "Windows", "System32", "td_mandant.dll"), "1.5.0.0")
+        ImThread(Sub()
+                     Dim ofrm As New Form1
+                     ofrm.Show()
+                     Warte(Function() Not CType(Feld(ofrm, "Timer1"), Timer).Enabled)
+                     Dim dt As DataTable = Feld(ofrm, "mdt")
+                     Assert.Equal({True, False}, dt.Rows.Cast(Of DataRow).Take(2).Select(AddressOf Gruen).ToArray)
+                     Assert.Equal("WELROLOR X5 ProPlus benötigt ein Update für eine automatisierte Clientkonfiguration", dt.Rows(1)(2))
+                     ofrm.Close()
+                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AbbruchFragtUndBeendet()
         ImThread(Sub()
                      Dim ofrm As New Form1
