@@ -87,7 +87,7 @@ Public Class clsRegistry
             Dim retobj As New clsRegistry
             ' The full path of the opened subkey goes through the string overload of LoadKey. If
             ' the subkey does not exist, OpenSubKey returns Nothing and ToString throws here.
-            retobj.LoadKey(moRegistryKey.OpenSubKey(subkeyname, True).ToString)
+            retobj.LoadKey(moRegistryKey.OpenSubKey(subkeyname).ToString)
             Return retobj
         End Get
 
@@ -122,7 +122,9 @@ Public Class clsRegistry
 
         End Get
         Set(ByVal value As Object)
-            moRegistryKey.SetValue(valueName, value)
+            ' LoadKey opens keys read-only, so the loaded key is opened again by its name for
+            ' writing only while the value is set.
+            Microsoft.Win32.Registry.SetValue(moRegistryKey.Name, valueName, value)
         End Set
     End Property
 

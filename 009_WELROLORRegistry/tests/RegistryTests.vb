@@ -24,6 +24,20 @@ Public Class RegistryTests
     End Sub
 
     <Fact>
+    Public Sub ValueSetsAValueOfTheLoadedKey()
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad).Close()
+        Try
+            Dim oReg As New clsRegistry
+            Assert.True(oReg.LoadKey("HKEY_CURRENT_USER\" & Pfad))
+            oReg.Value("BackupPath") = "/tmp/dasi"
+            Assert.Equal("/tmp/dasi", oReg.Value("BackupPath"))
+            Assert.Equal("/tmp/dasi", Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Pfad).GetValue("BackupPath"))
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Pfad)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LoadKeyByHiveOpensTheRoot()
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad).Close()
         Try
