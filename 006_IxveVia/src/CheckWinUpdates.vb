@@ -42,7 +42,8 @@ Public Class CheckWinUpdates
             RaiseEvent EndCheckWIndowsUpdates(blnUpdates)
 
         Catch ex As Exception
-
+            ' Die Prüfung ist auch nach einem Fehler beendet; ohne Ergebnis wird zu den Updates geraten.
+            RaiseEvent EndCheckWIndowsUpdates(True)
         End Try
 
     End Sub

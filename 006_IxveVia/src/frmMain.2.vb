@@ -203,7 +203,8 @@ Partial Public Class frmMain
                     ' so the wizard can still reach the last step if installing throws.
                     InstallDVD()
                 Catch ex As Exception
-
+                    AddLog("Installationen Fehlerbedingt beendet:" & Environment.NewLine & ex.Message)
+                    MsgBox("Die Installation wurde wegen eines Fehlers abgebrochen:" & Environment.NewLine & ex.Message)
                 Finally
                     TdAssist1.ForwardEnabled = True
                     TdAssist1.BackwardEnabled = True
@@ -214,6 +215,11 @@ Partial Public Class frmMain
         End Select
     End Sub
     Private Sub StartCheckWindowsUpdates()
+        ' The check reports from its own thread; the controls are changed on the form's thread.
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf StartCheckWindowsUpdates))
+            Exit Sub
+        End If
         Control.CheckForIllegalCrossThreadCalls = False
 
         TdAssist1.ForwardButton.Enabled = False
@@ -224,6 +230,10 @@ Partial Public Class frmMain
 
     End Sub
     Private Sub EndCheckWIndowsUpdates(ByVal bAviable As Boolean)
+        If InvokeRequired Then
+            BeginInvoke(New Action(Of Boolean)(AddressOf EndCheckWIndowsUpdates), bAviable)
+            Exit Sub
+        End If
         Control.CheckForIllegalCrossThreadCalls = False
         Dim strText As String = "winupdateaviable"
         gpWinUpdateCheck.Visible = False

@@ -295,32 +295,37 @@ Partial Public Class frmMain
             strSQLPath = WELROLOR.Tools.clsPath.ProgrammFiles & "\Microsoft SQL Server"
 
             AddLog(" - Suche nach SQL Server Dateien in " & strSQLPath)
-            For Each s As String In System.IO.Directory.GetFiles(strSQLPath, "*.exe")
-                If s.Contains("SQLAGENT.EXE") Or s.Contains("sqlservr.exe") Then
-                    AddLog(" --- SQL Server Dateien in " & strSQLPath & " gefunden:" & s)
-                    Dim fil As New FileInfo(s)
-                    WELROLOR.Network.clsNetwork.AddFirewallRuleProgramm(s, fil.Name.Replace(".exe", ""), True)
-                End If
-            Next
-            For Each strpath As String In System.IO.Directory.GetDirectories(strSQLPath)
-                SearchAndAddFirewallSQLSRVExE(strpath)
-            Next
-
-            If WELROLOR.Tools.clsPath.ProgrammFilesX86 <> WELROLOR.Tools.clsPath.ProgrammFiles Then
-                strSQLPath = WELROLOR.Tools.clsPath.ProgrammFilesX86 & "\Microsoft SQL Server"
-
-                AddLog(" - Suche nach SQL Server Dateien in " & strSQLPath)
+            ' A SQL Server may lie under only one of the two program folders.
+            If System.IO.Directory.Exists(strSQLPath) Then
                 For Each s As String In System.IO.Directory.GetFiles(strSQLPath, "*.exe")
                     If s.Contains("SQLAGENT.EXE") Or s.Contains("sqlservr.exe") Then
-                        Dim fil As New FileInfo(s)
                         AddLog(" --- SQL Server Dateien in " & strSQLPath & " gefunden:" & s)
+                        Dim fil As New FileInfo(s)
                         WELROLOR.Network.clsNetwork.AddFirewallRuleProgramm(s, fil.Name.Replace(".exe", ""), True)
-
                     End If
                 Next
                 For Each strpath As String In System.IO.Directory.GetDirectories(strSQLPath)
                     SearchAndAddFirewallSQLSRVExE(strpath)
                 Next
+            End If
+
+            If WELROLOR.Tools.clsPath.ProgrammFilesX86 <> WELROLOR.Tools.clsPath.ProgrammFiles Then
+                strSQLPath = WELROLOR.Tools.clsPath.ProgrammFilesX86 & "\Microsoft SQL Server"
+
+                AddLog(" - Suche nach SQL Server Dateien in " & strSQLPath)
+                If System.IO.Directory.Exists(strSQLPath) Then
+                    For Each s As String In System.IO.Directory.GetFiles(strSQLPath, "*.exe")
+                        If s.Contains("SQLAGENT.EXE") Or s.Contains("sqlservr.exe") Then
+                            Dim fil As New FileInfo(s)
+                            AddLog(" --- SQL Server Dateien in " & strSQLPath & " gefunden:" & s)
+                            WELROLOR.Network.clsNetwork.AddFirewallRuleProgramm(s, fil.Name.Replace(".exe", ""), True)
+
+                        End If
+                    Next
+                    For Each strpath As String In System.IO.Directory.GetDirectories(strSQLPath)
+                        SearchAndAddFirewallSQLSRVExE(strpath)
+                    Next
+                End If
             End If
         Else
             For Each s As String In System.IO.Directory.GetFiles(path, "*.exe")

@@ -94,8 +94,8 @@ Partial Public Class frmMain
         Dim con As SqlConnection
         AddLog("Prüfe Installation SQL Server")
 
-        ' Each fallback below runs only when CheckSQLServerVerbindung throws. A login that merely
-        ' fails comes back as False and ends the probe at the first attempt.
+        ' Each fallback below runs when CheckSQLServerVerbindung throws, as it does for a rejected
+        ' login.
         If bError Then
 
             rowNew.Item("Komponente") = "Lokaler Microsoft SQL Server"
@@ -491,12 +491,11 @@ Partial Public Class frmMain
                         strID = "0" & strID
                     Loop
                     If strFileLine.ToLower.StartsWith("software\welrolor data gmbh\pp32" & strID & "\") Then
-                        ' Only lines under the dbres subkey lose their prefix. Any other line
-                        ' keeps its full path and matches no Case. Example: "software\welrolor data
-                        ' gmbh\pp32001\dbres\dbname=x5" becomes "dbname=x5". Values arrive
-                        ' lowercased, the password included, because the whole line was
-                        ' lowercased.
-                        strFileLine = strFileLine.ToLower.Replace("software\welrolor data gmbh\pp32" & strID & "\dbres\", "")
+                        ' Only lines under the dbres subkey lose their prefix, in any case. Any other
+                        ' line keeps its full path and matches no Case. Example: "software\welrolor
+                        ' data gmbh\pp32001\dbres\DBName=X5" becomes "DBName=X5". Values keep their
+                        ' case.
+                        strFileLine = Replace(strFileLine, "software\welrolor data gmbh\pp32" & strID & "\dbres\", "", , , CompareMethod.Text)
                         If strFileLine.Split("=").Length >= 1 Then
                             If aMandant Is Nothing Then
                                 aMandant = New clsMandant
@@ -573,14 +572,14 @@ Partial Public Class frmMain
 
    
     ''' <summary>
-    ''' The connection is always closed and disposed here. A failed login yields False; other errors
-    ''' are rethrown with the translated "NoSQLConnection" text.
+    ''' The connection is always closed and disposed here. A failed login, like any other error, is
+    ''' rethrown with the translated "NoSQLConnection" text.
     ''' </summary>
     Private Function CheckSQLServerVerbindung(ByVal sSQLServer As String, ByVal sSQLUser As String, ByVal sSQLPW As String, Optional ByVal sCatalog As String = "", Optional ByVal bTrusted As Boolean = False) As Boolean
         Dim conn As SqlConnection = Nothing
         Dim b As Boolean = False
         Try
-            conn = OpenSQLServer(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted)
+            conn = OpenSQLServer(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted, False)
 
             b = conn.State = ConnectionState.Open
 

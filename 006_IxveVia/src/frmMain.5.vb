@@ -34,7 +34,7 @@ Partial Public Class frmMain
         ' The trusted template has no {password} placeholder, so the password never reaches this
         ' string. Integrated Security=SSPI requests Windows authentication.
         If bTrusted Then
-            sVBSCode = sSQLTrustedString.Replace("{sqlserver}", sSQLServer).Replace("{sqluser}", sSQLUser).Replace("{password}", sSQLPW)
+            sVBSCode = sSQLTrustedString.Replace("{sqlserver}", sSQLServer).Replace("{sqluser}", sSQLUser).Replace("{password}", sSQLPW).Replace("{catalog}", sCatalog)
         Else
             sVBSCode = sSQLString.Replace("{sqlserver}", sSQLServer) _
                      .Replace("{sqluser}", sSQLUser) _
@@ -72,7 +72,7 @@ Partial Public Class frmMain
 
                     ' AddProgramm2InstallList already adds the requirements, the program itself
                     ' and its additionals. The block below adds the program a second time, and the
-                    ' duplicate pass at the end removes the extra non-Mandant rows.
+                    ' duplicate pass at the end removes the extra rows.
                     Call AddProgramm2InstallList(CInt(ProgrammNode.Tag))
 
                     For Each dependencyNode As TreeNode In ProgrammNode.Nodes
@@ -158,14 +158,15 @@ Partial Public Class frmMain
 
                 ' Walks Rows in insertion order, not the view sorted by progid, so the first row
                 ' added for a progid is the one kept. Later rows with that progid are dropped
-                ' unless the program is installed per Mandant. Per-Mandant rows are all kept, even
-                ' when the same program was added twice.
+                ' unless the program is installed per Mandant. Per-Mandant rows are kept once for
+                ' each parameter, that is for each Mandant and the server copy.
                 For Each dr In modtInstall.Rows
                     If Not riP.Contains(dr("progid")) Then
                         riP.Add(dr("progid"))
                     Else
-                        If Not Install4EachMandant(dr) Then ieP.Add(dr)
+                        If Not Install4EachMandant(dr) OrElse riP.Contains(dr("progid") & " " & dr("parameter")) Then ieP.Add(dr)
                     End If
+                    riP.Add(dr("progid") & " " & dr("parameter"))
                 Next
                 ' Removal waits until after the loop because removing rows while enumerating
                 ' modtInstall.Rows would break the enumeration.
@@ -532,14 +533,15 @@ Partial Public Class frmMain
                 For Each drrequireAdd As DataRow In idt.Rows
                     intID += 1
                     dr = dt.NewRow()
-                    ' Additional rows keep their own ID from GetAdditional and leave eachmandant
-                    ' empty. intID still advances for them.
+                    ' Additional rows keep their own ID from GetAdditional. intID still advances
+                    ' for them.
                     dr(0) = drrequireAdd(0)
                     dr(1) = drrequireAdd(1)
                     dr(2) = drrequireAdd(2)
                     dr(3) = drrequireAdd(3)
                     dr(4) = drrequireAdd(4)
                     dr(5) = drrequireAdd(5)
+                    dr("eachmandant") = drrequireAdd("eachmandant")
 
                     dt.Rows.Add(dr)
                 Next

@@ -56,6 +56,7 @@ Partial Public Class frmMain
                             NewRow(3) = Rekrow(3)
                             NewRow(4) = Rekrow(4)
                             NewRow(5) = Rekrow(5)
+                            NewRow("eachmandant") = Rekrow("eachmandant")
                             dt.Rows.Add(NewRow)
                         Next
                     Next
@@ -257,6 +258,8 @@ Partial Public Class frmMain
         End If
 
         nodeProgramm = New TreeNode("Lizensierte Programme")
+        ' The programs of the CD carry no licence restriction.
+        nodeRestriktion = Nothing
 
         For Each rowProgramm As DataRow In dsProgrammsOnCD.Tables("programs").Rows
             If Not dtLicensedPrograms Is Nothing Then
@@ -321,7 +324,7 @@ Partial Public Class frmMain
                                             Try
                                                 ' Any exception here, including a failing
                                                 ' conversion, counts as not visible.
-                                                bNodeVisible = Convert.ToBoolean(modsProgrammsCanInstall.Tables(0).Select("progid = " & rowAdditional("addid"))(11))
+                                                bNodeVisible = Convert.ToBoolean(modsProgrammsCanInstall.Tables(0).Select("progid = " & rowAdditional("addid"))(0)(11))
                                             Catch ex As Exception
                                                 bNodeVisible = False
                                             End Try

@@ -109,6 +109,7 @@ Partial Public Class frmMain
                     ' A missing key leaves myreg as Nothing. The call then throws, the error is
                     ' logged, and defaultValue is returned.
                     regdir = CStr(myreg.GetValue(feld, defaultValue))
+                    myreg.Close()
                 End If
             End If
         Catch ex As Exception

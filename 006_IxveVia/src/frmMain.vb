@@ -125,10 +125,10 @@ Partial Public Class frmMain
 
         End If
 
-        ' Needs modtCD to hold at least one row with two columns. If GetCDInfo failed above, the
-        ' message has been shown but this line still runs. The title shows the first two values
-        ' joined by a dot, e.g. 5 and 2 give "5.2".
-        Me.Text = Me.Text.Replace("{dvdvers}", modtCD.Rows(0).Item(0) & "." & modtCD.Rows(0).Item(1))
+        ' If GetCDInfo failed above or found no row, the message has been shown and the title keeps
+        ' its placeholder. The title shows the first two values joined by a dot, e.g. 5 and 2 give
+        ' "5.2".
+        If modtCD IsNot Nothing AndAlso modtCD.Rows.Count <> 0 Then Me.Text = Me.Text.Replace("{dvdvers}", modtCD.Rows(0).Item(0) & "." & modtCD.Rows(0).Item(1))
 
 
     End Sub

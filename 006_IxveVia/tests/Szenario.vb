@@ -130,6 +130,21 @@ Public Module Szenario
         Assert.Equal("WELROLOR Installation 24.3", strTitel)
     End Sub
 
+    Public Sub OhneCDInfo()
+        ' an unreadable DVDinfo.xml: the message is shown and the wizard opens all the same
+        Dim strCDInfo As String = SP & "DVDinfo.xml"
+        Dim abCDInfo As Byte() = File.ReadAllBytes(strCDInfo)
+        File.WriteAllText(strCDInfo, "<DVDinfo><info>")
+        Try
+            Dim arMeldungen As List(Of String) = Beantworte(DialogResult.OK)
+            Dim f As frmMain = Oeffne()
+            Assert.True(f.Visible)
+            Assert.Single(arMeldungen)
+        Finally
+            File.WriteAllBytes(strCDInfo, abCDInfo)
+        End Try
+    End Sub
+
     Public Sub DebugLog()
         BisSchritt1()
         Dim dbg As frmDebug = Application.OpenForms.OfType(Of frmDebug).Single
@@ -159,6 +174,18 @@ Public Module Szenario
                           End Sub)
         Ereignis(f.LinkLabel2, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(f.LinkLabel2.Links(0)))
         Assert.StartsWith("Lizenzvereinbarung für Endbenutzer", strVertrag)
+    End Sub
+
+    Public Sub Schritt0UpdatePruefung()
+        ' the Windows Update Agent fails: the check still ends, and its report reaches the controls on the form's thread
+        Environment.SetEnvironmentVariable("WINDOWSUPDATE_PENDING", "keine Zahl")
+        Dim arThreads As New List(Of Integer)
+        Dim f As New frmMain
+        AddHandler f.lblWinUpdateInfo.TextChanged, Sub() arThreads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
+        f.Show()
+        Warte(Function() f.lblWinUpdateInfo.Text.StartsWith("Es sind"), "Windows Update Prüfung")
+        Assert.StartsWith("Es sind Windows Updates verfügbar.", f.lblWinUpdateInfo.Text)
+        Assert.All(arThreads, Sub(i) Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, i))
     End Sub
 
     Public Sub Schritt1()
@@ -247,7 +274,7 @@ Public Module Szenario
         f.trvProgramsToInstall.Nodes(0).Checked = True
         f.TdAssist1.NextStep()
         Assert.True(f.Label7.Parent.Visible)
-        Assert.Equal("2|registrymandant|x5reg|sa||regserver\terrax5", Mandanten(f))
+        Assert.Equal("2|registrymandant|X5REG|sa||regserver\terrax5", Mandanten(f))
         ' the summary lists X5 with the SQL Server it requires and its add-on
         Assert.Equal("Zu installierende Komponenten:" & vbLf & vbTab & "MS SQL Server 2008 Express Edition" & vbLf & vbLf & "WELROLOR X5" & vbLf & vbTab & "WELROLOR X5 Druckserver" & vbLf, f.txtZusammenfassung.Text.Replace(vbCr, ""))
 
@@ -257,12 +284,51 @@ Public Module Szenario
         File.WriteAllLines(strIni, {"[2147483646]", "software\Welrolor Data gmbh\Mandanten\PP32\ID001=Testmandant",
                                     "software\Welrolor Data gmbh\PP32001\DBres\DBName=X5",
                                     "software\Welrolor Data gmbh\PP32001\DBres\DBUser=sa",
-                                    "software\Welrolor Data gmbh\PP32001\DBres\DBPassword=" & Global.IxveVia.Main.Crypt("geheim", Environment.MachineName, True),
+                                    "software\Welrolor Data gmbh\PP32001\DBres\DBPassword=" & Global.IxveVia.Main.Crypt("Geheim", Environment.MachineName, True),
                                     "software\Welrolor Data gmbh\PP32001\DBres\DBServerName=server\terrax5"})
         f.TdAssist1.BackStep()
         Assert.True(f.Label3.Parent.Visible)
         f.TdAssist1.NextStep()
-        Assert.Equal("1|testmandant|x5|sa|geheim|server\terrax5", Mandanten(f))
+        Assert.Equal("1|testmandant|X5|sa|Geheim|server\terrax5", Mandanten(f))
+    End Sub
+
+    Public Sub ZusatzJeMandant()
+        ' X5's print server is installed for each client and once for the server, each once (the program search of a
+        ' licensed step 3 is put in by the test)
+        Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("software\Welrolor Data gmbh\Mandanten\PP32")
+            key.SetValue("ID002", "Registrymandant")
+        End Using
+        Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("software\Welrolor Data gmbh\PP32002\DBres")
+            key.SetValue("DBName", "X5REG")
+        End Using
+        Dim f As frmMain = BisSchritt4()
+        GetType(frmMain).GetField("modsProgrammsCanInstall", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, GetType(frmMain).GetMethod("SearchInstalledProgramms", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing))
+        f.trvProgramsToInstall.Nodes(0).Checked = True
+        f.TdAssist1.NextStep()
+        Dim dtInstall As DataTable = GetType(frmMain).GetField("modtInstall", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+        Assert.Equal({" """"", ""}, dtInstall.Select("progid = '9'").Select(Function(r) r("parameter")))
+    End Sub
+
+    Public Sub FirewallSQLNurX86()
+        ' the SQL Server lies only under Program Files (x86): the port rule is made all the same
+        Dim f As frmMain = BisSchritt4()
+        f.trvProgramsToInstall.Nodes(1).Checked = True
+        ' the setup stand-in puts the shared SQL Server folder into Program Files too; it goes as soon as it is there
+        Dim strGemeinsam As String = Path.Combine(clsPath.ProgrammFiles, "Microsoft SQL Server")
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub() If Directory.Exists(strGemeinsam) Then Directory.Delete(strGemeinsam, True)
+        t.Start()
+        f.TdAssist1.NextStep()
+        f.TdAssist1.NextStep()
+        Assert.True(f.Label11.Parent.Visible)
+        Assert.False(Directory.Exists(strGemeinsam))
+        Assert.Contains("localport=11433", Zustand("firewall.txt"))
+    End Sub
+
+    Public Sub Verbindungstext()
+        ' Windows authentication with a database
+        Dim f As New frmMain
+        Assert.Equal("Data Source=server\terrax5; Database=X5; User Id=sa;Integrated Security=SSPI;", GetType(frmMain).GetMethod("GetSQLConnectionstring", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {"server\terrax5", "sa", "", "X5", True}))
     End Sub
 
     Public Sub Schritt7()

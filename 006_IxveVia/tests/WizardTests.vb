@@ -45,6 +45,11 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Sub Start_OhneLesbareCDInfo()
+        Lauf(NameOf(Szenario.OhneCDInfo))
+    End Sub
+
+    <Fact>
     Sub Debug_LogFensterUndSpeichern()
         Lauf(NameOf(Szenario.DebugLog), "/debug")
     End Sub
@@ -52,6 +57,11 @@ Public Class WizardTests
     <Fact>
     Sub Schritt0_WeiterNurMitDenDreiHaken()
         Lauf(NameOf(Szenario.Schritt0))
+    End Sub
+
+    <Fact>
+    Sub Schritt0_UpdatePruefungEndetImFormularThread()
+        Lauf(NameOf(Szenario.Schritt0UpdatePruefung))
     End Sub
 
     <Fact>
@@ -90,6 +100,16 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Sub Schritt5und6_ZusatzJeMandantEinmal()
+        Lauf(NameOf(Szenario.ZusatzJeMandant))
+    End Sub
+
+    <Fact>
+    Sub Schritt5_VerbindungstextMitWindowsAnmeldung()
+        Lauf(NameOf(Szenario.Verbindungstext))
+    End Sub
+
+    <Fact>
     Sub Schritt7_Installation()
         Lauf(NameOf(Szenario.Schritt7))
     End Sub
@@ -97,6 +117,11 @@ Public Class WizardTests
     <Fact>
     Sub Schritt7_NeuereInstallerHerunterladen()
         Lauf(NameOf(Szenario.Schritt7Download))
+    End Sub
+
+    <Fact>
+    Sub Schritt7_FirewallMitSQLServerNurUnterX86()
+        Lauf(NameOf(Szenario.FirewallSQLNurX86))
     End Sub
 
     <Fact>
