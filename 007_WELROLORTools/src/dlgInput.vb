@@ -139,8 +139,8 @@ Public Class dlgInput
         Dim boolSetToTouchstyle = True
 
         ' This replaces what TextChanged set while the default text was assigned. With a required
-        ' entry, OK starts disabled even when a default is given.
-        Me.cmdOK.Enabled = Me.mblnEverOKButton
+        ' entry, OK starts enabled only when a default is given.
+        Me.cmdOK.Enabled = Me.mblnEverOKButton Or Me.txtEingabe.Text.Length > 0
 
         ' A non-zero length counts as True. The hint is added only for a non-empty multiline
         ' prompt.

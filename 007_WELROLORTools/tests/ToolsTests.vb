@@ -46,6 +46,25 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub ShowInputNimmtDenVorgabetextMitOK()
+        Dim dlg As New dlgInput(False)
+        Dim ok = CType(dlg.Controls.Find("cmdOK", True)(0), Button)
+        Dim okVorgabe As Boolean
+        Dim Bediene As EventHandler = Sub()
+                                          If Not dlg.Modal Then Return
+                                          RemoveHandler Application.Idle, Bediene
+                                          dlg.Enabled = True
+                                          okVorgabe = ok.Enabled
+                                          If ok.Enabled Then ok.PerformClick() Else dlg.Close()
+                                      End Sub
+        AddHandler Application.Idle, Bediene
+        Dim strEingabe = dlg.ShowInput("Name der Sicherung", "Titel", "Sicherung Montag", Nothing, True)
+        Assert.True(okVorgabe)
+        Assert.Equal(DialogResult.OK, dlg.DialogResult)
+        Assert.Equal("Sicherung Montag", strEingabe)
+    End Sub
+
+    <Fact>
     Public Sub GetReadableSizeWaehltDasPraefix()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Assert.Equal("1,5 KB", clsMath.GetReadableSize(1536, 1024, clsMath.eUmwandlungspraefix.Automatisch))
