@@ -480,7 +480,8 @@ Public Class clsZip
     End Function
     ''' <summary>
     ''' There are two passes. The first one only checks existing target files and asks the caller
-    ''' about them, so an abort happens before anything is extracted. The second pass extracts.
+    ''' about them, so an abort happens before anything is extracted. The second pass extracts
+    ''' every entry but those whose overwrite the caller declined.
     ''' </summary>
     Private Function DeCompress(ByVal Zipfile As String, ByVal DestinationFolder As String) As Boolean
         Dim Success As Boolean = False
@@ -524,15 +525,15 @@ Public Class clsZip
                         fiZipEntry = New IO.FileInfo(Zentry.Name)
 
                         AddLog("-" & DestinationFolder & "\" & fiZipEntry.Name)
-                        ' Conflicts are checked against the file name alone, directly under
-                        ' DestinationFolder, whatever folder the entry has in the archive.
-                        If IO.File.Exists(DestinationFolder & "\" & fiZipEntry.Name) Then
-                            AddLog("-- " & 101400000001 & ":" & DestinationFolder & "\" & fiZipEntry.Name)
+                        ' Conflicts are checked where the entry is written, with its folder in the
+                        ' archive below DestinationFolder.
+                        If IO.File.Exists(DestinationFolder & "\" & Zentry.Name) Then
+                            AddLog("-- " & 101400000001 & ":" & DestinationFolder & "\" & Zentry.Name)
                             If Not (UserRespnoseAllFiles = eZipUserResponse.Abort_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.No_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Retry_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Yes_AllFiles) Then
                                 RaiseEvent Message(Zentry.Name, 101400000001, UserRespnoseAllFiles) '"Datei bereits vorhanden, soll diese Überschrieben werden?")
 
                             End If
-                            AddLog("->User: " & UserRespnoseAllFiles & "(" & DestinationFolder & "\" & fiZipEntry.Name & ")")
+                            AddLog("->User: " & UserRespnoseAllFiles & "(" & DestinationFolder & "\" & Zentry.Name & ")")
                             Select Case UserRespnoseAllFiles
                                 Case eZipUserResponse.Yes
 
@@ -587,6 +588,8 @@ Public Class clsZip
                             AddLog(101410000008 & ":" & Zentry.Name)
                         ElseIf Zentry.IsDirectory Then
                             IO.Directory.CreateDirectory(DestinationFolder & "\" & Zentry.Name)
+                        ElseIf Not FileNotToDecomress Is Nothing AndAlso FileNotToDecomress.Contains(Zentry.Name) Then
+                            ' Declined in the check pass: the existing file stays.
 
                         ElseIf Zentry.IsFile Then
                             Try
@@ -689,13 +692,13 @@ Public Class clsZip
                                     fiZipEntry = New IO.FileInfo(Zentry.Name)
 
                                     AddLog("-" & Destinationfolder & "\" & fiZipEntry.Name)
-                                    If IO.File.Exists(Destinationfolder & "\" & fiZipEntry.Name) Then
-                                        AddLog("-- " & 101400000001 & ":" & Destinationfolder & "\" & fiZipEntry.Name)
+                                    If IO.File.Exists(Destinationfolder & "\" & Zentry.Name) Then
+                                        AddLog("-- " & 101400000001 & ":" & Destinationfolder & "\" & Zentry.Name)
                                         If Not (UserRespnoseAllFiles = eZipUserResponse.Abort_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.No_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Retry_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Yes_AllFiles) Then
                                             RaiseEvent Message(Zentry.Name, 101400000001, UserRespnoseAllFiles) '"Datei bereits vorhanden, soll diese Überschrieben werden?")
 
                                         End If
-                                        AddLog("->User: " & UserRespnoseAllFiles & "(" & Destinationfolder & "\" & fiZipEntry.Name & ")")
+                                        AddLog("->User: " & UserRespnoseAllFiles & "(" & Destinationfolder & "\" & Zentry.Name & ")")
                                         Select Case UserRespnoseAllFiles
                                             Case eZipUserResponse.Yes
 
@@ -740,7 +743,9 @@ Public Class clsZip
                                     Dim info As New IO.FileInfo(Zentry.Name)
 
                                     fastz.Password = mstrPW
-                                    If IsInsideFolder(Destinationfolder, Destinationfolder & "\" & Zentry.Name) Then
+                                    If Not FileNotToDecomress Is Nothing AndAlso FileNotToDecomress.Contains(Zentry.Name) Then
+                                        ' Declined in the check pass: the existing file stays.
+                                    ElseIf IsInsideFolder(Destinationfolder, Destinationfolder & "\" & Zentry.Name) Then
                                         fastz.ExtractZip(Zipfile, New IO.FileInfo(Destinationfolder & "\" & info.Name).Directory.ToString, ExactEntryFilter(Zentry.Name))
                                     Else
                                         AddLog(101410000008 & ":" & Zentry.Name)

@@ -47,6 +47,35 @@ Public Class ZipTests
     End Sub
 
     <Fact>
+    Public Sub DeCompressAndDeCompressFilesKeepTheFilesTheUserWouldNotOverwrite()
+        For Each s As String In {"\Ziel\Unter", "\Dasi"}
+            Directory.CreateDirectory(mstrTemp & s)
+        Next
+        For Each s As String In {"\Ziel\a.txt", "\Ziel\Unter\daten.txt", "\Dasi\a.txt", "\Dasi\daten.txt"}
+            File.WriteAllText(mstrTemp & s, "alt")
+        Next
+        Dim arGefragt As New ArrayList
+        Dim oZip As New clsZip With {.ZipFile = mstrZip, .Password = "geheim"}
+        AddHandler oZip.Message, Sub(Datei As String, lngErr As Long, ByRef Antwort As clsZip.eZipUserResponse)
+                                     arGefragt.Add(Datei)
+                                     Antwort = clsZip.eZipUserResponse.No
+                                 End Sub
+        ' the entry Unter/daten.txt is asked for at Ziel\Unter\daten.txt, where it is written
+        Assert.True(oZip.DeCompress(mstrTemp & "\Ziel"))
+        Assert.Equal({"Unter/daten.txt", "a.txt"}, arGefragt.Cast(Of String).OrderBy(Function(s) s, StringComparer.Ordinal))
+        Assert.Equal("alt", File.ReadAllText(mstrTemp & "\Ziel\a.txt"))
+        Assert.Equal("alt", File.ReadAllText(mstrTemp & "\Ziel\Unter\daten.txt"))
+        Assert.Equal("Mandant=PP32", File.ReadAllText(mstrTemp & "\Ziel\mandant.conf"))
+
+        ' No_AllFiles declines this conflict and every later one; Dasi\daten.txt is no conflict of Unter/daten.txt
+        oZip = New clsZip With {.Password = "geheim"}
+        AddHandler oZip.Message, Sub(Datei As String, lngErr As Long, ByRef Antwort As clsZip.eZipUserResponse) Antwort = clsZip.eZipUserResponse.No_AllFiles
+        Assert.True(oZip.DeCompressFiles(mstrZip, mstrTemp & "\Dasi", New ArrayList From {"a.txt", "Unter/daten.txt"}))
+        Assert.Equal("alt", File.ReadAllText(mstrTemp & "\Dasi\a.txt"))
+        Assert.Equal("Daten", File.ReadAllText(mstrTemp & "\Dasi\Unter\daten.txt"))
+    End Sub
+
+    <Fact>
     Public Sub DeCompressWithWrongPasswordFails()
         Dim oZip As New clsZip With {.ZipFile = mstrZip, .Password = "falsch"}
         Assert.False(oZip.DeCompress(mstrTemp & "\Ziel"))
