@@ -321,9 +321,9 @@ Public Class clsX5MandantenInfo
                 AddError("")
                 AddError("      Verbinde zum SQL Server")
                 clsServerInfo.GetConnection(sServer, sUser, sPasswort)
-                ' Every doubled backslash becomes a single one, including the leading pair of a
-                ' UNC path.
-                Bakfile = Bakfile.Replace("\\", "\")
+                ' Every doubled backslash becomes a single one, except the leading pair of a UNC
+                ' path.
+                Bakfile = Bakfile.Substring(0, 1) & Bakfile.Substring(1).Replace("\\", "\")
                 oWelrolorMandantenDaten.DBName = sDBName
                 oWelrolorMandantenDaten.DBPassword = sPasswort
                 oWelrolorMandantenDaten.DBServerName = sServer
@@ -339,8 +339,9 @@ Public Class clsX5MandantenInfo
                     Dim okay As Boolean
                     Dim filtered As DataRow()
                     ' This enumerates all clients again, with Progress events, only to learn
-                    ' whether the name is already registered.
-                    filtered = GetX5Mandanten.Select("Mandantenname LIKE '" & oWelrolorMandantenDaten.MandantenName & "'")
+                    ' whether the name is already registered. Single quotes are doubled for the
+                    ' filter expression.
+                    filtered = GetX5Mandanten.Select("Mandantenname LIKE '" & Replace(oWelrolorMandantenDaten.MandantenName, "'", "''") & "'")
                     For Each row As DataRow In filtered
                         okay = True
                     Next
@@ -455,21 +456,22 @@ Public Class clsX5MandantenInfo
                 If sBackupPath.Length Then
 
                     AddError("Starte Backup")
-                    ' BACKUP TO DISK is written by the SQL Server service on its own machine. The
-                    ' ExecuteSQL result is ignored; only the existence check below decides
-                    ' success. That check is made from this process, so the path must be reachable
-                    ' from here.
-                    If Not oMandantendialog.GetConnection.ExecuteSQL(Convert.ToString("BACKUP DATABASE """ & oMandantendialog.GetMandantenDaten.DBName &
-                                                                       """ TO DISK = '" & sBackupPath & "\" & sbakfile &
+                    ' BACKUP TO DISK is written by the SQL Server service on its own machine. A
+                    ' failed ExecuteSQL counts as a missing file below, so an earlier file of the
+                    ' same name is not taken for this backup. The existence check is made from this
+                    ' process, so the path must be reachable from here. Single quotes in the file
+                    ' name are doubled for the SQL literal.
+                    If oMandantendialog.GetConnection.ExecuteSQL(Convert.ToString("BACKUP DATABASE """ & oMandantendialog.GetMandantenDaten.DBName &
+                                                                       """ TO DISK = '" & Replace(sBackupPath & "\" & sbakfile, "'", "''") &
                                                                        "' WITH FORMAT, INIT,  NAME = N'X5_Test4-Full Database Backup', SKIP, NOREWIND, NOUNLOAD,  STATS = 10")) Then
+                        bCreated = True
                     End If
                     AddError("Backup beendet")
 
                     AddError("Prüfe auf Existierende Backupdatei: " & sBackupPath & "\" & sbakfile)
-                    If IO.File.Exists(sBackupPath & "\" & sbakfile) Then
-                        ' File.Copy without overwrite throws if the target file already exists, as
-                        ' it does after a second backup on the same day.
-                        IO.File.Copy(sBackupPath & "\" & sbakfile, savepath & "\" & sbakfile)
+                    If bCreated AndAlso IO.File.Exists(sBackupPath & "\" & sbakfile) Then
+                        ' A second backup on the same day replaces the earlier copy of that name.
+                        IO.File.Copy(sBackupPath & "\" & sbakfile, savepath & "\" & sbakfile, True)
                     Else
                         AddError("102210002: Datei(X5 Datenbankbackup nicht existent (Backuppfad konnte nicht ermittelt werden):" & sBackupPath & "\" & sbakfile)
                         AddError(oMandantendialog.GetConnection.LastErrorMsg)
@@ -616,8 +618,8 @@ Public Class clsX5MandantenInfo
             If returnvalue.Length = 0 Then
                 rst = CreateObject("TD_DBObjects.clsRecordset")
                 ' LIKE treats "_" in the database name as a wildcard, so several rows can match.
-                ' The last row read wins.
-                If Not rst.OpenRecordset("SELECT * FROM master..sysdatabases WHERE name LIKE '" & oMandantDialog.GetMandantenDaten.DBName & "'", , , , oMandantDialog.getconnection) Then
+                ' The last row read wins. Single quotes are doubled for the SQL literal.
+                If Not rst.OpenRecordset("SELECT * FROM master..sysdatabases WHERE name LIKE '" & Replace(oMandantDialog.GetMandantenDaten.DBName, "'", "''") & "'", , , , oMandantDialog.getconnection) Then
                     Return ""
                 End If
                 For i As Integer = 0 To rst.RecordCount - 1 Step 1

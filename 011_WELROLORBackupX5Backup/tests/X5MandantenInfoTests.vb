@@ -55,6 +55,31 @@ Public Class X5MandantenInfoTests
     End Sub
 
     <Fact>
+    Public Sub SaveX5DB_ZweiteSicherungAmTagErsetztDieErste()
+        Dim sZiel As String = Directory.CreateDirectory(Path.Combine(msOrdner, "ziel")).FullName
+        Assert.True(clsX5MandantenInfo.SaveX5DB(1, sZiel))
+        Assert.True(clsX5MandantenInfo.SetPrintserverPathFromMandant(1, msOrdner))
+        Assert.True(clsX5MandantenInfo.SaveX5DB(1, sZiel))
+        Dim ds As New DataSet
+        ds.ReadXml(Path.Combine(sZiel, "X5_Muster_" & Now.ToString("yyyyMMdd") & ".bak"))
+        Assert.Equal(msOrdner, ds.Tables("Mandanten").Rows(0)("Objektpfad01"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveX5DB_FehlgeschlagenesBackupGibtNichtDieFruehereDateiWeiter()
+        Assert.True(clsX5MandantenInfo.SaveX5DB(1, Directory.CreateDirectory(Path.Combine(msOrdner, "ziel1")).FullName))
+        ' Die Datenbank des Mandanten fehlt nun, BACKUP DATABASE schlägt fehl
+        Dim sDatei As String = Environment.GetEnvironmentVariable("X5_MANDANTEN_DATEI")
+        Dim ds As New DataSet
+        ds.ReadXml(sDatei)
+        ds.Tables.Remove("X5_Muster.Mandanten")
+        ds.WriteXml(sDatei)
+        Dim sZiel As String = Directory.CreateDirectory(Path.Combine(msOrdner, "ziel2")).FullName
+        Assert.ThrowsAny(Of Exception)(Function() clsX5MandantenInfo.SaveX5DB(1, sZiel))
+        Assert.Empty(Directory.GetFiles(sZiel))
+    End Sub
+
+    <Fact>
     Public Sub SetPrintserverPathFromMandant_WirdGelesen()
         Assert.True(clsX5MandantenInfo.SetPrintserverPathFromMandant(2, msOrdner))
         Dim dt As DataTable = clsX5MandantenInfo.GetX5Mandanten(New ArrayList From {2})
