@@ -191,9 +191,10 @@ Public Class frmError
             ' After this message the function returns the default value 0.
             MsgBox(ex.Message)
         Finally
-            ' The cover is hidden on every exit path, including after an exception.
+            ' The cover is hidden and disposed on every exit path, including after an exception.
             If Not bgform Is Nothing Then
                 bgform.Visible = False
+                bgform.Dispose()
             End If
         End Try
 
