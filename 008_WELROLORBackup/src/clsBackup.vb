@@ -444,7 +444,8 @@ Public Class clsBackup
                                     blnDone = False
                                     ' The burner reports known conditions through the message
                                     ' of the inner exception. Each of the three codes below
-                                    ' offers a retry, and any other code is rethrown.
+                                    ' offers a retry; any other code, or no inner exception, is
+                                    ' rethrown.
                                     If Not ex.InnerException Is Nothing Then
                                         If ex.InnerException.Message = "101500000011" Then
                                             ' The handler's answer is copied back into lngRNr.
@@ -479,6 +480,8 @@ Public Class clsBackup
                                         Else
                                             Throw ex
                                         End If
+                                    Else
+                                        Throw ex
                                     End If
                                 End Try
 
@@ -629,6 +632,8 @@ Wiederholung:
                     Catch ex As Exception
                         ' Only errors whose message contains "503" are retried. That gives at
                         ' most four attempts in all, with KeepAlive toggled before each retry.
+                        ' Any other error, or the fourth 503, leaves the upload failed.
+                        blnDone = False
                         If ex.Message.Contains("503") Then
                             intFTPTryAgain += 1
                             If intFTPTryAgain < 4 Then
@@ -819,8 +824,9 @@ Wiederholung:
                             arZipFiles(0) = "X5_Backup.zip"
                         End If
                         ' RestoreDB returns an empty string on failure. The restore then
-                        ' continues with the documents.
-                        sTargetDB = RestoreDB(CStr(arZipFiles(0)), kvpSich.Mandantenname)
+                        ' continues with the documents. strMandant comes back as the name of
+                        ' the client restored, "Muster1" when a second client is created.
+                        sTargetDB = RestoreDB(CStr(arZipFiles(0)), strMandant)
 
 
                         If sTargetDB.Length = 0 Then
@@ -837,15 +843,16 @@ Wiederholung:
                                 ' The archive name is rebuilt as "PS" plus Mandantenname; the
                                 ' stored Printserver value is ignored. It matches the backup
                                 ' only when the MandantName in the printserver row equals the
-                                ' client name in the .conf.
-                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, kvpSich.Mandantenname)
+                                ' client name in the .conf. The documents go to the folder of
+                                ' the client restored.
+                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, strMandant, "PS" & kvpSich.Mandantenname & ".zip")
 
                             Else
 
                                 ' For old archives, Printserver holds the entry name found by
                                 ' GetConfigFromFile. That name is passed as the archive to
                                 ' extract.
-                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, kvpSich.Mandantenname, kvpSich.Printserver)
+                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, strMandant, kvpSich.Printserver)
 
                                 Dim sPsRoot As String = ""
 
@@ -918,7 +925,7 @@ Wiederholung:
                             ' The share and drive are set up only when both the documents and
                             ' the database were restored.
                             If (strX5PrSv <> "") And (sTargetDB.Length <> 0) Then
-                                If kvpSich.Printserver.Length Then SetNetzwerk(strX5PrSv, kvpSich.Mandantenname)
+                                If kvpSich.Printserver.Length Then SetNetzwerk(strX5PrSv, strMandant)
                             End If
 
                         End If
@@ -942,7 +949,7 @@ Wiederholung:
 
 
                         Dim dr As DataRow = oResultX5Kasse.NewRow
-                        dr("Mandantname") = kvpSich.Mandantenname()
+                        dr("Mandantname") = strMandant
                         dr("SQLServer") = moRestorConfig.DBServer.Replace("localhost", Network.clsNetwork.GetHostName)
                         dr("DBName") = sTargetDB
                         dr("SQLUser") = moRestorConfig.DBUser
@@ -1111,15 +1118,15 @@ Wiederholung:
             ' A folder counts as the document root when it directly holds at least 5 .lst
             ' files.
             If Directory.GetFiles(sPrintserverpath, "*.lst").Length < 5 Then
-                ' Each subfolder's result overwrites the one before it, so the outcome comes
-                ' from the last subfolder enumerated. That result may be an empty string even
-                ' when an earlier subfolder matched.
+                ' The subfolders are searched in the order enumerated, and the first one that
+                ' is or holds a document root ends the search.
                 For Each dirname As String In Directory.GetDirectories(sPrintserverpath)
                     If Directory.GetFiles(dirname, "*.lst").Length < 5 Then
                         strPrintserverRoot = GetPrintserverRoot(dirname)
                     Else
                         strPrintserverRoot = dirname.ToString
                     End If
+                    If strPrintserverRoot.Length <> 0 Then Exit For
                 Next
             Else
                 strPrintserverRoot = sPrintserverpath
@@ -1256,9 +1263,9 @@ keine_Pfad:
 
     ''' <summary>
     ''' Unpacks the client's inner archive and restores every .bak it yields. Exceptions are
-    ''' logged, not thrown.
+    ''' logged, not thrown. Mandantenname returns the name the client was restored under.
     ''' </summary>
-    Private Function RestoreDB(ByVal BackupFile As String, ByVal Mandantenname As String) As String
+    Private Function RestoreDB(ByVal BackupFile As String, ByRef Mandantenname As String) As String
 
         ' The zip object is late-bound through Object.
         Dim zDec As Object = New Zip.clsZip
@@ -2232,7 +2239,7 @@ skipSicherungsConfig:
                             Dim sConfig As clsSicherungsSatzConfig = New clsSicherungsSatzConfig
 
                             sConfig.Printserver = zKomprimiere.ZipFile
-                            sConfig.Mandantenname = sichSatzConfig.Mandantenname
+                            sConfig.Mandantenname = dRow("MandantName").ToString
                             If Sicherungen Is Nothing Then Sicherungen = New ArrayList
                             Sicherungen.Add(sConfig)
 
@@ -2392,8 +2399,8 @@ skipSicherungsConfig:
                 zielFS = New FileStream(Destination, FileMode.Create)
 
                 ' The chunk size starts at 1024 bytes. When a batch takes longer than the one
-                ' before, it grows by 1024; when it takes less, it shrinks by 512. The first
-                ' check always grows, because started is 0.
+                ' before, it grows by 1024; when it takes less, it shrinks by 512, down to 512
+                ' bytes. The first check always grows, because started is 0.
                 While DataLength <> 0
                     ReDim buffer(Sect - 1)
                     DataLength = befFS.Read(buffer, 0, buffer.Length)
@@ -2413,7 +2420,7 @@ skipSicherungsConfig:
                         If bytesTransfered > 1024 Then
                             If lastSpeed < DateTime.Now.ToOADate - started Then
                                 Sect += 1024
-                            ElseIf lastSpeed > DateTime.Now.ToOADate - started Then
+                            ElseIf lastSpeed > DateTime.Now.ToOADate - started AndAlso Sect > 512 Then
                                 Sect -= 512
                             End If
 

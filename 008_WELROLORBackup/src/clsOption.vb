@@ -288,6 +288,9 @@ Public Class clsOption
         End If
         If Filename.Length = 0 Then Filename = "default.buj"
         strXMLFilename = Filename
+        ' Only a missing default file is written (ReadOptions); any other missing file fails
+        ' the load and leaves the settings as they are.
+        If (Path.Length <> 0 Or Filename <> "default.buj") AndAlso Not IO.File.Exists(IO.Path.Combine(strFilepath, Filename)) Then Return False
         If strFilepath.Length <> 0 Then
             Return ReadOptions(strFilepath, strXMLFilename)
         End If

@@ -116,6 +116,7 @@ Public Class clsSicherungsSatzConfig
                 End If
                 If Not ds Is Nothing Then
                     ds.WriteXml(filename)
+                    save = True
                 End If
             End If
         Catch ex As Exception

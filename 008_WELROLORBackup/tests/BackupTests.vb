@@ -50,6 +50,28 @@ Public Class BackupTests
     End Sub
 
     <Fact>
+    Public Sub KopiertDieSicherungVollstaendigAufDiskWennDieBloeckeSchnellerWerden()
+        Dim b As clsBackup = NeuesBackup()
+        Dim arZufall(19999) As Byte
+        Call New Random(22).NextBytes(arZufall)
+        File.WriteAllBytes(Path.Combine(CStr(b.Config.OtherFolders(0)), "zufall.bin"), arZufall)
+        b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")
+        ' jeder Kopierblock meldet Fortschritt ohne Text; jeder dauert hier kürzer als der vorige
+        Dim intBlock As Integer = 0
+        AddHandler b.Progress, Sub(v As Integer, m As Integer, t As String)
+                                   If t = "" Then
+                                       intBlock += 1
+                                       Threading.Thread.Sleep(Math.Max(0, 600 - 100 * intBlock))
+                                   End If
+                               End Sub
+
+        b.BackItUp()
+
+        Assert.True(mblnEnde)
+        Assert.Equal({"OF.zip", "of.conf"}, Eintraege(b.Config.BackupPath).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub OhnePfadOderZielBrichtMitDemFehlercodeAb()
         Dim b As clsBackup = NeuesBackup()
         b.Config.BackupPath = ""
@@ -98,6 +120,13 @@ Public Class BackupTests
         Assert.True(mblnEnde)
         Assert.Contains("Datensicherung_von__" & Today.ToString("dd_MM_yyyy") & ".zip",
                         b.getFTPDirectorys("/users/welrolor/").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+
+        ' ein Fehler beim Hochladen (hier die Anmeldung) endet erfolglos
+        b.Config.FTPPasswort = "falsch"
+        mblnEnde = Nothing
+        b.BackItUp()
+        Assert.False(mblnEnde)
+        Assert.Contains(b.Log, Function(s) s.EndsWith("Hochladen fehlgeschlagen"))
     End Sub
 
     <Fact>
@@ -126,6 +155,35 @@ Public Class BackupTests
 
         ' nach dem Brennen meldet auch die nächste Sicherung desselben Objektes ihr Ende
         mblnEnde = Nothing
+        b.Config.CD = False
+        b.Config.OnDisk = True
+        b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")
+        b.BackItUp()
+        Assert.True(mblnEnde)
+    End Sub
+
+    ''' <summary>Legt das Medium ein, nimmt xorriso aus dem Suchpfad und wiederholt.</summary>
+    Private Sub MediumOhneXorriso(ByVal txt As String, ByRef Answer As Object)
+        File.WriteAllBytes(Environment.GetEnvironmentVariable("WELROLOR_BRENNER"), {})
+        Environment.SetEnvironmentVariable("PATH", "/nicht/vorhanden")
+        Answer = MsgBoxResult.Retry
+    End Sub
+
+    <Fact>
+    Public Sub BrennfehlerOhneCodeBrichtDieSicherungAb()
+        Environment.SetEnvironmentVariable("WELROLOR_BRENNER", Path.Combine(NeuerOrdner(), "brenner.iso"))
+        Dim sPfad As String = Environment.GetEnvironmentVariable("PATH")
+        Dim b As clsBackup = NeuesBackup()
+        b.Config.OnDisk = False
+        b.Config.CD = True
+        AddHandler b.Message, AddressOf MediumOhneXorriso
+        Try
+            Assert.StartsWith("Unbekannter Fehler beim Starten des Brennvorganges", Assert.Throws(Of Exception)(Sub() b.BackItUp()).Message)
+        Finally
+            Environment.SetEnvironmentVariable("PATH", sPfad)
+        End Try
+
+        ' die nächste Sicherung desselben Objektes meldet ihr Ende
         b.Config.CD = False
         b.Config.OnDisk = True
         b.Config.BackupPath = Path.Combine(NeuerOrdner(), "sicherung.zip")

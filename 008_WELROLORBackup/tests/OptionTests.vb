@@ -52,6 +52,12 @@ Public Class OptionTests
     Public Sub OhneDateiWirdDieStandardkonfigurationGeschrieben()
         Dim sDefault As String = Path.Combine(WELROLOR.Tools.clsPath.WELROLORGemeinsamConfigFolder, "default.buj")
         File.Delete(sDefault)
+        ' eine andere fehlende Datei lädt nichts und schreibt nichts
+        Dim o As New clsOption
+        o.X5Catalogs.Add("3")
+        Assert.False(o.LoadOptions(NeuerOrdner(), "fehlt.buj"))
+        Assert.Equal({"3"}, o.X5Catalogs.Cast(Of String))
+        Assert.False(File.Exists(sDefault))
 
         Assert.True(New clsOption().LoadOptions())
 

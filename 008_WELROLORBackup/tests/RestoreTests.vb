@@ -102,20 +102,23 @@ Public Class RestoreTests
         b.Config.AutoClientKonfiguration = True
         b.Config.AutoConfigPath = msOrdner
         mAntwort = MsgBoxResult.Yes
+        Dim sDokumente As String = Path.Combine(WELROLOR.Tools.clsPath.GemeinsameDokumente, "Welrolor")
+        If Directory.Exists(Path.Combine(sDokumente, "X5PrintServer-Muster1")) Then Directory.Delete(Path.Combine(sDokumente, "X5PrintServer-Muster1"), True)
 
         b.RestoreIt()
 
         Assert.True(mblnEnde.HasValue)
         Assert.Equal(1, mintFragen)
         Assert.Contains(b.Log, Function(s) s.EndsWith("Name des zu erstellenden Mandanten: Muster1"))
-        Assert.True(File.Exists(Path.Combine(WELROLOR.Tools.clsPath.GemeinsameDokumente, "Welrolor", "X5PrintServer-Muster", "rechnung.lst")))
+        ' Ja: die Dokumente gehören dem zweiten Mandanten
+        Assert.True(File.Exists(Path.Combine(sDokumente, "X5PrintServer-Muster1", "rechnung.lst")))
         ' so liest die Clientkonfiguration (005) die Datei
         Dim ds As New DataSet
         ds.ReadXml(Path.Combine(msOrdner, "welrolorX5Config.xml"))
         Dim dr As DataRow = ds.Tables(0).Rows.Cast(Of DataRow).Single
         Assert.True(dr.Table.Columns.Count >= 7)
         Dim sHost As String = WELROLOR.Network.clsNetwork.GetHostName
-        Assert.Equal({"Muster", sHost & "\terrax5", "sa", "<DB_PASSWORD>", "T", "\\" & sHost & "\X5Database"},
+        Assert.Equal({"Muster1", sHost & "\terrax5", "sa", "<DB_PASSWORD>", "T", "\\" & sHost & "\X5Database"},
                      {dr("Mandantname"), dr("sqlserver"), dr("sqluser"), dr("sqlpw"), dr("Laufwerk"), dr("UNCPath")})
 
         ' Nein: der vorhandene Mandant wird überschrieben
@@ -123,6 +126,35 @@ Public Class RestoreTests
         b.RestoreIt()
         Assert.Equal(2, mintFragen)
         Assert.Contains(b.Log, Function(s) s.EndsWith("Name des zu erstellenden Mandanten: Muster"))
+        Assert.True(File.Exists(Path.Combine(sDokumente, "X5PrintServer-Muster", "rechnung.lst")))
+    End Sub
+
+    <Fact>
+    Public Sub StelltDieDokumenteEinesAltenArchivsWiederHer()
+        Dim s As String = NeuerOrdner()
+        AlteKonfiguration(Path.Combine(s, "dasi.job"))
+        File.WriteAllText(Path.Combine(s, "leer.txt"), "")
+        Packen(Path.Combine(s, "X5_Backup.zip"), Path.Combine(s, "leer.txt"))
+        ' die Dokumente liegen unter ihrem alten Pfad, der Ordner mit den Formularen zwischen anderen Ordnern
+        Dim sDaten As String = Path.Combine(s, "ps", "Daten")
+        For Each sOrdner As String In {"A", "B", "Formulare", "C", "D"}
+            Directory.CreateDirectory(Path.Combine(sDaten, sOrdner))
+            File.WriteAllText(Path.Combine(sDaten, sOrdner, "info.txt"), sOrdner)
+        Next
+        For i As Integer = 1 To 5
+            File.WriteAllText(Path.Combine(sDaten, "Formulare", "formular" & i & ".lst"), "Formular")
+        Next
+        Dim z As New WELROLOR.Zip.clsZip
+        z.AddDirectory(Path.Combine(s, "ps"), True, True)
+        z.ZipFile = Path.Combine(s, "X5_Formulare.zip")
+        z.Compress()
+        Packen(Path.Combine(s, "alt.zip"), Path.Combine(s, "dasi.job"), Path.Combine(s, "X5_Backup.zip"), Path.Combine(s, "X5_Formulare.zip"))
+        Dim sZiel As String = Path.Combine(WELROLOR.Tools.clsPath.GemeinsameDokumente, "Welrolor", "X5PrintServer-Muster")
+        If Directory.Exists(sZiel) Then Directory.Delete(sZiel, True)
+
+        NeueRuecksicherung(Path.Combine(s, "alt.zip")).RestoreIt()
+
+        Assert.True(File.Exists(Path.Combine(sZiel, "formular1.lst")))
     End Sub
 
     <Fact>
@@ -138,7 +170,7 @@ Public Class RestoreTests
             Dim s As String = NeuerOrdner()
             File.WriteAllText(Path.Combine(s, "kasse.mdb"), "gesichert")
             Packen(Path.Combine(s, "POSLaden.zip"), Path.Combine(s, "kasse.mdb"))
-            Satz("Laden", clsSicherungsSatzConfig.eType.Kasse, "").save(Path.Combine(s, "Laden.conf"))
+            Assert.True(Satz("Laden", clsSicherungsSatzConfig.eType.Kasse, "").save(Path.Combine(s, "Laden.conf")))
             Packen(Path.Combine(s, "dasi.zip"), Path.Combine(s, "POSLaden.zip"), Path.Combine(s, "Laden.conf"))
             Dim b As clsBackup = NeueRuecksicherung(Path.Combine(s, "dasi.zip"))
 
