@@ -41,6 +41,39 @@ Public Class FtpTests
     End Sub
 
     <Fact>
+    Public Sub UploadEinerAnderswoGeoeffnetenDatei()
+        Using New FileStream(Path.Combine(msOrdner, msName), FileMode.Open, FileAccess.Read, FileShare.Read)
+            Assert.Equal(3000L, CLng(Eintrag(Hochladen(), msName)("length")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ListZeigtNamenMitPlusUndUmlaut()
+        Dim sName As String = "Müller+Co_" & msName
+        File.WriteAllText("/srv/welrolor-ftp/users/welrolor/" & sName, "x")
+        Try
+            Assert.NotNull(Eintrag(Neu(), sName))
+        Finally
+            File.Delete("/srv/welrolor-ftp/users/welrolor/" & sName)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OhnePfadGiltDerOrdnerDesServers()
+        Dim ftp As New clsFTP("localhost", "welrolor", "welrolor", 21, "/users/welrolor/")
+        Dim sOrdner As String = Guid.NewGuid.ToString("N")
+        ftp.AddFolderToCreate(sOrdner, "")
+        Assert.Equal(clsFTP.FTPResults.Erfolgreich, ftp.DoFileEvents())
+        Assert.Equal("directory", Eintrag(ftp, sOrdner)("type"))
+        ftp.AddFolderToDelete(sOrdner, "")
+        ftp.AddFileToDelete(msName, "")
+        Hochladen()
+        Assert.Equal(clsFTP.FTPResults.Erfolgreich, ftp.DoFileEvents())
+        Assert.Null(Eintrag(ftp, sOrdner))
+        Assert.Null(Eintrag(ftp, msName))
+    End Sub
+
+    <Fact>
     Public Sub DownloadGleicherInhaltOhneFehler()
         Dim ftp As clsFTP = Hochladen()
         ftp.AddFileToDownload(msName, "zurueck.zip", "/users/welrolor", msOrdner)

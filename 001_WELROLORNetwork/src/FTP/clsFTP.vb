@@ -359,7 +359,7 @@ Public Class clsFTP
             Dim dr As DataRow
             dr = mdtFiles.NewRow
             'Nachsicht überprüfung und setzten des Remote Pfad
-            If RemotePath.Length = 0 Then
+            If sRemotePath.Length = 0 Then
                 If mstrRemoteFolder.EndsWith("/") = False Then
                     dr.Item("RemoteFile") = mstrRemoteFolder & "/" & sRemoteFile
                 Else
@@ -397,7 +397,7 @@ Public Class clsFTP
             Dim dr As DataRow
             dr = mdtFiles.NewRow
             'Nachsicht überprüfung und setzten des Remote Pfad
-            If RemotePath.Length = 0 Then
+            If sRemotePath.Length = 0 Then
                 If mstrRemoteFolder.EndsWith("/") = False Then
                     dr.Item("RemoteFile") = mstrRemoteFolder & "/" & sRemoteFolder
                 Else
@@ -432,7 +432,7 @@ Public Class clsFTP
             Dim dr As DataRow
             dr = mdtFiles.NewRow
             'Nachsicht überprüfung und setzten des Remote Pfad
-            If RemotePath.Length = 0 Then
+            If sRemotePath.Length = 0 Then
                 If mstrRemoteFolder.EndsWith("/") = False Then
                     dr.Item("RemoteFile") = mstrRemoteFolder & "/" & sRemoteFolder
                 Else
@@ -876,6 +876,7 @@ Public Class clsFTP
             Throw GetFTPError(ex, 7)
 
         Finally
+            If ResponseFTP IsNot Nothing Then ResponseFTP.Close()
             RequestFTP = Nothing
             Call GC.Collect()
         End Try
@@ -935,6 +936,7 @@ Public Class clsFTP
             Throw GetFTPError(ex, 6)
 
         Finally
+            If ResponseFTP IsNot Nothing Then ResponseFTP.Close()
             RequestFTP = Nothing
             Call GC.Collect()
         End Try
@@ -992,6 +994,7 @@ Public Class clsFTP
             Throw GetFTPError(ex, 6)
 
         Finally
+            If ResponseFTP IsNot Nothing Then ResponseFTP.Close()
             RequestFTP = Nothing
             Call GC.Collect()
         End Try
@@ -1040,7 +1043,7 @@ Public Class clsFTP
                     RequestFTP.Method = "STOR"
                     RequestFTP.UsePassive = mblnUsePassiv
                     RequestFTP.Credentials = New NetworkCredential(mstrUser, mstrPW)
-                    LokalFile = New FileStream(localfile, FileMode.Open)
+                    LokalFile = New FileStream(localfile, FileMode.Open, FileAccess.Read)
 
                     ftpSTR = Nothing
                     mdblFileStart = Date.Now.ToOADate
@@ -1108,6 +1111,7 @@ Public Class clsFTP
                         Catch ex As Exception
                             ftpSTR.Dispose()
                             ftpSTR = Nothing
+                            Throw
                         End Try
                     End If
 
@@ -1178,7 +1182,7 @@ Public Class clsFTP
             response = CType(reqFTP.GetResponse(), FtpWebResponse)
 
             stream = response.GetResponseStream()
-            reader = New StreamReader(stream, System.Text.Encoding.UTF7, False)
+            reader = New StreamReader(stream, System.Text.Encoding.UTF8, False)
 
             Dim oneLine As String = ""
             While Not reader.EndOfStream
@@ -1206,7 +1210,7 @@ Public Class clsFTP
                 If ParseFileList(oneLine).Count > 0 Then
                     Dim ar As ArrayList = ParseFileList(oneLine)
                     dr.Item("name") = ar(0) 'Daten leer?
-                    If String.IsNullOrEmpty(dr.Item("Name").ToString) Then Stop 'Daten Leer?
+                    If String.IsNullOrEmpty(dr.Item("Name").ToString) Then Continue While 'Daten Leer?
                     dr.Item("length") = ar(1)
                     dr.Item("type") = ar(2)
                     Try
