@@ -53,6 +53,8 @@ Public Class clsHTTP
         Catch ex As Exception
             Throw ex
         Finally
+            If FStream IsNot Nothing Then FStream.Close()
+            If objResponse IsNot Nothing Then objResponse.Close()
             objResponse = Nothing
             readStream = Nothing
             writeStream = Nothing
@@ -105,7 +107,7 @@ Public Class clsHTTP
             If Readable Then
                 For Each zln As String In FileContent
                     For Each c1 As Char In zln
-                        If CStr(c1) <> Environment.NewLine Then
+                        If c1 <> vbLf Then
                             If FileContentCorrected Is Nothing Then FileContentCorrected = New ArrayList
                             If CStr(c1) = Environment.NewLine Or c1 = Convert.ToChar(13) Then
                                 FileContentCorrected.Add(tZeile)
@@ -116,7 +118,7 @@ Public Class clsHTTP
                         End If
                     Next
                 Next
-                If tZeile.Length <> 0 And FileContentCorrected.Count = 0 Then
+                If tZeile.Length <> 0 Then
                     FileContentCorrected.Add(tZeile)
                     tZeile = ""
                 End If
@@ -127,15 +129,14 @@ Public Class clsHTTP
             Return FileContentCorrected
         Catch ex As Net.WebException
             Dim e As New Exception(ex.Message, ex)
-            GoTo Rückgabe
+            Throw e
         Catch ex As Exception
-            ' Any error other than a WebException returns an empty list instead of throwing.
-            Dim e As New ArrayList()
-            Return e
+            Throw ex
         Finally
+            If File IsNot Nothing Then File.Close()
+            WS.Dispose()
             WS = Nothing
             File = Nothing
-            ' This guarantees the list returned after a WebException is never Nothing.
             If FileContentCorrected Is Nothing Then FileContentCorrected = New ArrayList
         End Try
 Rückgabe:
@@ -166,6 +167,7 @@ Rückgabe:
             Dim sr As New IO.StreamReader(File)
             sendProgress(50, 100, "Laden der Seite " & sUrl)
             FileContent = sr.ReadToEnd
+            sr.Close()
             sendProgress(100, 100, "Laden der Seite " & sUrl)
             Return FileContent
         Catch ex As System.Net.WebException

@@ -32,6 +32,27 @@ Public Class NetzwerkTests
     End Sub
 
     <Fact>
+    Public Sub DownloadviaHTTP_FehlenderOrdnerGibtDieVerbindungFrei()
+        Dim oDownloads As Task = Task.Run(Sub()
+                                              For i As Integer = 1 To 3
+                                                  Assert.ThrowsAny(Of Exception)(Function() New clsHTTP().DownloadviaHTTP("http://127.0.0.1/" & msName, "setup.xml", "/fehlt"))
+                                              Next
+                                          End Sub)
+        Assert.True(oDownloads.Wait(TimeSpan.FromSeconds(30)))
+    End Sub
+
+    <Fact>
+    Public Sub GetHTTPSite_Lesbar_GibtJedeZeileOhneZeilenende()
+        File.WriteAllText("/srv/welrolor-www/" & msName, "<a>" & vbCrLf & "<b />" & vbCrLf & "</a>")
+        Assert.Equal({"<a>", "<b />", "</a>"}, New clsHTTP().GetHTTPSite("http://download2.installer.example/" & msName, New ArrayList, True).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub GetHTTPSite_FehlendeSeiteIstEinFehler()
+        Assert.ThrowsAny(Of Exception)(Function() New clsHTTP().GetHTTPSite("http://download2.installer.example/fehlt-" & msName, New ArrayList, True))
+    End Sub
+
+    <Fact>
     Public Sub Freigabe_AnlegenAuflistenEntfernen()
         Dim sName As String = "T" & Guid.NewGuid.ToString("N").Substring(0, 8)
         clsNetwork.ShareFolder("C:\Daten\X5", sName, "")
