@@ -48,6 +48,12 @@ Public Class FtpTests
     End Sub
 
     <Fact>
+    Public Sub UploadEinerLeerenDatei()
+        File.WriteAllText(Path.Combine(msOrdner, msName), "")
+        Assert.Equal(0L, CLng(Eintrag(Hochladen(), msName)("length")))
+    End Sub
+
+    <Fact>
     Public Sub ListZeigtNamenMitPlusUndUmlaut()
         Dim sName As String = "Müller+Co_" & msName
         File.WriteAllText("/srv/welrolor-ftp/users/welrolor/" & sName, "x")

@@ -1097,6 +1097,7 @@ Public Class clsFTP
 
                         If mblnAbort Then Exit While
                     End While
+                    If ftpSTR Is Nothing And Not mblnAbort Then ftpSTR = RequestFTP.GetRequestStream() 'leere Datei
 
                     If LokalFile IsNot Nothing Then
                         Call LokalFile.Flush()
