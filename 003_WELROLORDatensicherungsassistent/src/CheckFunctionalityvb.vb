@@ -72,7 +72,7 @@ Public Class CheckFunctionalityvb
 
     ''' <summary>
     ''' Uploads test files of about 100 bytes, 1 KB, 1 MB, 10 MB, 100 MB and 1 GB in turn. Each
-    ''' later step runs only when _Testsuccess is True.
+    ''' later step runs only when the step before it set _Testsuccess to True.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim strTempFile As String = ""
@@ -98,9 +98,12 @@ Public Class CheckFunctionalityvb
                     _Testsuccess = True
             End Select
         End If
+        ' Each dummy file is deleted once its step is done.
+        IO.File.Delete(strTempFile)
 
 
         If _Testsuccess Then
+            _Testsuccess = False
             _ftp = New clsFTP(moBackup.Config.FTPServer, moBackup.Config.FTPUser, moBackup.Config.FTPPasswort, 21, moBackup.Config.BackupPath)
             strTempFile = IO.Path.Combine(Tools.clsPath.Temp, IO.Path.GetTempFileName)
             If CreateFile(strTempFile, 1024) Then
@@ -114,10 +117,12 @@ Public Class CheckFunctionalityvb
                         _Testsuccess = True
                 End Select
             End If
+            IO.File.Delete(strTempFile)
         End If
 
 
         If _Testsuccess Then
+            _Testsuccess = False
             _ftp = New clsFTP(moBackup.Config.FTPServer, moBackup.Config.FTPUser, moBackup.Config.FTPPasswort, 21, moBackup.Config.BackupPath)
             strTempFile = IO.Path.Combine(Tools.clsPath.Temp, IO.Path.GetTempFileName)
             If CreateFile(strTempFile, 1000 * 1000) Then
@@ -131,9 +136,11 @@ Public Class CheckFunctionalityvb
                         _Testsuccess = True
                 End Select
             End If
+            IO.File.Delete(strTempFile)
         End If
 
         If _Testsuccess Then
+            _Testsuccess = False
             _ftp = New clsFTP(moBackup.Config.FTPServer, moBackup.Config.FTPUser, moBackup.Config.FTPPasswort, 21, moBackup.Config.BackupPath)
             strTempFile = IO.Path.Combine(Tools.clsPath.Temp, IO.Path.GetTempFileName)
             If CreateFile(strTempFile, 10 * 1000 * 1000) Then
@@ -147,9 +154,11 @@ Public Class CheckFunctionalityvb
                         _Testsuccess = True
                 End Select
             End If
+            IO.File.Delete(strTempFile)
         End If
 
         If _Testsuccess Then
+            _Testsuccess = False
             _ftp = New clsFTP(moBackup.Config.FTPServer, moBackup.Config.FTPUser, moBackup.Config.FTPPasswort, 21, moBackup.Config.BackupPath)
             strTempFile = IO.Path.Combine(Tools.clsPath.Temp, IO.Path.GetTempFileName)
             If CreateFile(strTempFile, 100 * 1000 * 1000) Then
@@ -163,9 +172,11 @@ Public Class CheckFunctionalityvb
                         _Testsuccess = True
                 End Select
             End If
+            IO.File.Delete(strTempFile)
         End If
 
         If _Testsuccess Then
+            _Testsuccess = False
             _ftp = New clsFTP(moBackup.Config.FTPServer, moBackup.Config.FTPUser, moBackup.Config.FTPPasswort, 21, moBackup.Config.BackupPath)
             strTempFile = IO.Path.Combine(Tools.clsPath.Temp, IO.Path.GetTempFileName)
             If CreateFile(strTempFile, 1000 * 1000 * 1000) Then
@@ -179,6 +190,7 @@ Public Class CheckFunctionalityvb
                         _Testsuccess = True
                 End Select
             End If
+            IO.File.Delete(strTempFile)
         End If
 
     End Sub

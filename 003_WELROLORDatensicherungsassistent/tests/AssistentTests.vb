@@ -259,6 +259,20 @@ Public Class AssistentTests
     End Sub
 
     <Fact>
+    Public Sub Check_FTPTestOhneBenutzer_LaesstKeineTestdateiZurueck()
+        Dim vorher As String() = Directory.GetFiles(Path.GetTempPath)
+        ImThread(Sub()
+                     Dim ofrm As New CheckFunctionalityvb
+                     ofrm.Show()
+                     CType(Feld(ofrm, "txtFTPServer"), TextBox).Text = "localhost"
+                     ' ohne Benutzername bricht schon der erste Upload ab: Fehlermeldungen, dann "Abbruch Fehler"
+                     Assert.NotEmpty(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrm, "Button1"), Button).PerformClick()))
+                     ofrm.Close()
+                 End Sub)
+        Assert.Equal(vorher, Directory.GetFiles(Path.GetTempPath))
+    End Sub
+
+    <Fact>
     Public Sub Registryleser_ZeigtDieWerteEinesSchluessels()
         Const sPfad As String = "Software\WELROLOR Assistent Test"
         Using k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sPfad & "\Einstellungen")
