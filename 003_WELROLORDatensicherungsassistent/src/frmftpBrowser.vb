@@ -67,7 +67,9 @@ Public Class frmftpBrowser
     End Sub
     Private Sub lstDirectorys_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstDirectorys.DoubleClick
         If lstDirectorys.SelectedItem Is Nothing = False Then
-            GetFolders(lstDirectorys.SelectedItem.text, mblnShowFiles)
+            ' The click has already put the entry's path into txtPath; as there, a zip file is not
+            ' listed as a folder.
+            If Not txtPath.Text.EndsWith("zip") Then GetFolders(txtPath.Text, mblnShowFiles)
         End If
     End Sub
 
@@ -78,6 +80,9 @@ Public Class frmftpBrowser
     Private Sub lstDirectorys_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstDirectorys.SelectedIndexChanged
         Dim strpath As String = ""
         If Not lstDirectorys.SelectedItem Is Nothing Then
+            ' A zip file chosen before is dropped, so the path is its folder again, e.g. "/a/b.zip"
+            ' becomes "/a" and "/b.zip" becomes "/".
+            If txtPath.Text.EndsWith("zip") Then txtPath.Text = txtPath.Text.Substring(0, Math.Max(txtPath.Text.LastIndexOf("/"), 1))
             If Not lstDirectorys.SelectedItem() = ".." Then
                 If txtPath.Text.EndsWith("/") Then
                     txtPath.Text = txtPath.Text & lstDirectorys.SelectedItem

@@ -273,6 +273,63 @@ Public Class AssistentTests
     End Sub
 
     <Fact>
+    Public Sub FTPBrowser_MitDateien_WaehltUndLoeschtDieZweiteSicherung()
+        ' zwei Sicherungen im Ordner des FTP Benutzers
+        Const sOrdner As String = "/users/welrolor"
+        Dim sA As String = Guid.NewGuid.ToString("N") & "a.zip"
+        Dim sB As String = Guid.NewGuid.ToString("N") & "b.zip"
+        For Each s As String In {sA, sB}
+            File.WriteAllText("/srv/welrolor-ftp" & sOrdner & "/" & s, s)
+        Next
+        Try
+            ImThread(Sub()
+                         Dim oBackup As New clsBackup("")
+                         oBackup.Config.OnDisk = False
+                         oBackup.Config.FTP = True
+                         oBackup.Config.FTPServer = "localhost"
+                         oBackup.Config.FTPUser = "welrolor"
+                         oBackup.Config.FTPPasswort = "welrolor"
+                         Dim oEltern As New Form
+                         oEltern.Show()
+                         Dim oFehler As Exception = Nothing
+                         Dim t As New Windows.Forms.Timer With {.Interval = 200}
+                         AddHandler t.Tick, Sub()
+                                                Dim ofrm As frmftpBrowser = Application.OpenForms.OfType(Of frmftpBrowser).FirstOrDefault
+                                                If ofrm Is Nothing OrElse Not ofrm.Visible Then Exit Sub
+                                                t.Stop()
+                                                Try
+                                                    Dim lst As ListBox = Feld(ofrm, "lstDirectorys")
+                                                    ' wie der Benutzer: ein Klick auf jeden Ordner, dann auf beide Sicherungen
+                                                    For Each sEintrag As String In {"users", "welrolor", sA, sB}
+                                                        lst.SelectedItem = sEintrag
+                                                    Next
+                                                    Assert.Equal(sOrdner & "/" & sB, CType(Feld(ofrm, "txtPath"), TextBox).Text)
+                                                    ' Doppelklick auf die gewählte Sicherung
+                                                    GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(lst, {EventArgs.Empty})
+                                                    Assert.Equal(sOrdner & "/" & sB, CType(Feld(ofrm, "txtPath"), TextBox).Text)
+                                                    Assert.Single(Beantworte(DialogResult.Yes, Sub() CType(Feld(ofrm, "DatensicherungEntfernenToolStripMenuItem"), ToolStripMenuItem).PerformClick()))
+                                                    lst.SelectedItem = sA
+                                                Catch ex As Exception
+                                                    oFehler = ex
+                                                End Try
+                                                CType(Feld(ofrm, "cmdOK"), Button).PerformClick()
+                                            End Sub
+                         t.Start()
+                         Dim sGewaehlt As String = New frmftpBrowser().ShowDialog(oEltern, oBackup, True)
+                         oEltern.Close()
+                         If oFehler IsNot Nothing Then Throw New Exception(oFehler.Message, oFehler)
+                         Assert.Equal(sOrdner & "/" & sA, sGewaehlt)
+                     End Sub)
+            Assert.False(File.Exists("/srv/welrolor-ftp" & sOrdner & "/" & sB))
+            Assert.True(File.Exists("/srv/welrolor-ftp" & sOrdner & "/" & sA))
+        Finally
+            For Each s As String In {sA, sB}
+                File.Delete("/srv/welrolor-ftp" & sOrdner & "/" & s)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Registryleser_ZeigtDieWerteEinesSchluessels()
         Const sPfad As String = "Software\WELROLOR Assistent Test"
         Using k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sPfad & "\Einstellungen")
