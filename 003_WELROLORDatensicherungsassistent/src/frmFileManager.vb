@@ -176,7 +176,7 @@ Public Class frmFileManager
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         Finally
             ' Hides the wait panel however the deletion ends.
             pnlwait.Visible = False

@@ -312,10 +312,10 @@ Module modMain
         If Succefull = False Then
             Dim oerr As brabeDex.clsErrorHandler = New brabeDex.clsErrorHandler()
             For Each z In moBackup.Log
-                strLog &= z
+                strLog &= z & Environment.NewLine
             Next
             Try
-                WriteLog(strLog.Split(Environment.NewLine))
+                WriteLog(strLog.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
             Catch ex As Exception
             End Try
             oerr.ShowError(Nothing, New Exception("Beim Backup ist ein Fehler aufgetreten!" & Environment.NewLine & "Log der Datensicherung: " & strLog), 0L, 0L, MsgBoxStyle.OkOnly)
