@@ -260,7 +260,8 @@ Public Class AssistentTests
 
     <Fact>
     Public Sub Check_FTPTestOhneBenutzer_LaesstKeineTestdateiZurueck()
-        Dim vorher As String() = Directory.GetFiles(Path.GetTempPath)
+        ' die Dateien von GetTempFileName
+        Dim vorher As String() = Directory.GetFiles(Path.GetTempPath, "tmp*.tmp")
         ImThread(Sub()
                      Dim ofrm As New CheckFunctionalityvb
                      ofrm.Show()
@@ -269,7 +270,7 @@ Public Class AssistentTests
                      Assert.NotEmpty(Beantworte(DialogResult.OK, Sub() CType(Feld(ofrm, "Button1"), Button).PerformClick()))
                      ofrm.Close()
                  End Sub)
-        Assert.Equal(vorher, Directory.GetFiles(Path.GetTempPath))
+        Assert.Equal(vorher, Directory.GetFiles(Path.GetTempPath, "tmp*.tmp"))
     End Sub
 
     <Fact>
