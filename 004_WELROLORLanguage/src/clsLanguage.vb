@@ -67,8 +67,7 @@ Public Class clsLanguage
             If odtLanguage IsNot Nothing Then
 
                 If Form IsNot Nothing Then
-                    ' The form caption is always looked up by key, whatever Revert says.
-                    Form.text = Translatetext(Form.text)
+                    Form.text = GetTextFromVar(Form.text, Revert)
                     For Each c In Form.Controls
                         TranslateControl(c, Revert, IgnoreText)
                     Next
@@ -86,20 +85,16 @@ Public Class clsLanguage
 
     Public Sub translateWindow(ByVal Form As Object, ByVal FromLanguage As String, ByVal toLanguage As String, Optional ignoreText As Boolean = False)
         Dim str As String = ""
-        Dim ForOldLanguage As DataTable = Nothing
         Try
             If Form Is Nothing AndAlso moForm IsNot Nothing Then
                 Form = moForm
             End If
             ' If either language name is empty, the window is left untouched.
             If FromLanguage.Length <> 0 AndAlso toLanguage.Length <> 0 Then
-                ForOldLanguage = odtLanguage
-
                 If mstrLanguageFolder.Length <> 0 Then
                     str = mstrLanguageFolder
                 End If
-                ' The window is first reverted to keys using the FromLanguage file. The cached
-                ' table is set aside and restored afterwards.
+                ' The window is first reverted to keys using the FromLanguage file.
                 odtLanguage = OpenFile(str + "\" + FromLanguage + ".lng")
 
                 If odtLanguage IsNot Nothing Then
@@ -111,16 +106,12 @@ Public Class clsLanguage
                     End If
                 End If
 
-                odtLanguage = ForOldLanguage
-
-                ' The toLanguage file is read only when no table was cached beforehand. Otherwise
-                ' the restored table drives the forward pass. mstrLanguage is not changed here.
-                If odtLanguage Is Nothing Then
-                    If mstrLanguageFolder.Length <> 0 Then
-                        str = mstrLanguageFolder
-                    End If
-                    odtLanguage = OpenFile(str + "\" + toLanguage + ".lng")
+                ' The toLanguage file drives the forward pass and stays cached, as after the first
+                ' translation. mstrLanguage is not changed here.
+                If mstrLanguageFolder.Length <> 0 Then
+                    str = mstrLanguageFolder
                 End If
+                odtLanguage = OpenFile(str + "\" + toLanguage + ".lng")
 
                 If odtLanguage IsNot Nothing Then
 
@@ -176,7 +167,10 @@ Public Class clsLanguage
                 DirectCast(control, CheckBox).Text = GetTextFromVar(DirectCast(control, CheckBox).Text, Revert)
             ElseIf TypeOf control Is ComboBox Then
                 For i As Integer = 0 To DirectCast(control, ComboBox).Items.Count - 1
-                    DirectCast(control, ComboBox).Items(i) = GetTextFromVar(DirectCast(control, ComboBox).Items(i), Revert)
+                    ' Only string items of a box without data source are translated, as in the ListBox.
+                    If DirectCast(control, ComboBox).DataSource Is Nothing AndAlso TypeOf DirectCast(control, ComboBox).Items(i) Is String Then
+                        DirectCast(control, ComboBox).Items(i) = GetTextFromVar(DirectCast(control, ComboBox).Items(i), Revert)
+                    End If
                 Next
             ElseIf TypeOf control Is Label Then
                 DirectCast(control, Label).Text = GetTextFromVar(DirectCast(control, Label).Text, Revert)
@@ -236,8 +230,9 @@ Public Class clsLanguage
             ElseIf TypeOf control Is ListBox Then
                 Dim i As Long
                 For i = 0 To DirectCast(control, ListBox).Items.Count - 1
-                    ' Only string items are translated. Other item objects keep their values.
-                    If TypeOf DirectCast(control, ListBox).Items(i) Is String Then
+                    ' Only string items of a box without data source are translated. Other item
+                    ' objects keep their values.
+                    If DirectCast(control, ListBox).DataSource Is Nothing AndAlso TypeOf DirectCast(control, ListBox).Items(i) Is String Then
                         DirectCast(control, ListBox).Items(i) = GetTextFromVar(DirectCast(control, ListBox).Items(i), Revert)
                     End If
 

@@ -110,6 +110,8 @@ Friend Class clsLanguageEditor
            cSplit = Environment.NewLine
            Try
                str = Clipboard.GetText
+               ' The copy ends every row with NewLine; the last one starts no further line.
+               If str.EndsWith(Environment.NewLine) Then str = str.Substring(0, str.Length - Environment.NewLine.Length)
                If Not modtLanguage Is Nothing Then
                    ' Texts are written only when the line count equals the row count; row i gets
                    ' line i.
@@ -130,8 +132,8 @@ Friend Class clsLanguageEditor
        End Sub
 
 	''' <summary>
-	''' Every exception is swallowed: Finally always installs the result, an empty table on
-	''' failure, and raises LanguageHasChanged.
+	''' Finally always installs the result, an empty table on failure, and raises
+	''' LanguageHasChanged; the error then goes on to the caller.
 	''' </summary>
 	Public Function Readfile(ByVal str As String) As Data.DataTable
            Dim infLanguage As IO.FileInfo
@@ -180,6 +182,7 @@ Friend Class clsLanguageEditor
                End If
 
            Catch ex As Exception
+               Throw ex
            Finally
                If dtR Is Nothing Then
                    dtR = New Data.DataTable

@@ -31,16 +31,17 @@ Class frmLanguageEditorlinux
         If str.Length = 0 Then
             sfd.Filter = "Languagefile *.lng|*.lng"
             sfd.InitialDirectory = mstrLanguagePath
-            sfd.ShowDialog()
             ' A nonzero length counts as True here, so the chosen path is remembered for later
-            ' plain saves.
-            If sfd.FileName.Length Then
+            ' plain saves. A cancelled dialog leaves str empty, so nothing is saved.
+            If sfd.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso sfd.FileName.Length Then
                 str = sfd.FileName
                 mstrSaveFile = str
             End If
         End If
 
-        Return moEditor.SaveFile(str)
+        SaveFile = moEditor.SaveFile(str)
+        ' Once saved, the table counts as unchanged.
+        If SaveFile Then mblnChanged = False
 
     End Function
 
@@ -59,10 +60,12 @@ Class frmLanguageEditorlinux
                     ' table data, and saving it appends a new table row.
                     If DataGridView1.HitTest(e.X, e.Y).RowIndex < DataGridView1.RowCount - 1 Then
 
-                        txtstandart.Text = moEditor.LanguageTable.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).Item(0)
-                        txtUebersetzt.Text = moEditor.LanguageTable.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).Item(1)
+                        ' A sorted grid shows the rows in another order, so the table row is the
+                        ' one bound to the grid row.
+                        mlngAktualRow = moEditor.LanguageTable.Rows.IndexOf(DirectCast(DataGridView1.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).DataBoundItem, DataRowView).Row)
+                        txtstandart.Text = moEditor.LanguageTable.Rows(mlngAktualRow).Item(0)
+                        txtUebersetzt.Text = moEditor.LanguageTable.Rows(mlngAktualRow).Item(1)
 
-                        mlngAktualRow = DataGridView1.HitTest(e.X, e.Y).RowIndex
                         cmdrowSave.Enabled = True
                     Else
                         txtstandart.Text = "<NEU>"
@@ -114,6 +117,7 @@ Class frmLanguageEditorlinux
             DataRow(1) = txtUebersetzt.Text
 
             moEditor.LanguageTable.Rows.Add(DataRow)
+            mblnChanged = True
 
             DataGridView1.Refresh()
         End If
@@ -137,6 +141,7 @@ Class frmLanguageEditorlinux
         ' The file is only read if the user confirmed the dialog with OK.
         If dlgResult = Windows.Forms.DialogResult.OK AndAlso ofd.FileName.Length > 0 Then
             moEditor.Readfile(ofd.FileName)
+            mblnChanged = False
         End If
         cmdrowSave.Enabled = False
     End Sub
@@ -153,6 +158,7 @@ Class frmLanguageEditorlinux
 
         Try
             DataGridView1.DataSource = moEditor.NewLanguageFile
+            mblnChanged = False
         Catch ex As Exception
             MessageBox.Show(ex.Message)
 
