@@ -138,10 +138,11 @@ Class frmLanguageEditorlinux
             End If
         End If
 
-        ' The file is only read if the user confirmed the dialog with OK.
+        ' The file is only read if the user confirmed the dialog with OK. Plain saves then go to it.
         If dlgResult = Windows.Forms.DialogResult.OK AndAlso ofd.FileName.Length > 0 Then
             moEditor.Readfile(ofd.FileName)
             mblnChanged = False
+            mstrSaveFile = ofd.FileName
         End If
         cmdrowSave.Enabled = False
     End Sub
@@ -158,7 +159,9 @@ Class frmLanguageEditorlinux
 
         Try
             DataGridView1.DataSource = moEditor.NewLanguageFile
+            ' The new table is no longer that of the last save path, so a plain save asks for one.
             mblnChanged = False
+            mstrSaveFile = ""
         Catch ex As Exception
             MessageBox.Show(ex.Message)
 

@@ -136,7 +136,7 @@ Public Class LanguageTests
     End Function
 
     <Fact>
-    Public Sub EditorAsksToSaveOnlyChangesAndSavesOnlyToAChosenFile()
+    Public Sub EditorAsksToSaveOnlyChangesAndSavesToTheRightFile()
         Dim oEditor As clsLanguageEditor = Nothing
         Dim frm As frmLanguageEditorlinux = ZeigeEditor(oEditor)
         Dim fldGeaendert As Reflection.FieldInfo = frm.GetType.GetField("mblnChanged", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
@@ -156,17 +156,34 @@ Public Class LanguageTests
 
             ' "Speichern unter" cancelled writes nothing, not even to the file chosen before
             frm.sfd.FileName = mstrTemp & "/language/vorher.lng"
+            Dim strDatei As String = Nothing
             Dim tmr As New Timer With {.Interval = 100}
             AddHandler tmr.Tick, Sub()
                                      For Each dlg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible AndAlso f IsNot frm).ToList
                                          tmr.Stop()
-                                         dlg.CancelButton.PerformClick()
+                                         If strDatei Is Nothing Then
+                                             dlg.CancelButton.PerformClick()
+                                         Else
+                                             ' the file name box shows the dialog's FileName
+                                             dlg.Controls.OfType(Of ComboBox).Single(Function(c) c.Text = frm.ofd.FileName).Text = strDatei
+                                             dlg.AcceptButton.PerformClick()
+                                         End If
                                      Next
                                  End Sub
             tmr.Start()
             frm.SprachdateiSpeichernAlsToolStripMenuItem.PerformClick()
-            tmr.Dispose()
             Assert.False(File.Exists(mstrTemp & "/language/vorher.lng"))
+
+            ' a file opened afterwards is saved to itself, not to the file saved before
+            strDatei = mstrTemp & "/std/englisch.lng"
+            tmr.Start()
+            frm.SprachdateiÖffnenToolStripMenuItem.PerformClick()
+            tmr.Dispose()
+            Assert.Equal("Please wait", oEditor.LanguageTable.Rows(1)(1))
+            oEditor.LanguageTable.Rows(1)(1) = "Wait please"
+            frm.SprachdateiSpeichernToolStripMenuItem.PerformClick()
+            Assert.Contains("Bitte warten", File.ReadAllText(mstrTemp & "/language/german.lng"))
+            Assert.Contains("Wait please", File.ReadAllText(mstrTemp & "/std/englisch.lng"))
         Finally
             frm.Close()
         End Try
