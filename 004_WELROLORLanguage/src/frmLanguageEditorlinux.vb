@@ -52,16 +52,15 @@ Class frmLanguageEditorlinux
         If DataGridView1.HitTest(e.X, e.Y) IsNot Nothing Then
             If DataGridView1.HitTest(e.X, e.Y).RowIndex <> -1 Then
 
-                ' The grid row index is used directly as the table row index, so the grid must
-                ' show the rows in table order.
+                ' The grid has one row more than the table, its new-entry row.
                 If DataGridView1.HitTest(e.X, e.Y).RowIndex <= moEditor.LanguageTable.Rows.Count Then
 
                     ' The grid's last row is its empty new-entry row, so it shows <NEU> instead of
                     ' table data, and saving it appends a new table row.
                     If DataGridView1.HitTest(e.X, e.Y).RowIndex < DataGridView1.RowCount - 1 Then
 
-                        ' A sorted grid shows the rows in another order, so the table row is the
-                        ' one bound to the grid row.
+                        ' The table row is the one bound to the grid row, as a sorted grid shows
+                        ' the rows in another order.
                         mlngAktualRow = moEditor.LanguageTable.Rows.IndexOf(DirectCast(DataGridView1.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).DataBoundItem, DataRowView).Row)
                         txtstandart.Text = moEditor.LanguageTable.Rows(mlngAktualRow).Item(0)
                         txtUebersetzt.Text = moEditor.LanguageTable.Rows(mlngAktualRow).Item(1)
