@@ -31,16 +31,17 @@ Class frmLanguageEditorlinux
         If str.Length = 0 Then
             sfd.Filter = "Languagefile *.lng|*.lng"
             sfd.InitialDirectory = mstrLanguagePath
-            sfd.ShowDialog()
             ' A nonzero length counts as True here, so the chosen path is remembered for later
-            ' plain saves.
-            If sfd.FileName.Length Then
+            ' plain saves. A cancelled dialog leaves str empty, so nothing is saved.
+            If sfd.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso sfd.FileName.Length Then
                 str = sfd.FileName
                 mstrSaveFile = str
             End If
         End If
 
-        Return moEditor.SaveFile(str)
+        SaveFile = moEditor.SaveFile(str)
+        ' Once saved, the table counts as unchanged.
+        If SaveFile Then mblnChanged = False
 
     End Function
 
@@ -51,18 +52,19 @@ Class frmLanguageEditorlinux
         If DataGridView1.HitTest(e.X, e.Y) IsNot Nothing Then
             If DataGridView1.HitTest(e.X, e.Y).RowIndex <> -1 Then
 
-                ' The grid row index is used directly as the table row index, so the grid must
-                ' show the rows in table order.
+                ' The grid has one row more than the table, its new-entry row.
                 If DataGridView1.HitTest(e.X, e.Y).RowIndex <= moEditor.LanguageTable.Rows.Count Then
 
                     ' The grid's last row is its empty new-entry row, so it shows <NEU> instead of
                     ' table data, and saving it appends a new table row.
                     If DataGridView1.HitTest(e.X, e.Y).RowIndex < DataGridView1.RowCount - 1 Then
 
-                        txtstandart.Text = moEditor.LanguageTable.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).Item(0)
-                        txtUebersetzt.Text = moEditor.LanguageTable.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).Item(1)
+                        ' The table row is the one bound to the grid row, as a sorted grid shows
+                        ' the rows in another order.
+                        mlngAktualRow = moEditor.LanguageTable.Rows.IndexOf(DirectCast(DataGridView1.Rows(DataGridView1.HitTest(e.X, e.Y).RowIndex).DataBoundItem, DataRowView).Row)
+                        txtstandart.Text = moEditor.LanguageTable.Rows(mlngAktualRow).Item(0)
+                        txtUebersetzt.Text = moEditor.LanguageTable.Rows(mlngAktualRow).Item(1)
 
-                        mlngAktualRow = DataGridView1.HitTest(e.X, e.Y).RowIndex
                         cmdrowSave.Enabled = True
                     Else
                         txtstandart.Text = "<NEU>"
@@ -114,6 +116,7 @@ Class frmLanguageEditorlinux
             DataRow(1) = txtUebersetzt.Text
 
             moEditor.LanguageTable.Rows.Add(DataRow)
+            mblnChanged = True
 
             DataGridView1.Refresh()
         End If
@@ -134,9 +137,11 @@ Class frmLanguageEditorlinux
             End If
         End If
 
-        ' The file is only read if the user confirmed the dialog with OK.
+        ' The file is only read if the user confirmed the dialog with OK. Plain saves then go to it.
         If dlgResult = Windows.Forms.DialogResult.OK AndAlso ofd.FileName.Length > 0 Then
             moEditor.Readfile(ofd.FileName)
+            mblnChanged = False
+            mstrSaveFile = ofd.FileName
         End If
         cmdrowSave.Enabled = False
     End Sub
@@ -153,6 +158,9 @@ Class frmLanguageEditorlinux
 
         Try
             DataGridView1.DataSource = moEditor.NewLanguageFile
+            ' The new table is no longer that of the last save path, so a plain save asks for one.
+            mblnChanged = False
+            mstrSaveFile = ""
         Catch ex As Exception
             MessageBox.Show(ex.Message)
 
