@@ -137,10 +137,7 @@ Public Class clsHTTP
             WS.Dispose()
             WS = Nothing
             File = Nothing
-            If FileContentCorrected Is Nothing Then FileContentCorrected = New ArrayList
         End Try
-Rückgabe:
-        Return FileContentCorrected
     End Function
 
 
