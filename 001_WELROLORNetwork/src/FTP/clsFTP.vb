@@ -499,7 +499,7 @@ Public Class clsFTP
                                 ret = DownloadFile(dr.Item("remotefile"), dr.Item("localfile"))
                             ElseIf dr.Item("methode") = "STOR" Then
                                 ret = UploadFile(dr.Item("remotefile"), dr.Item("localfile"))
-                                If CInt(ret) = 0 Then       'Noch einmal versuchen hochzuladen
+                                If ret = FTPResults.AbgebrochenAutomatisch Then       'Noch einmal versuchen hochzuladen
                                     ret = UploadFile(dr.Item("remotefile"), dr.Item("localfile"))
                                 End If
                             ElseIf dr.Item("methode") = "RMD" Then
