@@ -1568,7 +1568,7 @@ Public Class clsFTP
 
         'Prozente Berechnen
         If maximum <> 0 Then
-            dblSegment = CDbl(value * 100.0) / maximum
+            dblSegment = value * 100.0 / maximum
         Else
             dblSegment = 0
         End If
