@@ -128,8 +128,7 @@ Public Class clsHTTP
             End If
             Return FileContentCorrected
         Catch ex As Net.WebException
-            Dim e As New Exception(ex.Message, ex)
-            Throw e
+            Throw New Exception(ex.Message, ex)
         Catch ex As Exception
             Throw ex
         Finally
