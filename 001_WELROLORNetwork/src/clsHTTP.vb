@@ -109,7 +109,7 @@ Public Class clsHTTP
                     For Each c1 As Char In zln
                         If c1 <> vbLf Then
                             If FileContentCorrected Is Nothing Then FileContentCorrected = New ArrayList
-                            If CStr(c1) = Environment.NewLine Or c1 = Convert.ToChar(13) Then
+                            If CStr(c1) = Environment.NewLine Or c1 = ControlChars.Cr Then
                                 FileContentCorrected.Add(tZeile)
                                 tZeile = ""
                             Else
@@ -191,7 +191,7 @@ Public Class clsHTTP
             str = str.Replace(Environment.NewLine, "<br />")
             ' Entities are written without a trailing semicolon. ReplaceHTML2NonHTML matches that
             ' same form.
-            str = str.Replace(Convert.ToChar(34), "&quot")
+            str = str.Replace(ControlChars.Quote, "&quot")
             str = str.Replace("ä", "&auml")
             str = str.Replace("ü", "&uuml")
             str = str.Replace("ö", "&ouml")
@@ -215,7 +215,7 @@ Public Class clsHTTP
             str = str.Replace("%23", "#")
             str = str.Replace("%20", " ")
             str = str.Replace("<br />", Environment.NewLine)
-            str = str.Replace("&quot", Convert.ToChar(34))
+            str = str.Replace("&quot", ControlChars.Quote)
             str = str.Replace("&auml", "ä")
             str = str.Replace("&uuml", "ü")
             str = str.Replace("&ouml", "ö")
