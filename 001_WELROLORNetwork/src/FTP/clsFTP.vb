@@ -1277,13 +1277,13 @@ Public Class clsFTP
         Dim Permissions As String = ""
         Dim sName As String = ""
         Dim dtLastChanged As String
-        Dim sType As String 'Data
+        Dim sFeld As String
         Dim sSize As String = ""
         Dim iElement As Integer = 0
-        Dim ibool As Boolean
-        Dim wisabool As Boolean
+        Dim blnNameFolgt As Boolean
+        Dim blnLinux As Boolean
         Dim counter As Integer
-        Dim iDatum As Boolean
+        Dim blnNachUhrzeit As Boolean
 
         Try
             If s.Length = 0 Then Exit Try
@@ -1293,41 +1293,41 @@ Public Class clsFTP
                 'Linux
                 'Lese Rechte
                 Permissions = s.Split(" ")(0)
-                sType = ""
+                sFeld = ""
                 For Each ctr As Char In s
                     If ctr = " " Then
-                        If sType = "" Then
+                        If sFeld = "" Then
                         Else
                             iElement += 1
                             If iElement = 5 Then
-                                If IsNumeric(sType) Then
+                                If IsNumeric(sFeld) Then
                                     'Size
-                                    sSize = sType
+                                    sSize = sFeld
                                 End If
                             End If
-                            If sType.Contains("-") Then
-                                If sType.Replace("-", "").Replace("r", "").Replace("w", "").Replace("x", "").Replace("s", "").Replace("l", "").Replace("c", "").Replace("b", "").Replace("s", "").Replace("p", "").Length = 0 Then
-                                    Permissions = sType
+                            If sFeld.Contains("-") Then
+                                If sFeld.Replace("-", "").Replace("r", "").Replace("w", "").Replace("x", "").Replace("s", "").Replace("l", "").Replace("c", "").Replace("b", "").Replace("s", "").Replace("p", "").Length = 0 Then
+                                    Permissions = sFeld
                                 End If
                             End If
 
-                            If ibool = False Then
-                                sType = ""
-                            ElseIf sType.Length <> 0 Then
-                                sName &= sType & " "
+                            If blnNameFolgt = False Then
+                                sFeld = ""
+                            ElseIf sFeld.Length <> 0 Then
+                                sName &= sFeld & " "
                             End If
                         End If
                     Else
-                        sType &= ctr
+                        sFeld &= ctr
                     End If
                 Next
 
                 'Lese Datum Variante 1
                 For Each i In s.Split(" ")
-                    If iDatum = False Then
+                    If blnNachUhrzeit = False Then
                         If i.Contains(":") Then
                             If IsNumeric(i.Replace(":", "")) Then
-                                iDatum = True
+                                blnNachUhrzeit = True
                             End If
                         End If
                     Else
@@ -1425,54 +1425,54 @@ Public Class clsFTP
                 End If
 
 
-                wisabool = True
+                blnLinux = True
             Else
                 'windows
-                sType = ""
+                sFeld = ""
                 For Each ctr1 As Char In s
                     If ctr1 = " " Then
-                        If sType = "" Then
+                        If sFeld = "" Then
                         Else
                             iElement += 1
 
-                            If sType.Contains("-") Then
-                                If IsNumeric(sType.Replace("-", "")) Then
-                                    dtLastChanged = sType
+                            If sFeld.Contains("-") Then
+                                If IsNumeric(sFeld.Replace("-", "")) Then
+                                    dtLastChanged = sFeld
                                 End If
-                            ElseIf sType.Contains("AM") Or sType.Contains("PM") Then
-                                If sType.Contains(":") Then
-                                    If IsNumeric(sType.Replace("AM", "").Replace("PM", "").Replace(":", "")) Then
+                            ElseIf sFeld.Contains("AM") Or sFeld.Contains("PM") Then
+                                If sFeld.Contains(":") Then
+                                    If IsNumeric(sFeld.Replace("AM", "").Replace("PM", "").Replace(":", "")) Then
                                     End If
                                 End If
                             Else
-                                If IsNumeric(sType) Then
+                                If IsNumeric(sFeld) Then
                                     'Size
                                     If iElement = 3 Then
-                                        sSize = sType
-                                        ibool = True
-                                        sType = ""
+                                        sSize = sFeld
+                                        blnNameFolgt = True
+                                        sFeld = ""
                                     End If
                                 Else
-                                    If sType.ToLower.Contains("<dir>") Then
+                                    If sFeld.ToLower.Contains("<dir>") Then
                                         sSize = ""
-                                        ibool = True
-                                        sType = ""
+                                        blnNameFolgt = True
+                                        sFeld = ""
                                     End If
                                 End If
                             End If
 
-                            If ibool = False Then
-                                sType = ""
-                            ElseIf sType.Length <> 0 Then
-                                sName &= sType & " "
+                            If blnNameFolgt = False Then
+                                sFeld = ""
+                            ElseIf sFeld.Length <> 0 Then
+                                sName &= sFeld & " "
                             End If
                         End If
                     Else
-                        sType &= ctr1
+                        sFeld &= ctr1
                     End If
                 Next
-                If sType.Length <> 0 Then
-                    sName &= sType
+                If sFeld.Length <> 0 Then
+                    sName &= sFeld
                 End If
             End If
 
@@ -1486,7 +1486,7 @@ Public Class clsFTP
                 al.Add(sSize)
             End If
 
-            If wisabool = False Then
+            If blnLinux = False Then
                 If sSize.Length = 0 Then
                     al.Add("directory")
                 Else
