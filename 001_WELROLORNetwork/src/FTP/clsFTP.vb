@@ -1273,7 +1273,6 @@ Public Class clsFTP
     <Description("Parsen von Linux und Windows rückgaben"), Category("FTP")>
     Private Function ParseFileList(s As String) As ArrayList
         Dim al As ArrayList = Nothing
-        Dim alTemp As New ArrayList
         Dim Permissions As String = ""
         Dim sName As String = ""
         Dim dtLastChanged As String
