@@ -64,9 +64,9 @@ Public Class clsHTTP
 
     <System.ComponentModel.Description("Auslesen einer Website"), System.ComponentModel.Category("HTTP")> _
     Public Function GetHTTPSite(ByVal sUrl As String, ByVal parameter As ArrayList, ByVal Readable As Boolean) As ArrayList
-        Dim tmpParamter As String = ""
+        Dim sQuery As String = ""
         Dim WS As New System.Net.WebClient
-        Dim File As IO.Stream
+        Dim responseStream As IO.Stream
         Dim max As Integer = 0
         Dim count As Integer
         Dim b(1024) As [Byte]
@@ -81,24 +81,24 @@ Public Class clsHTTP
             ' the URL unchanged.
             If parameter IsNot Nothing Then
                 For Each ln As String In parameter
-                    If tmpParamter = "" Then
-                        tmpParamter = "?" & ln
+                    If sQuery = "" Then
+                        sQuery = "?" & ln
                     Else
-                        tmpParamter &= "&" & ln
+                        sQuery &= "&" & ln
                     End If
                 Next
             End If
             sendProgress(0, 100, "Verbinden mit" & sUrl)
-            File = WS.OpenRead(sUrl & tmpParamter)
+            responseStream = WS.OpenRead(sUrl & sQuery)
             sendProgress(0, 100, "ermittel Daten....")
             Do
-                count = File.Read(b, 0, 1024)
+                count = responseStream.Read(b, 0, 1024)
                 If FileContent Is Nothing Then FileContent = New ArrayList
                 If count > 0 Then FileContent.Add(byteToString(b).Substring(0, count))
                 pos += count
                 ' If Length throws, max keeps its previous value, which is 0 before any success.
                 Try
-                    max = CInt(File.Length)
+                    max = CInt(responseStream.Length)
                 Catch ex As Exception
 
                 End Try
@@ -132,35 +132,35 @@ Public Class clsHTTP
         Catch ex As Exception
             Throw ex
         Finally
-            If File IsNot Nothing Then File.Close()
+            If responseStream IsNot Nothing Then responseStream.Close()
             WS.Dispose()
             WS = Nothing
-            File = Nothing
+            responseStream = Nothing
         End Try
     End Function
 
 
     <System.ComponentModel.Description("Auslesen einer Website"), System.ComponentModel.Category("HTTP")> _
     Public Function GetHTTPSite(ByVal sUrl As String, ByVal parameter As ArrayList) As String
-        Dim tmpParamter As String = ""
-        Dim File As System.IO.Stream
+        Dim sQuery As String = ""
+        Dim responseStream As System.IO.Stream
         Dim FileContent As String = ""
         Try
             sendProgress(0, 100, "Bereite Verbindung vor.. " & sUrl)
             If parameter IsNot Nothing Then
                 For Each ln As String In parameter
-                    If tmpParamter = "" Then
-                        tmpParamter = "?" & ln
+                    If sQuery = "" Then
+                        sQuery = "?" & ln
                     Else
-                        tmpParamter &= "&" & ln
+                        sQuery &= "&" & ln
                     End If
                 Next
             End If
             ' Progress here moves in fixed steps (0, 25, 50, 100) because the body is read in one
             ' call.
             sendProgress(25, 100, "Aufrufen der Seite " & sUrl)
-            File = WebRequest.Create(sUrl & tmpParamter).GetResponse.GetResponseStream
-            Dim sr As New IO.StreamReader(File)
+            responseStream = WebRequest.Create(sUrl & sQuery).GetResponse.GetResponseStream
+            Dim sr As New IO.StreamReader(responseStream)
             sendProgress(50, 100, "Laden der Seite " & sUrl)
             FileContent = sr.ReadToEnd
             sr.Close()
@@ -171,7 +171,7 @@ Public Class clsHTTP
         Catch ex As Exception
             Throw ex
         Finally
-            File = Nothing
+            responseStream = Nothing
         End Try
     End Function
 
