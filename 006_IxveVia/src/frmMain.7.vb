@@ -190,7 +190,7 @@ Partial Public Class frmMain
         Dim result As String = ""
         ' On this kind of system, %programfiles% and %sys% map to the X86 and X64 folders instead
         ' of the plain ones.
-        If clsWindows.Is46BSystem() Then
+        If clsWindows.Is64BitSystem() Then
             RegularPath = RegularPath.Replace("%programfiles%", clsPath.ProgrammFilesX86)
         Else
             RegularPath = RegularPath.Replace("%programfiles%", clsPath.ProgrammFiles)
@@ -200,7 +200,7 @@ Partial Public Class frmMain
         RegularPath = RegularPath.Replace("%commonapp%", clsPath.GemeinsameAnwendungsdaten)
         RegularPath = RegularPath.Replace("%commondoc%", clsPath.GemeinsameDokumente)
         RegularPath = RegularPath.Replace("%commonprogapp%", clsPath.GemeinsameProgrammdateien)
-        If clsWindows.Is46BSystem() Then
+        If clsWindows.Is64BitSystem() Then
             RegularPath = RegularPath.Replace("%sys%", clsPath.SystemOrdnerX64)
         Else
             RegularPath = RegularPath.Replace("%sys%", clsPath.SystemOrdner)

@@ -67,7 +67,7 @@ Public Module Szenario
     End Function
 
     Private Function Programme() As String
-        Return If(clsWindows.Is46BSystem, clsPath.ProgrammFilesX86, clsPath.ProgrammFiles)
+        Return If(clsWindows.Is64BitSystem, clsPath.ProgrammFilesX86, clsPath.ProgrammFiles)
     End Function
 
     ''' <summary>Opens the wizard on step 0, once the Windows update check has reported.</summary>

@@ -46,7 +46,7 @@ Public Class clsWindows
     ''' <summary>
     ''' True auf einem 64-Bit Betriebssystem
     ''' </summary>
-    Public Shared Function Is46BSystem() As Boolean
+    Public Shared Function Is64BitSystem() As Boolean
         Return Environment.Is64BitOperatingSystem
     End Function
 
