@@ -117,11 +117,11 @@ Namespace Burner
         End Function
 
         Private Function Adresse() As String
-            If IstAbbild() Then Return Q("stdio:" & mstrRecorder)
-            Return Q(mstrRecorder)
+            If IstAbbild() Then Return InAnfuehrungszeichen("stdio:" & mstrRecorder)
+            Return InAnfuehrungszeichen(mstrRecorder)
         End Function
 
-        Private Shared Function Q(ByVal str As String) As String
+        Private Shared Function InAnfuehrungszeichen(ByVal str As String) As String
             Return """" & str.Replace("""", "\""") & """"
         End Function
 
@@ -168,7 +168,7 @@ Namespace Burner
 
             Dim strArgs As String = "-abort_on FAILURE -dev " & Adresse() & " -close " & If(mblnFinalizeDisc, "on", "off")
             For Each arDatei As String() In marFiles
-                strArgs &= " -map " & Q(arDatei(0)) & " " & Q(arDatei(1))
+                strArgs &= " -map " & InAnfuehrungszeichen(arDatei(0)) & " " & InAnfuehrungszeichen(arDatei(1))
             Next
             strArgs &= " -commit"
 
