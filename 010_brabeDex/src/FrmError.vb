@@ -10,7 +10,7 @@ Public Class frmError
     ''' </summary>
     Private WithEvents moErrorHandler As clsErrorHandler = Nothing
 
-    Private Const BUTTENWIDTH As Integer = 75
+    Private Const BUTTONWIDTH As Integer = 75
     Private Const BUTTONHEIGHT As Integer = 23
     Private _Result As MsgBoxResult
     Private mWELROLORLink As String = "http://faq.example"
@@ -78,14 +78,14 @@ Public Class frmError
                     buttoncount = 3
                     ' This is the total width of the button row plus 15 pixels between buttons,
                     ' e.g. 1 button = 75 and 2 buttons = 165.
-                    ButtonsWidth = buttoncount * BUTTENWIDTH + (buttoncount - 1) * 15
+                    ButtonsWidth = buttoncount * BUTTONWIDTH + (buttoncount - 1) * 15
 
                     oButton = New Button
                     oButton.DialogResult = Windows.Forms.DialogResult.Abort
                     oButton.Text = "Abbruch"
                     oButton.Tag = MsgBoxResult.Abort
                     oButton.Top = 6
-                    oButton.Width = BUTTENWIDTH
+                    oButton.Width = BUTTONWIDTH
                     oButton.Height = BUTTONHEIGHT
                     ' For three buttons, ButtonsWidth = 3*75 + 2*15 = 255 and the step is 255/3 =
                     ' 85, so 75-wide buttons sit 85 apart with a 10-pixel gap. The first right
@@ -100,7 +100,7 @@ Public Class frmError
                     oButton.Text = "wiederholen"
                     oButton.Tag = MsgBoxResult.Retry
                     oButton.Top = 6
-                    oButton.Width = BUTTENWIDTH
+                    oButton.Width = BUTTONWIDTH
                     oButton.Height = BUTTONHEIGHT
                     oButton.Left = (Me.Width / 2 - oButton.Width) + (ButtonsWidth / buttoncount) * 1
                     AddHandler oButton.Click, AddressOf buttonclick
@@ -111,7 +111,7 @@ Public Class frmError
                     oButton.Text = "Ignorieren"
                     oButton.Tag = MsgBoxResult.Ignore
                     oButton.Top = 6
-                    oButton.Width = BUTTENWIDTH
+                    oButton.Width = BUTTONWIDTH
                     oButton.Height = BUTTONHEIGHT
                     oButton.Left = (Me.Width / 2 - oButton.Width) + (ButtonsWidth / buttoncount) * 2
                     AddHandler oButton.Click, AddressOf buttonclick
@@ -119,14 +119,14 @@ Public Class frmError
 
                 Case MsgBoxStyle.OkOnly
                     buttoncount = 1
-                    ButtonsWidth = buttoncount * BUTTENWIDTH + (buttoncount - 1) * 15
+                    ButtonsWidth = buttoncount * BUTTONWIDTH + (buttoncount - 1) * 15
 
                     oButton = New Button
                     oButton.DialogResult = Windows.Forms.DialogResult.OK
                     oButton.Text = "OK"
                     oButton.Tag = MsgBoxResult.Ok
                     oButton.Top = 6
-                    oButton.Width = BUTTENWIDTH
+                    oButton.Width = BUTTONWIDTH
                     oButton.Height = BUTTONHEIGHT
                     oButton.Left = (Me.Width / 2 - oButton.Width) + (ButtonsWidth / buttoncount) * 0
                     AddHandler oButton.Click, AddressOf buttonclick
@@ -134,14 +134,14 @@ Public Class frmError
 
                 Case MsgBoxStyle.YesNo
                     buttoncount = 2
-                    ButtonsWidth = buttoncount * BUTTENWIDTH + (buttoncount - 1) * 15
+                    ButtonsWidth = buttoncount * BUTTONWIDTH + (buttoncount - 1) * 15
 
                     oButton = New Button
                     oButton.DialogResult = Windows.Forms.DialogResult.Yes
                     oButton.Text = "Ja"
                     oButton.Tag = MsgBoxResult.Yes
                     oButton.Top = 6
-                    oButton.Width = BUTTENWIDTH
+                    oButton.Width = BUTTONWIDTH
                     oButton.Height = BUTTONHEIGHT
                     oButton.Left = (Me.Width / 2 - oButton.Width) + (ButtonsWidth / buttoncount) * 0
                     AddHandler oButton.Click, AddressOf buttonclick
@@ -152,7 +152,7 @@ Public Class frmError
                     oButton.Text = "Nein"
                     oButton.Tag = MsgBoxResult.No
                     oButton.Top = 6
-                    oButton.Width = BUTTENWIDTH
+                    oButton.Width = BUTTONWIDTH
                     oButton.Height = BUTTONHEIGHT
                     oButton.Left = (Me.Width / 2 - oButton.Width) + (ButtonsWidth / buttoncount) * 1
                     AddHandler oButton.Click, AddressOf buttonclick
