@@ -45,8 +45,7 @@ Public Class clsErrorHandler
         mstrExe = Application.ExecutablePath
         mstrKomplett = ex.ToString
 
-        Dim frm As New frmError(Me)
-        Return frm.ShowError(mstrText, mlngErr, mstrFunktion, mstrModul, mstrExe, style, parent)
+        Return New frmError(Me).ShowError(mstrText, mlngErr, mstrFunktion, mstrModul, mstrExe, style, parent)
     End Function
 
     ''' <summary>
