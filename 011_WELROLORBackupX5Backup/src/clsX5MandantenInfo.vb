@@ -765,7 +765,7 @@ Public Class clsX5MandantenInfo
                 'Hostname ist eine IPv4
                 If Not System.Net.IPAddress.Loopback.ToString = hostname Then
                     For Each entry In WELROLOR.Network.clsNetwork.GetHostsAdresses
-                        If hostname = DirectCast(entry, System.Net.IPAddress).ToString Then
+                        If hostname = entry.ToString Then
                             returnValue = True
                         End If
                     Next
@@ -774,7 +774,7 @@ Public Class clsX5MandantenInfo
                 End If
             Else
                 'IPv6? or hostname
-                If hostname.ToLower.Contains(WELROLOR.Network.clsNetwork.GetHostName.ToLower) Or hostname.ToLower.ToLower.Contains("localhost") Then
+                If hostname.ToLower.Contains(WELROLOR.Network.clsNetwork.GetHostName.ToLower) Or hostname.ToLower.Contains("localhost") Then
                     returnValue = True
                 End If
             End If
