@@ -284,7 +284,6 @@ Public Class clsX5MandantenInfo
         Dim sDBName As String = "X5"
         Dim oWelrolorMandant
         Dim oWelrolorMandantenDaten
-        Dim bExistDB As Boolean = False
         Dim result As String = ""
         Try
             ' Only the side effect matters here. The check registers a test client and throws on
@@ -384,7 +383,6 @@ Public Class clsX5MandantenInfo
 
         Dim oMandant, omandantdaten As Object
         Dim bOK As Boolean = False
-        Dim result As enmMandantVerify = enmMandantVerify.Failure
         Try
             oMandant = CreateObject("TD_Mandant.clsMandantenDialog")
             omandantdaten = CreateObject("TD_Mandant.clsMandantenDaten")
@@ -629,8 +627,6 @@ Public Class clsX5MandantenInfo
                 Dim ifs As System.IO.FileInfo
                 If spath.Length Then
                     ifs = New System.IO.FileInfo(spath)
-                    Dim idir As System.IO.DirectoryInfo
-                    idir = ifs.Directory
                     ' For example, "D:\SQL\DATA\X5_Muster.mdf" gives "D:\SQL\backup". That folder
                     ' must exist, or code 102210001 is thrown.
                     If Not ifs.Directory.Parent Is Nothing Then
