@@ -721,13 +721,13 @@ Public Class clsX5MandantenInfo
     End Function
     <Description("Prüft ob der Printserverordner erreichbar ist")>
     Private Shared Function CheckPrintserver(ByVal sPrintserverPath As String) As Boolean
-        Dim bool As Boolean = False
+        Dim returnValue As Boolean = False
         Try
             AddError("Prüfe Printserverpfad '" & sPrintserverPath & "'")
             ' Directory.Exists returns False rather than throwing for an empty or malformed path,
             ' so the "not found" text also gives False here.
             If IO.Directory.Exists(sPrintserverPath) Then
-                bool = True
+                returnValue = True
             Else
                 AddError("Printserverpfad nicht erreichbar ('" & sPrintserverPath & "')")
             End If
@@ -738,7 +738,7 @@ Public Class clsX5MandantenInfo
             AddError(ex.Message)
             AddError("Trace: " & ex.StackTrace)
         End Try
-        Return bool
+        Return returnValue
     End Function
     <Description("Prüfen ob genannter SQL Server Local ist")>
     Private Shared Function CheckSQLServer(ByVal sSQLServer As String) As Boolean
