@@ -284,7 +284,6 @@ Public Class clsX5MandantenInfo
         Dim sDBName As String = "X5"
         Dim oWelrolorMandant
         Dim oWelrolorMandantenDaten
-        Dim bExistDB As Boolean = False
         Dim result As String = ""
         Try
             ' Only the side effect matters here. The check registers a test client and throws on
@@ -384,7 +383,6 @@ Public Class clsX5MandantenInfo
 
         Dim oMandant, omandantdaten As Object
         Dim bOK As Boolean = False
-        Dim result As enmMandantVerify = enmMandantVerify.Failure
         Try
             oMandant = CreateObject("TD_Mandant.clsMandantenDialog")
             omandantdaten = CreateObject("TD_Mandant.clsMandantenDaten")
@@ -629,8 +627,6 @@ Public Class clsX5MandantenInfo
                 Dim ifs As System.IO.FileInfo
                 If spath.Length Then
                     ifs = New System.IO.FileInfo(spath)
-                    Dim idir As System.IO.DirectoryInfo
-                    idir = ifs.Directory
                     ' For example, "D:\SQL\DATA\X5_Muster.mdf" gives "D:\SQL\backup". That folder
                     ' must exist, or code 102210001 is thrown.
                     If Not ifs.Directory.Parent Is Nothing Then
@@ -725,13 +721,13 @@ Public Class clsX5MandantenInfo
     End Function
     <Description("Prüft ob der Printserverordner erreichbar ist")>
     Private Shared Function CheckPrintserver(ByVal sPrintserverPath As String) As Boolean
-        Dim bool As Boolean = False
+        Dim returnValue As Boolean = False
         Try
             AddError("Prüfe Printserverpfad '" & sPrintserverPath & "'")
             ' Directory.Exists returns False rather than throwing for an empty or malformed path,
             ' so the "not found" text also gives False here.
             If IO.Directory.Exists(sPrintserverPath) Then
-                bool = True
+                returnValue = True
             Else
                 AddError("Printserverpfad nicht erreichbar ('" & sPrintserverPath & "')")
             End If
@@ -742,7 +738,7 @@ Public Class clsX5MandantenInfo
             AddError(ex.Message)
             AddError("Trace: " & ex.StackTrace)
         End Try
-        Return bool
+        Return returnValue
     End Function
     <Description("Prüfen ob genannter SQL Server Local ist")>
     Private Shared Function CheckSQLServer(ByVal sSQLServer As String) As Boolean
@@ -765,7 +761,7 @@ Public Class clsX5MandantenInfo
                 'Hostname ist eine IPv4
                 If Not System.Net.IPAddress.Loopback.ToString = hostname Then
                     For Each entry In WELROLOR.Network.clsNetwork.GetHostsAdresses
-                        If hostname = DirectCast(entry, System.Net.IPAddress).ToString Then
+                        If hostname = entry.ToString Then
                             returnValue = True
                         End If
                     Next
@@ -774,7 +770,7 @@ Public Class clsX5MandantenInfo
                 End If
             Else
                 'IPv6? or hostname
-                If hostname.ToLower.Contains(WELROLOR.Network.clsNetwork.GetHostName.ToLower) Or hostname.ToLower.ToLower.Contains("localhost") Then
+                If hostname.ToLower.Contains(WELROLOR.Network.clsNetwork.GetHostName.ToLower) Or hostname.ToLower.Contains("localhost") Then
                     returnValue = True
                 End If
             End If
