@@ -1,7 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.Data
-Imports System.Windows
-
 Public Class clsLanguage
 
     ''' <summary>

@@ -1,4 +1,3 @@
-Imports System.Data
 Friend Class clsLanguageEditor
 	Public Event LanguageHasChanged()
 	Private mstrLanguagePath As String = ""

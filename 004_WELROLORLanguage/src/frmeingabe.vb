@@ -1,5 +1,3 @@
-Imports System.Data
-
 Friend Class frmEingabe
 	Private odt As Data.DataTable
 
