@@ -87,8 +87,6 @@ Class frmLanguageEditorlinux
                 If mlngAktualRow <> -1 Then
                     moEditor.LanguageTable.Rows(mlngAktualRow).Item(0) = txtstandart.Text
                     moEditor.LanguageTable.Rows(mlngAktualRow).Item(1) = txtUebersetzt.Text
-                    moEditor.LanguageTable.Rows(mlngAktualRow).Item(0) = txtstandart.Text
-                    moEditor.LanguageTable.Rows(mlngAktualRow).Item(1) = txtUebersetzt.Text
                     cmdrowSave.Enabled = True
                     mblnChanged = True
 
