@@ -127,20 +127,13 @@ Public Class Form1
     Private Function CheckProgramm(ByVal Programmname As String, ByVal Datei As String _
                             , ByVal minMajor As Integer, ByVal minMinor As Integer, ByVal minPrivate As Integer) As eFileState
         Dim f As System.IO.FileInfo = Nothing
-        Dim bFolder_Exist, bFile_Exist As Boolean
-        Dim sFile, sFolder As String
         Dim eState As eFileState = eFileState.NichtVorhanden
         Dim VersionInfo As FileVersionInfo
 
-        bFolder_Exist = False
-        bFile_Exist = False
-
         Try
 
-            sFile = Datei
-            f = New System.IO.FileInfo(sFile)
+            f = New System.IO.FileInfo(Datei)
             If f.Exists Then
-                bFile_Exist = True
                 VersionInfo = FileVersionInfo.GetVersionInfo(f.FullName)
                 ' Major, minor and private part are compared in that order; a later part counts
                 ' only when the earlier ones equal the minimum. With 3,0,510, versions 3.0.509
