@@ -1,5 +1,3 @@
-Imports System
-Imports System.Data
 Class frmLanguageEditorlinux
 
 
@@ -87,8 +85,6 @@ Class frmLanguageEditorlinux
         If mlngAktualRow <= moEditor.LanguageTable.Rows.Count Then
             If mlngAktualRow <> moEditor.LanguageTable.Rows.Count Then
                 If mlngAktualRow <> -1 Then
-                    moEditor.LanguageTable.Rows(mlngAktualRow).Item(0) = txtstandart.Text
-                    moEditor.LanguageTable.Rows(mlngAktualRow).Item(1) = txtUebersetzt.Text
                     moEditor.LanguageTable.Rows(mlngAktualRow).Item(0) = txtstandart.Text
                     moEditor.LanguageTable.Rows(mlngAktualRow).Item(1) = txtUebersetzt.Text
                     cmdrowSave.Enabled = True
