@@ -1,5 +1,4 @@
 Imports System.Runtime.InteropServices
-Imports WinUpdate
 Imports WELROLOR.WindowsUpdate
 Public Class CheckWinUpdates
 

@@ -1,5 +1,4 @@
 Imports WELROLOR.Language
-Imports WELROLOR.Terratools
 
 
 Partial Public Class frmMain

@@ -1,5 +1,3 @@
-Imports WELROLOR.Assistent
-Imports WELROLOR.Lic.X5Lic
 Imports WELROLOR.Network.clsNetwork
 Imports System.Net.NetworkInformation
 Imports System.IO

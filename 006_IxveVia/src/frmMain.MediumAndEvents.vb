@@ -1,9 +1,7 @@
 Imports System.IO
 Imports System.Xml
 Imports System.Runtime.InteropServices
-Imports WELROLOR.Installer
 Imports WELROLOR.Tools
-Imports WELROLOR.FeatureControl
 Imports WELROLOR
 Imports WELROLOR.Network
 

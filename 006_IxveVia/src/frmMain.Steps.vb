@@ -1,15 +1,10 @@
 Option Strict Off
 Option Explicit On
 
-Imports tdTools
 Imports WELROLOR.Lizenz
-Imports tdNetwork
 Imports System.IO
-Imports tdLanguage
 Imports WELROLOR.Tools
-Imports tdLic
 Imports tdAssistent
-Imports tdRegistry
 Imports System.Threading
 Imports WELROLOR
 Partial Public Class frmMain

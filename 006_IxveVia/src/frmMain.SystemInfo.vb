@@ -1,7 +1,3 @@
-Imports tdAssistent.Path
-Imports tdRegistry.Registry
-Imports tdTerratools.Terratools
-Imports tdLanguage.Languages
 Imports System.IO
 
 Partial Public Class frmMain
