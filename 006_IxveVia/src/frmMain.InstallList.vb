@@ -462,9 +462,6 @@ Partial Public Class frmMain
         Else
             enWindowsVersion = eWindowsVersion.Old
         End If
-        Dim strVersString As String = os.VersionString
-        Dim strSPString As String = os.ServicePack
-
         Return enWindowsVersion
     End Function
 

@@ -71,7 +71,7 @@ Partial Public Class frmMain
                 End If
 
                 If mbWebPack And dtw.Item("progid") = 36 Then
-                    newRow.Item("parameter") = Convert.ToString(" /Q /CONFIGURATIONFILE=""" & strTempInstalldir & "\SQLEXPR_x86_DEU.ini"" /instancename=""TERRAX5"" /sapwd=""CHANGE_ME""").Replace("\\", "\")
+                    newRow.Item("parameter") = (" /Q /CONFIGURATIONFILE=""" & strTempInstalldir & "\SQLEXPR_x86_DEU.ini"" /instancename=""TERRAX5"" /sapwd=""CHANGE_ME""").Replace("\\", "\")
                 End If
                 If mbWebPack And dtw.Item("progid") = 36 Then
 

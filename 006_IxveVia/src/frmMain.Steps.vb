@@ -307,7 +307,6 @@ Partial Public Class frmMain
                 strInetFiledat = strInetFiledat & strInet
             Next
 
-            Dim dsAllMessages As New DataSet
             Dim swMessageSource As New StreamWriter(strTemp)
             swMessageSource.Write(strInetFiledat)
             swMessageSource.Close()

@@ -577,13 +577,10 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function CheckSQLServerVerbindung(ByVal sSQLServer As String, ByVal sSQLUser As String, ByVal sSQLPW As String, Optional ByVal sCatalog As String = "", Optional ByVal bTrusted As Boolean = False) As Boolean
         Dim conn As SqlConnection = Nothing
-        Dim b As Boolean = False
         Try
             conn = OpenSQLServer(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted, False)
 
-            b = conn.State = ConnectionState.Open
-
-            Return b
+            Return conn.State = ConnectionState.Open
         Catch ex As Exception
             Throw New Exception(moLanguage.Translatetext("NoSQLConnection") & vbNewLine & ex.Message)
         Finally
@@ -604,12 +601,9 @@ Partial Public Class frmMain
     ''' exception.
     ''' </summary>
     Private Function OpenSQLServer(ByVal sSQLServer As String, ByVal sSQLUser As String, ByVal sSQLPW As String, Optional ByVal sCatalog As String = "", Optional ByVal bTrusted As Boolean = False, Optional ByVal noMessage As Boolean = True) As SqlClient.SqlConnection
-        Dim strConnection As String = ""
         Dim conndat As SqlClient.SqlConnection
 
-        strConnection = GetSQLConnectionstring(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted)
-
-        conndat = New SqlConnection(strConnection)
+        conndat = New SqlConnection(GetSQLConnectionstring(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted))
 
 
 
