@@ -177,7 +177,7 @@ Partial Public Class frmMain
                     If ldr.Item("Programmnameteil").ToString.Length <> 0 Then
                         ' Rows with a part name are indented by a tab under their program; rows
                         ' without one start a new program heading after a blank line.
-                        txtZusammenfassung.Text &= Convert.ToChar(9) & ldr.Item("Programmnameteil") & Environment.NewLine
+                        txtZusammenfassung.Text &= vbTab & ldr.Item("Programmnameteil") & Environment.NewLine
                     Else
                         txtZusammenfassung.Text &= Environment.NewLine
                         txtZusammenfassung.Text = txtZusammenfassung.Text & ldr.Item("Programmname") & Environment.NewLine
