@@ -12,7 +12,7 @@ Module Main
     End Sub
     <STAThread()> _
     Sub Run()
-        Dim tmp As New frmMain
+        Dim frmWizard As New frmMain
 
         Dim showInstall As Boolean = True
 
@@ -27,7 +27,7 @@ Module Main
         End If
 
         If Not showInstall = True Then
-            tmp.ShowDialog()
+            frmWizard.ShowDialog()
         Else
             Try
                 Process.Start(StartupPath() & "\install.exe")

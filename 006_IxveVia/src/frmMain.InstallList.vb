@@ -9,7 +9,7 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Private Function GetSQLConnectionstring(ByVal sSQLServer As String, ByVal sSQLUser As String, ByVal sSQLPW As String, ByVal sCatalog As String, ByVal bTrusted As Boolean) As String
-        Dim sVBSCode As String = ""
+        Dim sConnectionString As String = ""
         Dim sSQLString As String = "Data Source={sqlserver}; Initial Catalog={catalog}; User Id={sqluser};Password={password}"
         Dim sSQLTrustedString As String = "Data Source={sqlserver}; Database={catalog}; User Id={sqluser};Integrated Security=SSPI;"
 
@@ -34,14 +34,14 @@ Partial Public Class frmMain
         ' The trusted template has no {password} placeholder, so the password never reaches this
         ' string. Integrated Security=SSPI requests Windows authentication.
         If bTrusted Then
-            sVBSCode = sSQLTrustedString.Replace("{sqlserver}", sSQLServer).Replace("{sqluser}", sSQLUser).Replace("{password}", sSQLPW).Replace("{catalog}", sCatalog)
+            sConnectionString = sSQLTrustedString.Replace("{sqlserver}", sSQLServer).Replace("{sqluser}", sSQLUser).Replace("{password}", sSQLPW).Replace("{catalog}", sCatalog)
         Else
-            sVBSCode = sSQLString.Replace("{sqlserver}", sSQLServer) _
+            sConnectionString = sSQLString.Replace("{sqlserver}", sSQLServer) _
                      .Replace("{sqluser}", sSQLUser) _
                      .Replace("{password}", sSQLPW) _
                      .Replace("{catalog}", sCatalog)
         End If
-        Return sVBSCode
+        Return sConnectionString
     End Function
 
 

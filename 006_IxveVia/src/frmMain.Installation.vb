@@ -15,7 +15,7 @@ Partial Public Class frmMain
 
         Dim strTempInstalldir As String = WELROLOR.Tools.clsPath.Temp + "\WELROLORInstall"
         Dim strNewFilename As String = ""
-        Dim WF As WELROLOR.Network.clsHTTP
+        Dim oHTTP As WELROLOR.Network.clsHTTP
         Dim lastclock As Double
         Dim blInstallx5 As Boolean = False
         Dim blInstallSQL As Boolean = False
@@ -134,11 +134,11 @@ Partial Public Class frmMain
                     newRow.Item("Information") = "Download Installer..."
                     Try
                         dgvInstallation.Item("Status", i).Value = imgState.Images.Item(3)
-                        WF = New WELROLOR.Network.clsHTTP
-                        AddHandler WF.progress, AddressOf DownloadNotification
+                        oHTTP = New WELROLOR.Network.clsHTTP
+                        AddHandler oHTTP.progress, AddressOf DownloadNotification
                         strNewFilename = newRow.Item("installer").ToString.Replace(Main.StartupPath, "").Split("\")(newRow.Item("installer").ToString.Replace(Main.StartupPath, "").Split("\").Length - 1)
                         If Not System.IO.File.Exists(strTempInstalldir & "\" & strNewFilename) Then
-                            WF.DownloadviaHTTP("http://download.example/webinstallation/" & modtCD.Rows(0).Item(0) & "/" & newRow.Item("installer").ToString.Replace(Main.StartupPath, "").Replace("\", "/"), strNewFilename, strTempInstalldir)
+                            oHTTP.DownloadviaHTTP("http://download.example/webinstallation/" & modtCD.Rows(0).Item(0) & "/" & newRow.Item("installer").ToString.Replace(Main.StartupPath, "").Replace("\", "/"), strNewFilename, strTempInstalldir)
                         End If
                         dtb.Rows(j).Item("installer") = strTempInstalldir & "\" & strNewFilename
                         newRow.Item("Information") = "Download Beendet"

@@ -496,7 +496,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub Label13_Click(sender As Object, e As EventArgs) Handles lblEnd.Click
+    Private Sub lblEnd_Click(sender As Object, e As EventArgs) Handles lblEnd.Click
         If MsgBox(moLanguage.Translatetext("endtext"), MsgBoxStyle.YesNo, moLanguage.Translatetext("endheader")) = MsgBoxResult.Yes Then
             Application.Exit()
         End If
@@ -512,12 +512,12 @@ Partial Public Class frmMain
     Private Sub cmbLanguage_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbLanguage.SelectedIndexChanged
         ' The flag is set while the language changes, so a selection change raised during
         ' ChangeLanguage does not start a second change.
-        If Not Me._isDebugMode Then
+        If Not Me._isChangingLanguage Then
             ' Compares ignoring case, so reselecting the current language does nothing.
             If Not moLanguage.Language.ToLower = cmbLanguage.Text.ToLower Then
-                Me._isDebugMode = True
+                Me._isChangingLanguage = True
                 moLanguage.ChangeLanguage(cmbLanguage.Text)
-                Me._isDebugMode = False
+                Me._isChangingLanguage = False
 
             End If
         End If

@@ -51,7 +51,7 @@ Partial Public Class frmMain
     ''' reading and mandant checks, then 100.
     ''' </summary>
     Private Function Syscheck() As Boolean
-        Dim bError As Boolean = False
+        Dim bSQLServerInstalled As Boolean = False
 
         AddLog("Starte Systemcheck")
         prgSyscheck.Value = 20
@@ -79,11 +79,11 @@ Partial Public Class frmMain
                 Me.Refresh()
                 Application.DoEvents()
 
-                ' bError becomes True only when the SQL Server Express entry is marked installed,
-                ' and only then is the local server probed.
+                ' bSQLServerInstalled becomes True only when the SQL Server Express entry is marked
+                ' installed, and only then is the local server probed.
                 If rRow.Item("programname") = "MS SQL Server 2008 Express Edition" Then
                     If rRow.Item("isinstalled") Then
-                        bError = True
+                        bSQLServerInstalled = True
                     End If
                 End If
 
@@ -96,7 +96,7 @@ Partial Public Class frmMain
 
         ' Each fallback below runs when CheckSQLServerVerbindung throws, as it does for a rejected
         ' login.
-        If bError Then
+        If bSQLServerInstalled Then
 
             rowNew.Item("Komponente") = "Lokaler Microsoft SQL Server"
             Dim bVerbindung As Boolean = False

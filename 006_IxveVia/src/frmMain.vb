@@ -33,7 +33,7 @@ Partial Public Class frmMain
     Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
     Friend WithEvents cmdTools2 As System.Windows.Forms.Button
 
-    Private _isDebugMode As Boolean
+    Private _isChangingLanguage As Boolean
 
     Public Sub New()
         InitializeComponent()
