@@ -51,7 +51,7 @@ Partial Public Class frmMain
     ''' reading and mandant checks, then 100.
     ''' </summary>
     Private Function Syscheck() As Boolean
-        Dim bError As Boolean = False
+        Dim bSQLServerInstalled As Boolean = False
 
         AddLog("Starte Systemcheck")
         prgSyscheck.Value = 20
@@ -79,11 +79,11 @@ Partial Public Class frmMain
                 Me.Refresh()
                 Application.DoEvents()
 
-                ' bError becomes True only when the SQL Server Express entry is marked installed,
-                ' and only then is the local server probed.
+                ' bSQLServerInstalled becomes True only when the SQL Server Express entry is marked
+                ' installed, and only then is the local server probed.
                 If rRow.Item("programname") = "MS SQL Server 2008 Express Edition" Then
                     If rRow.Item("isinstalled") Then
-                        bError = True
+                        bSQLServerInstalled = True
                     End If
                 End If
 
@@ -96,7 +96,7 @@ Partial Public Class frmMain
 
         ' Each fallback below runs when CheckSQLServerVerbindung throws, as it does for a rejected
         ' login.
-        If bError Then
+        If bSQLServerInstalled Then
 
             rowNew.Item("Komponente") = "Lokaler Microsoft SQL Server"
             Dim bVerbindung As Boolean = False
@@ -577,13 +577,10 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function CheckSQLServerVerbindung(ByVal sSQLServer As String, ByVal sSQLUser As String, ByVal sSQLPW As String, Optional ByVal sCatalog As String = "", Optional ByVal bTrusted As Boolean = False) As Boolean
         Dim conn As SqlConnection = Nothing
-        Dim b As Boolean = False
         Try
             conn = OpenSQLServer(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted, False)
 
-            b = conn.State = ConnectionState.Open
-
-            Return b
+            Return conn.State = ConnectionState.Open
         Catch ex As Exception
             Throw New Exception(moLanguage.Translatetext("NoSQLConnection") & vbNewLine & ex.Message)
         Finally
@@ -604,12 +601,9 @@ Partial Public Class frmMain
     ''' exception.
     ''' </summary>
     Private Function OpenSQLServer(ByVal sSQLServer As String, ByVal sSQLUser As String, ByVal sSQLPW As String, Optional ByVal sCatalog As String = "", Optional ByVal bTrusted As Boolean = False, Optional ByVal noMessage As Boolean = True) As SqlClient.SqlConnection
-        Dim strConnection As String = ""
         Dim conndat As SqlClient.SqlConnection
 
-        strConnection = GetSQLConnectionstring(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted)
-
-        conndat = New SqlConnection(strConnection)
+        conndat = New SqlConnection(GetSQLConnectionstring(sSQLServer, sSQLUser, sSQLPW, sCatalog, bTrusted))
 
 
 

@@ -1,15 +1,10 @@
 Option Strict Off
 Option Explicit On
 
-Imports tdTools
 Imports WELROLOR.Lizenz
-Imports tdNetwork
 Imports System.IO
-Imports tdLanguage
 Imports WELROLOR.Tools
-Imports tdLic
 Imports tdAssistent
-Imports tdRegistry
 Imports System.Threading
 Imports WELROLOR
 Partial Public Class frmMain
@@ -182,7 +177,7 @@ Partial Public Class frmMain
                     If ldr.Item("Programmnameteil").ToString.Length <> 0 Then
                         ' Rows with a part name are indented by a tab under their program; rows
                         ' without one start a new program heading after a blank line.
-                        txtZusammenfassung.Text &= Convert.ToChar(9) & ldr.Item("Programmnameteil") & Environment.NewLine
+                        txtZusammenfassung.Text &= vbTab & ldr.Item("Programmnameteil") & Environment.NewLine
                     Else
                         txtZusammenfassung.Text &= Environment.NewLine
                         txtZusammenfassung.Text = txtZusammenfassung.Text & ldr.Item("Programmname") & Environment.NewLine
@@ -312,7 +307,6 @@ Partial Public Class frmMain
                 strInetFiledat = strInetFiledat & strInet
             Next
 
-            Dim dsAllMessages As New DataSet
             Dim swMessageSource As New StreamWriter(strTemp)
             swMessageSource.Write(strInetFiledat)
             swMessageSource.Close()
