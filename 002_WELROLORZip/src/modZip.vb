@@ -1,7 +1,6 @@
 #Region "Imports"
 Imports ICSharpCode.SharpZipLib.Core
 Imports ICSharpCode.SharpZipLib.Zip
-Imports ICSharpCode.SharpZipLib.Checksums
 #End Region
 
 Module modZip
