@@ -219,17 +219,17 @@ Public Class clsZip
                     If Not mstrZipFile = "" Then
                         Success = Compress(marFiles, mstrZipFile)
                     Else
-                        AddLog("ERR: " & 101400000004)
-                        Throw New Exception("Es wurde keine Zieldatei angegeben!", New Exception(101400000004))
+                        AddLog("ERR: " & ZIP_ERR_NO_COMPRESSED_FILE)
+                        Throw New Exception("Es wurde keine Zieldatei angegeben!", New Exception(ZIP_ERR_NO_COMPRESSED_FILE))
                     End If
                 Else
-                    AddLog("ERR: " & 101400000003)
-                    Throw New Exception("Es wurden keine Dateien zum Komprimieren angegeben!", New Exception(101400000003))
+                    AddLog("ERR: " & ZIP_ERR_NO_FILES_TO_COMPRESS)
+                    Throw New Exception("Es wurden keine Dateien zum Komprimieren angegeben!", New Exception(ZIP_ERR_NO_FILES_TO_COMPRESS))
                 End If
             Else
 
-                AddLog("ERR: " & 101400000003)
-                Throw New Exception("Es wurden keine Dateien zum Komprimieren angegeben!", New Exception(101400000003))
+                AddLog("ERR: " & ZIP_ERR_NO_FILES_TO_COMPRESS)
+                Throw New Exception("Es wurden keine Dateien zum Komprimieren angegeben!", New Exception(ZIP_ERR_NO_FILES_TO_COMPRESS))
             End If
 
         Catch ex As Exception
@@ -248,12 +248,12 @@ Public Class clsZip
                 If Destinationfolder.Length Then
                     Success = DeCompress(mstrZipFile, Destinationfolder)
                 Else
-                    AddLog("ERR: " & 101400000005)
-                    Throw New Exception("Es wurde keine Zieldatei angegeben!", New Exception(101400000004))
+                    AddLog("ERR: " & ZIP_ERR_NO_DIRECTORY)
+                    Throw New Exception("Es wurde keine Zieldatei angegeben!", New Exception(ZIP_ERR_NO_COMPRESSED_FILE))
                 End If
             Else
-                AddLog("ERR: " & 101400000004)
-                Throw New Exception("Es wurde keine Zieldatei angegeben!", New Exception(101400000004))
+                AddLog("ERR: " & ZIP_ERR_NO_COMPRESSED_FILE)
+                Throw New Exception("Es wurde keine Zieldatei angegeben!", New Exception(ZIP_ERR_NO_COMPRESSED_FILE))
             End If
         Catch ex As Exception
             AddLog("ERR: " & ex.Message)
@@ -288,14 +288,14 @@ Public Class clsZip
             ' existing archive is deleted. Only Abort stops the run. Any other answer goes on, and
             ' File.Create below replaces the existing file anyway.
             If IO.File.Exists(ZipFile) Then
-                AddLog(101400000001 & ": " & ZipFile)
-                RaiseEvent Message(ZipFile, 101400000001, UserResponse) '"Datei bereits vorhanden, soll archiv überschrieben werden?")
+                AddLog(ZIP_ERR_FILE_EXIST & ": " & ZipFile)
+                RaiseEvent Message(ZipFile, ZIP_ERR_FILE_EXIST, UserResponse) '"Datei bereits vorhanden, soll archiv überschrieben werden?")
 
                 AddLog("    -->User: " & UserResponse)
                 If UserResponse = eZipUserResponse.Abort Then
                     mblnAbort = True
                 ElseIf UserResponse = eZipUserResponse.Yes Then
-                    AddLog("    -->" & 101400000001 & " Try to Delete: " & ZipFile)
+                    AddLog("    -->" & ZIP_ERR_FILE_EXIST & " Try to Delete: " & ZipFile)
                     IO.File.Delete(ZipFile)
                 End If
             Else
@@ -316,7 +316,7 @@ Public Class clsZip
                 ' archive file has already been created.
                 If mblnAbort Then
                     'Userabbruch
-                    AddLog("  ->User: " & 101400000006)
+                    AddLog("  ->User: " & ZIP_USER_ABORT)
                     Exit Function
                 End If
 
@@ -338,7 +338,7 @@ Public Class clsZip
 
                         If mblnAbort Then
                             'Userabbruch
-                            AddLog("->User: " & 101400000006)
+                            AddLog("->User: " & ZIP_USER_ABORT)
                             ' Exit Function inside Try still runs Finally. With mblnAbort set,
                             ' Finally only logs and raises no EndProgress.
                             Exit Function
@@ -528,9 +528,9 @@ Public Class clsZip
                         ' Conflicts are checked where the entry is written, with its folder in the
                         ' archive below DestinationFolder.
                         If IO.File.Exists(DestinationFolder & "\" & Zentry.Name) Then
-                            AddLog("-- " & 101400000001 & ":" & DestinationFolder & "\" & Zentry.Name)
+                            AddLog("-- " & ZIP_ERR_FILE_EXIST & ":" & DestinationFolder & "\" & Zentry.Name)
                             If Not (UserRespnoseAllFiles = eZipUserResponse.Abort_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.No_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Retry_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Yes_AllFiles) Then
-                                RaiseEvent Message(Zentry.Name, 101400000001, UserRespnoseAllFiles) '"Datei bereits vorhanden, soll diese Überschrieben werden?")
+                                RaiseEvent Message(Zentry.Name, ZIP_ERR_FILE_EXIST, UserRespnoseAllFiles) '"Datei bereits vorhanden, soll diese Überschrieben werden?")
 
                             End If
                             AddLog("->User: " & UserRespnoseAllFiles & "(" & DestinationFolder & "\" & Zentry.Name & ")")
@@ -585,7 +585,7 @@ Public Class clsZip
                         ' Entries whose resolved path falls outside the destination, for example
                         ' "..\x.txt", are skipped and logged instead of written.
                         If Not IsInsideFolder(DestinationFolder, DestinationFolder & "\" & Zentry.Name) Then
-                            AddLog(101410000008 & ":" & Zentry.Name)
+                            AddLog(ZIP_ERR_ITEM_UNKNOWN & ":" & Zentry.Name)
                         ElseIf Zentry.IsDirectory Then
                             IO.Directory.CreateDirectory(DestinationFolder & "\" & Zentry.Name)
                         ElseIf Not FileNotToDecomress Is Nothing AndAlso FileNotToDecomress.Contains(Zentry.Name) Then
@@ -599,22 +599,22 @@ Public Class clsZip
                                 Throw ex
                             End Try
                         Else
-                            AddLog(101410000008 & ":" & Zentry.Name)
+                            AddLog(ZIP_ERR_ITEM_UNKNOWN & ":" & Zentry.Name)
 
                         End If
                         lngZipEntryCompressSizeSize += Zentry.CompressedSize
                     Next
                     Success = True
                 Else
-                    AddLog(101400000002 & ":" & Zipfile)
+                    AddLog(ZIP_ERR_FILE_DONT_EXIST & ":" & Zipfile)
                     If mblnShowFailure Then
-                        Throw New Exception("Datei nicht vorhanden (" & Zipfile & ")", New Exception(101400000002))
+                        Throw New Exception("Datei nicht vorhanden (" & Zipfile & ")", New Exception(ZIP_ERR_FILE_DONT_EXIST))
                     End If
                 End If
             Else
-                AddLog(101400000002 & ":" & Zipfile)
+                AddLog(ZIP_ERR_FILE_DONT_EXIST & ":" & Zipfile)
                 If mblnShowFailure Then
-                    Throw New Exception("Datei nicht vorhanden (" & Zipfile & ")", New Exception(101400000002))
+                    Throw New Exception("Datei nicht vorhanden (" & Zipfile & ")", New Exception(ZIP_ERR_FILE_DONT_EXIST))
                 End If
             End If
         Catch ex As Exception
@@ -693,9 +693,9 @@ Public Class clsZip
 
                                     AddLog("-" & Destinationfolder & "\" & fiZipEntry.Name)
                                     If IO.File.Exists(Destinationfolder & "\" & Zentry.Name) Then
-                                        AddLog("-- " & 101400000001 & ":" & Destinationfolder & "\" & Zentry.Name)
+                                        AddLog("-- " & ZIP_ERR_FILE_EXIST & ":" & Destinationfolder & "\" & Zentry.Name)
                                         If Not (UserRespnoseAllFiles = eZipUserResponse.Abort_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.No_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Retry_AllFiles Or UserRespnoseAllFiles = eZipUserResponse.Yes_AllFiles) Then
-                                            RaiseEvent Message(Zentry.Name, 101400000001, UserRespnoseAllFiles) '"Datei bereits vorhanden, soll diese Überschrieben werden?")
+                                            RaiseEvent Message(Zentry.Name, ZIP_ERR_FILE_EXIST, UserRespnoseAllFiles) '"Datei bereits vorhanden, soll diese Überschrieben werden?")
 
                                         End If
                                         AddLog("->User: " & UserRespnoseAllFiles & "(" & Destinationfolder & "\" & Zentry.Name & ")")
@@ -748,24 +748,24 @@ Public Class clsZip
                                     ElseIf IsInsideFolder(Destinationfolder, Destinationfolder & "\" & Zentry.Name) Then
                                         fastz.ExtractZip(Zipfile, New IO.FileInfo(Destinationfolder & "\" & info.Name).Directory.ToString, ExactEntryFilter(Zentry.Name))
                                     Else
-                                        AddLog(101410000008 & ":" & Zentry.Name)
+                                        AddLog(ZIP_ERR_ITEM_UNKNOWN & ":" & Zentry.Name)
                                     End If
                                     lngZipEntryCompressSizeSize += Zentry.CompressedSize
                                 End If
                             Next
                             Success = True
                         Else
-                            AddLog(101400000002 & ":" & Zipfile)
+                            AddLog(ZIP_ERR_FILE_DONT_EXIST & ":" & Zipfile)
                         End If
                     Else
-                        AddLog(101400000002 & ":" & Zipfile)
+                        AddLog(ZIP_ERR_FILE_DONT_EXIST & ":" & Zipfile)
                     End If
                 Else
-                    AddLog(101400000007 & ":" & Zipfile)
+                    AddLog(ZIP_ERR_NO_FILES_TO_DECOMPRESS & ":" & Zipfile)
                 End If
 
             Else
-                AddLog(101400000007 & ":" & Zipfile)
+                AddLog(ZIP_ERR_NO_FILES_TO_DECOMPRESS & ":" & Zipfile)
             End If
         Catch ex As Exception
             AddLog("ERR: " & ex.Message)
@@ -814,9 +814,9 @@ Public Class clsZip
                         Size += filinfo.Length
                     Else
                         If mblnShowFailure Then
-                            AddLog(101400000002 & ": " & File)
+                            AddLog(ZIP_ERR_FILE_DONT_EXIST & ": " & File)
                             If Not UserResponse = eZipUserResponse.Yes_AllFiles Then
-                                RaiseEvent Message(File, 101400000002, UserResponse)
+                                RaiseEvent Message(File, ZIP_ERR_FILE_DONT_EXIST, UserResponse)
                                 If UserResponse = eZipUserResponse.Abort Or UserResponse = eZipUserResponse.No Then
                                     mblnAbort = True
                                 End If
@@ -860,11 +860,11 @@ Public Class clsZip
                     Next
                     Success = eZipSucces.Succesful
                 Else
-                    AddLog(101400000002 & ":" & Zipfile)
+                    AddLog(ZIP_ERR_FILE_DONT_EXIST & ":" & Zipfile)
                     Success = eZipSucces.Failure
                 End If
             Else
-                AddLog(101400000002 & ":" & Zipfile)
+                AddLog(ZIP_ERR_FILE_DONT_EXIST & ":" & Zipfile)
                 Success = eZipSucces.Failure
             End If
         Catch ex As Exception
