@@ -810,8 +810,7 @@ Public Class clsZip
                     ActCount += 1
                     RaiseEvent Progress((ActCount * 100) / marFiles.Count, "Prüfen der zu archivirenden Daten", ZipFile, 0, 0, eZipMethod.prepare, mblnAbort)
                     If IO.File.Exists(File) Then
-                        Dim filinfo As New IO.FileInfo(File)
-                        Size += filinfo.Length
+                        Size += New IO.FileInfo(File).Length
                     Else
                         If mblnShowFailure Then
                             AddLog(ZIP_ERR_FILE_DONT_EXIST & ": " & File)
