@@ -26,7 +26,7 @@ Public Class clsBackup
 
 
     Private moConfig As clsOption
-    Private marError As ArrayList
+    Private marLog As ArrayList
     Private moRestorConfig As clsRestoreConfig
     Private mblnIsBurning As Boolean = False
     Private mstrApplicationPath As String = ""
@@ -68,10 +68,10 @@ Public Class clsBackup
     ''' </summary>
     Public ReadOnly Property Log() As String()
         Get
-            If marError Is Nothing Then
-                marError = New ArrayList
+            If marLog Is Nothing Then
+                marLog = New ArrayList
             End If
-            Return marError.ToArray(GetType(String))
+            Return marLog.ToArray(GetType(String))
         End Get
     End Property
     ReadOnly Property RestoreConfig() As clsRestoreConfig
@@ -244,7 +244,7 @@ Public Class clsBackup
 
         Dim AKFile As FileInfo
 
-        Dim strKasseBackupPath As String = ""
+        Dim strBaseBackupPath As String = ""
 
         Dim blnKasseSuccess As Boolean = False
         Dim blnX5DBSuccess As Boolean = False
@@ -274,7 +274,7 @@ Public Class clsBackup
             If moConfig.OnDisk Then
                 ' The unnumbered path is kept so it can be restored after copying. Otherwise
                 ' each run would append another suffix to the already numbered name.
-                strKasseBackupPath = moConfig.BackupPath
+                strBaseBackupPath = moConfig.BackupPath
                 Dim fiTemp As New FileInfo(moConfig.BackupPath)
                 Dim intTemp As Integer = 0
                 ' This counts existing archives whose names start with the configured name.
@@ -519,11 +519,11 @@ Public Class clsBackup
                 ElseIf moConfig.FTP Then
 
                     ' Both FTP targets connect on port 21 and start in the root folder.
-                    Dim lRue As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
+                    Dim ftp As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
 
-                    lRue.KeepAlive = False
+                    ftp.KeepAlive = False
 
-                    AddHandler lRue.progress, AddressOf FTPAction
+                    AddHandler ftp.progress, AddressOf FTPAction
 
                     Do While True
                         AddLog("Lade Backup per FTP hoch")
@@ -532,24 +532,24 @@ Public Class clsBackup
                         If moConfig.BackupPath.Length = 0 Then
                             ' In FTP mode BackupPath is used as the remote folder, not as a
                             ' local file.
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "\" & "", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "\" & "", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
                         Else
                             ' The remote name is built from Now.Date.ToString, so it depends
                             ' on the current culture. A culture that writes dd.MM.yyyy
                             ' 00:00:00 gives dd_MM_yyyy. Other cultures can leave slashes or
                             ' time text in the name.
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
                         End If
 
                         Dim lFTPErrCont As Object = 0
 
-                        blnDone = CBool(lRue.DoFileEvents(False))
+                        blnDone = CBool(ftp.DoFileEvents(False))
                         If blnDone Then
                             ' Jumping to FTPSuccess has the same effect as Exit Do.
                             GoTo FTPSuccess
                         Else
                             AddLog("Fehler bei FTP Upload: ")
-                            For Each sTemp As String In lRue.Errors
+                            For Each sTemp As String In ftp.Errors
                                 AddLog("  " & sTemp)
                             Next
                             RaiseEvent Message("Daten konnten nicht per FTP hochgeladen werden, klicken Sie auf 'OK' um den Vorgang zu wiederholen.", lngRNr)
@@ -566,7 +566,7 @@ Public Class clsBackup
                         Exit Do
                     Loop
 FTPSuccess:
-                    For Each sTemp As String In lRue.Errors
+                    For Each sTemp As String In ftp.Errors
                         AddLog("  " & sTemp)
                     Next
 
@@ -583,8 +583,8 @@ FTPSuccess:
                     blnDone = CopyFile(Tools.clsPath.Temp & "\WELROLOR\Dasi\dasi.zip", AKFile.FullName)
                     ' This puts the configured base name back so the next run on this instance
                     ' numbers from it again.
-                    If strKasseBackupPath.Length <> 0 Then
-                        moConfig.BackupPath = strKasseBackupPath
+                    If strBaseBackupPath.Length <> 0 Then
+                        moConfig.BackupPath = strBaseBackupPath
                     End If
 #Region "welrolor tresor"
 
@@ -592,8 +592,8 @@ FTPSuccess:
 
                     Dim intFTPTryAgain As Integer = 0
 
-                    Dim lRue As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
-                    AddHandler lRue.progress, AddressOf FTPAction
+                    Dim ftp As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
+                    AddHandler ftp.progress, AddressOf FTPAction
 
                     AddLog("Lade Backup per FTP hoch")
 
@@ -602,10 +602,10 @@ FTPSuccess:
                     If moConfig.WELROLORTresorIntern = False Then
 
                         If AKFile.Name.Length = 0 Then
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & lRue.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & ftp.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
                         Else
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & lRue.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & ftp.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
                         End If
 
@@ -613,10 +613,10 @@ FTPSuccess:
 
                         If AKFile.Name.Length = 0 Then
 
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
                         Else
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
 
                         End If
@@ -627,7 +627,7 @@ Wiederholung:
 
                     Try
 
-                        blnDone = CBool(lRue.DoFileEvents(False))
+                        blnDone = CBool(ftp.DoFileEvents(False))
 
                     Catch ex As Exception
                         ' Only errors whose message contains "503" are retried. That gives at
@@ -637,14 +637,14 @@ Wiederholung:
                         If ex.Message.Contains("503") Then
                             intFTPTryAgain += 1
                             If intFTPTryAgain < 4 Then
-                                lRue.KeepAlive = Not lRue.KeepAlive
+                                ftp.KeepAlive = Not ftp.KeepAlive
                                 GoTo Wiederholung
                             End If
                         End If
                     End Try
 
 
-                    For Each sTemp As String In lRue.Errors
+                    For Each sTemp As String In ftp.Errors
                         AddLog("  " & sTemp)
                     Next
 
@@ -692,7 +692,7 @@ Wiederholung:
         Dim arZipFiles As ArrayList = Nothing
         Dim sicherungssatz As clsSicherungsSatzConfig = Nothing
         Dim oResult As DataSet = Nothing
-        Dim oResultX5Kasse As DataTable = Nothing
+        Dim dtClientConfig As DataTable = Nothing
         Dim FiBackup As FileInfo = Nothing
 
         AddLog("Start der Rücksicherung")
@@ -936,19 +936,19 @@ Wiederholung:
 
 
                     If moConfig.AutoClientKonfiguration Then
-                        If oResultX5Kasse Is Nothing Then
-                            oResultX5Kasse = New DataTable("ClientConfig")
-                            oResultX5Kasse.Columns.Add("Mandantname", GetType(String))
-                            oResultX5Kasse.Columns.Add("SQLServer", GetType(String))
-                            oResultX5Kasse.Columns.Add("SQLUser", GetType(String))
-                            oResultX5Kasse.Columns.Add("SQLPW", GetType(String))
-                            oResultX5Kasse.Columns.Add("DBName", GetType(String))
-                            oResultX5Kasse.Columns.Add("Laufwerk", GetType(String))
-                            oResultX5Kasse.Columns.Add("UNCPath", GetType(String))
+                        If dtClientConfig Is Nothing Then
+                            dtClientConfig = New DataTable("ClientConfig")
+                            dtClientConfig.Columns.Add("Mandantname", GetType(String))
+                            dtClientConfig.Columns.Add("SQLServer", GetType(String))
+                            dtClientConfig.Columns.Add("SQLUser", GetType(String))
+                            dtClientConfig.Columns.Add("SQLPW", GetType(String))
+                            dtClientConfig.Columns.Add("DBName", GetType(String))
+                            dtClientConfig.Columns.Add("Laufwerk", GetType(String))
+                            dtClientConfig.Columns.Add("UNCPath", GetType(String))
                         End If
 
 
-                        Dim dr As DataRow = oResultX5Kasse.NewRow
+                        Dim dr As DataRow = dtClientConfig.NewRow
                         dr("Mandantname") = strMandant
                         dr("SQLServer") = moRestorConfig.DBServer.Replace("localhost", Network.clsNetwork.GetHostName)
                         dr("DBName") = sTargetDB
@@ -956,7 +956,7 @@ Wiederholung:
                         dr("sqlPW") = moRestorConfig.DBPasswort
                         dr("Laufwerk") = moConfig.NetzlaufwerkBuchstabe
                         dr("UNCPath") = "\\" & Network.clsNetwork.GetHostName & "\X5Database"
-                        oResultX5Kasse.Rows.Add(dr)
+                        dtClientConfig.Rows.Add(dr)
 
                     End If
 
@@ -1076,7 +1076,7 @@ Wiederholung:
             Next
 
             ' The client configuration program (005) reads this table from welrolorX5Config.xml.
-            If Not oResultX5Kasse Is Nothing Then oResultX5Kasse.WriteXml(moConfig.AutoConfigPath & "welrolorX5Config.xml")
+            If Not dtClientConfig Is Nothing Then dtClientConfig.WriteXml(moConfig.AutoConfigPath & "welrolorX5Config.xml")
         Catch ex As Exception
             AddLog("Fehler: ")
             AddLog(ex.Message)
@@ -1094,8 +1094,8 @@ Wiederholung:
             If Not sicherungssatz Is Nothing Then
                 sicherungssatz = Nothing
             End If
-            If Not oResultX5Kasse Is Nothing Then
-                oResultX5Kasse = Nothing
+            If Not dtClientConfig Is Nothing Then
+                dtClientConfig = Nothing
             End If
             If Not oResult Is Nothing Then
                 oResult = Nothing
@@ -2039,7 +2039,7 @@ skipSicherungsConfig:
 
         Dim diTemp As DirectoryInfo
         Dim fiTemp As FileInfo
-        Dim RadixMandantenID As Integer = 0
+        Dim iMandantIndex As Integer = 0
         Dim success As Boolean = False
         Dim Sicherungen As ArrayList = New ArrayList
 
@@ -2064,13 +2064,13 @@ skipSicherungsConfig:
                 diTemp = New DirectoryInfo(Tools.clsPath.Temp & "\WELROLOR\Dasi")
                 If diTemp.Exists Then
                     'Backuping Database(s)
-                    RadixMandantenID = 0
+                    iMandantIndex = 0
                     AddLog("Sichere ausgewählte Datenbanken")
                     RaiseEvent Progress(1, 4, "Sichern der Datenbanken (je nach Datenbank, kann dieser Vorgang einige Minuten dauern)")
 
                     For Each Mandant As Integer In moConfig.X5Catalogs
 
-                        RaiseEvent Progress(1, 4, "Sichern der Datenbanken " & (RadixMandantenID + 1) & " von " & moConfig.X5Catalogs.Count & " (je nach Datenbank, kann dieser Vorgang einige Minuten dauern)")
+                        RaiseEvent Progress(1, 4, "Sichern der Datenbanken " & (iMandantIndex + 1) & " von " & moConfig.X5Catalogs.Count & " (je nach Datenbank, kann dieser Vorgang einige Minuten dauern)")
 
                         AddLog("  Erstelle Backup von Datenbank " & X5Backup.clsX5MandantenInfo.GetMandantenName(Mandant))
                         ' A client that cannot be saved is only logged, and no .conf is
@@ -2168,7 +2168,7 @@ skipSicherungsConfig:
 
                         End If
 
-                        RadixMandantenID += 1
+                        iMandantIndex += 1
 
                     Next
 
@@ -2221,7 +2221,7 @@ skipSicherungsConfig:
 
                         AddLog("  Komprimiere Formularpfad beendet")
 
-                        Dim blnW As Boolean = False
+                        Dim blnFound As Boolean = False
 
                         ' The items are Objects in an ArrayList, so MandantID and printserver
                         ' are late-bound here. Only the file name of the archive is stored,
@@ -2229,12 +2229,12 @@ skipSicherungsConfig:
                         For i As Integer = 0 To Sicherungen.Count - 1
                             If Sicherungen(i).MandantID = dRow("MandantID") Then
                                 Sicherungen(i).printserver = New FileInfo(zKomprimiere.ZipFile).Name
-                                blnW = True
+                                blnFound = True
                                 Exit For
                             End If
                         Next
 
-                        If blnW = False Then
+                        If blnFound = False Then
 
                             Dim sConfig As clsSicherungsSatzConfig = New clsSicherungsSatzConfig
 
@@ -2343,8 +2343,8 @@ skipSicherungsConfig:
                     LogText &= Environment.NewLine & strTempError
                 Next
             End If
-            For Each X5Mandantnevt As String In X5Backup.clsX5MandantenInfo.Errors
-                LogText &= Environment.NewLine & X5Mandantnevt
+            For Each sX5Error As String In X5Backup.clsX5MandantenInfo.Errors
+                LogText &= Environment.NewLine & sX5Error
             Next
 
             AddLog("----")
@@ -2484,11 +2484,11 @@ skipSicherungsConfig:
     ''' </summary>
     Private Sub AddLog(ByVal txt As String)
         Try
-            If marError Is Nothing Then
-                marError = New ArrayList
+            If marLog Is Nothing Then
+                marLog = New ArrayList
             End If
             Dim pack = DateTime.Now & ": " & txt
-            marError.Add(pack)
+            marLog.Add(pack)
         Catch ex As Exception
 
         End Try
@@ -2715,13 +2715,13 @@ skipSicherungsConfig:
             If moConfig.FTPPasswort <> "" Then
                 If moConfig.FTPUser <> "" Then
                     If moConfig.FTPServer <> "" Then
-                        Dim lue As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
-                        AddHandler lue.progress, AddressOf FTPAction
-                        lue.AddFileToDelete(filename, "/")
+                        Dim ftp As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
+                        AddHandler ftp.progress, AddressOf FTPAction
+                        ftp.AddFileToDelete(filename, "/")
 
                         ' DoFileEvents must return -1 for success. Every exception, including
                         ' the ones thrown below, ends in the empty Catch and gives False.
-                        FTPDeleteFile = (CInt(lue.DoFileEvents(False)) = -1)
+                        FTPDeleteFile = (CInt(ftp.DoFileEvents(False)) = -1)
                     Else
                         AddLog("Es wurde kein FTP Host angegeben!")
                         Throw New Exception("Es wurde kein FTP Host angegeben!")

@@ -5,7 +5,7 @@ Imports WELROLOR.Backup.X5Backup
 Public Class clsOption
     Private TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT As String = "Bei der angegebenen Backupkonfigurationsdatei handelt es sich um eine alte Backupdatei!" & Environment.NewLine & "Bitte konfigurieren Sie das Backupprogramm erneut!" & Environment.NewLine & Environment.NewLine & "Es wurde versucht die Konfiguration zu importieren, allerdings nutzen Sie eine nicht mehr unterstütze Version der Konfigurationsdatei." & _
     Environment.NewLine
-    Private mblnX5Calatog As Boolean
+    Private mblnX5Catalog As Boolean
     Private mblnX5Printserver As Boolean
     Private mblnOtherFiles As Boolean
     Private marOtherFolders As ArrayList
@@ -24,13 +24,13 @@ Public Class clsOption
     Private mstrFTPServer As String
     Private mstrFTPUser As String
     Private mstrFTPPasswort As String
-    Private mblnWELROLORTresor As Boolean
+    Private mblnWELROLORTresorIntern As Boolean
     Private mblnAutokonfig As Boolean
     Private mcNetzlaufwerkBuchstabe As Char = "T"
     Private mstrPathForAutokonfig As String = ""
 
     Public Sub New()
-        mblnX5Calatog = True
+        mblnX5Catalog = True
         mblnX5Printserver = True
         mblnOtherFiles = False
         marOtherFolders = New ArrayList
@@ -53,19 +53,19 @@ Public Class clsOption
     <Description("Interner TERRAtresor Server"), Category("FTP")> _
    Public Property WELROLORTresorIntern() As Boolean
         Get
-            Return mblnWELROLORTresor
+            Return mblnWELROLORTresorIntern
         End Get
         Set(ByVal value As Boolean)
-            mblnWELROLORTresor = value
+            mblnWELROLORTresorIntern = value
         End Set
     End Property
     <Description("X5 Datenbank sSichern"), Category("Backupeinstellung")> _
     Public Property SaveX5Catalog() As Boolean
         Get
-            Return mblnX5Calatog
+            Return mblnX5Catalog
         End Get
         Set(ByVal value As Boolean)
-            mblnX5Calatog = value
+            mblnX5Catalog = value
         End Set
     End Property
     <Description("X5 Printserver sichern"), Category("Backupeinstellung")> _
@@ -342,7 +342,7 @@ Public Class clsOption
                 dtOptions = CreateAllgemeinTable()
             End If
             datrow = dtOptions.NewRow
-            datrow("SaveCatalogs") = mblnX5Calatog
+            datrow("SaveCatalogs") = mblnX5Catalog
             datrow("savePrintserver") = mblnX5Printserver
             datrow("OtherFiles") = mblnOtherFiles
             datrow("saveFTP") = mblnSaveFTP
@@ -413,7 +413,7 @@ Public Class clsOption
                                 Throw New Exception("Es ist ein Fehler in der Konfigurationsdatei festgestellt worden: Allgemeine Konfiguration", New Exception(101600000001))
                             Else
                                 For Each row In dt.Rows
-                                    mblnX5Calatog = row("SaveCatalogs")
+                                    mblnX5Catalog = row("SaveCatalogs")
                                     mblnX5Printserver = row("savePrintserver")
                                     mblnOtherFiles = row("OtherFiles")
                                     mblnSaveFTP = row("saveFTP")
@@ -490,9 +490,9 @@ Public Class clsOption
                     Dim dbversion As Long = 0
                     Dim wrongversion As Boolean = False
                     Dim bFound As Boolean = False
-                    Dim x5kasse As Integer = 0
+                    Dim iMandantID As Integer = 0
                     Dim sDBName As String = ""
-                    Dim sx5kassename As String = ""
+                    Dim sMandantName As String = ""
                     'Backupversion 
                     bFound = False
                     If ds.Tables.Contains("Version") Then
@@ -667,7 +667,7 @@ Public Class clsOption
                                         For Each dr2 As DataRow In ds.Tables("DBName").Rows
                                             bFound = True
                                             If dr2.Table.Columns.Count = 2 Then
-                                                sx5kassename = dr2(1)
+                                                sMandantName = dr2(1)
                                                 sDBName = dr2(1)
                                             Else
                                                 wrongversion = True
@@ -694,14 +694,14 @@ Public Class clsOption
                         For Each dr2 As DataRow In ds.Tables("ClientName").Rows
                             bFound = True
                             If dr2.Table.Columns.Count = 2 Then
-                                sx5kassename = dr2(1)
+                                sMandantName = dr2(1)
                             Else
                                 wrongversion = True
                             End If
                         Next
 
                     End If
-                    If sx5kassename.Length = 0 Then
+                    If sMandantName.Length = 0 Then
                         Throw New Exception("Der Mandant ist nicht aus der Konfiguration des Datensicherungsassistenten 1.0 ermittelbar!", New Exception(101610000007))
                     End If
 
@@ -713,23 +713,23 @@ Public Class clsOption
 
 
                                     SaveX5PrintServer = True
-                                    If sx5kassename.Length Then
+                                    If sMandantName.Length Then
                                         For Each drbackupweb As DataRow In clsX5MandantenInfo.GetX5Mandanten(Nothing).Rows
                                             row = drbackupweb
-                                            If drbackupweb("Mandantenname") = sx5kassename Then
-                                                x5kasse = drbackupweb("ID")
+                                            If drbackupweb("Mandantenname") = sMandantName Then
+                                                iMandantID = drbackupweb("ID")
 
 
                                                 Exit For
                                             End If
                                         Next
-                                        If wrongversion = False AndAlso x5kasse > 0 Then
+                                        If wrongversion = False AndAlso iMandantID > 0 Then
                                             If ds.Tables.Contains("DocumentPath") Then
 
                                                 For Each dr2 As DataRow In ds.Tables("DocumentPath").Rows
                                                     bFound = True
                                                     If dr2.Table.Columns.Count = 2 Then
-                                                        wrongversion = Not AddPrintserver(x5kasse, dr2(1), True, True, True, True)
+                                                        wrongversion = Not AddPrintserver(iMandantID, dr2(1), True, True, True, True)
                                                     Else
                                                         wrongversion = True
                                                         Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & "Die Version, die Sie nutzen ist inkompatibel!", New Exception(101610000001))
