@@ -541,8 +541,6 @@ Public Class clsBackup
                             ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
                         End If
 
-                        Dim lFTPErrCont As Object = 0
-
                         blnDone = CBool(ftp.DoFileEvents(False))
                         If blnDone Then
                             ' Jumping to FTPSuccess has the same effect as Exit Do.
@@ -690,10 +688,7 @@ Wiederholung:
         Dim sTargetDB As String = ""
         Dim strX5PrSv As String = ""
         Dim arZipFiles As ArrayList = Nothing
-        Dim sicherungssatz As clsSicherungsSatzConfig = Nothing
-        Dim oResult As DataSet = Nothing
         Dim dtClientConfig As DataTable = Nothing
-        Dim FiBackup As FileInfo = Nothing
 
         AddLog("Start der Rücksicherung")
 
@@ -740,7 +735,7 @@ Wiederholung:
 
                 RaiseEvent Progress(2, 2, "Prüfen der Wiederherstellungseinstellungen")
                 ' Any type other than X5 is handled as a POS backup.
-                If CInt(kvpSich.Backuptype) = clsSicherungsSatzConfig.eType.X5 Then
+                If kvpSich.Backuptype = clsSicherungsSatzConfig.eType.X5 Then
 
                     AddLog("    Datenblock (X5)" & iCount & ": ")
                     AddLog("      Mandantname: " & strMandant)
@@ -816,8 +811,7 @@ Wiederholung:
                             If File.Exists(Tools.clsPath.Temp & "\WELROLOR\Dasi\X5_Backup.zip") Then
                             Else
                                 AddLog("    Fehler: die Daten aus dem alten Archiv konnten nicht dekomprimiert werden.")
-                                Dim iEX As New Exception("    Fehler: die Daten aus dem alten Archiv konnten nicht dekomprimiert werden.", New Exception("101610000006"))
-                                Throw iEX
+                                Throw New Exception("    Fehler: die Daten aus dem alten Archiv konnten nicht dekomprimiert werden.", New Exception("101610000006"))
                             End If
 
                             'dort soll X5_Backup.zip archiv entpackt und als DB weiter verarbeitet werden
@@ -1091,17 +1085,8 @@ Wiederholung:
             If Not arZipFiles Is Nothing Then
                 arZipFiles = Nothing
             End If
-            If Not sicherungssatz Is Nothing Then
-                sicherungssatz = Nothing
-            End If
             If Not dtClientConfig Is Nothing Then
                 dtClientConfig = Nothing
-            End If
-            If Not oResult Is Nothing Then
-                oResult = Nothing
-            End If
-            If Not FiBackup Is Nothing Then
-                FiBackup = Nothing
             End If
             ' This is raised on success and on failure. It carries bSuccess as it stood for
             ' the last entry processed.
@@ -1124,7 +1109,7 @@ Wiederholung:
                     If Directory.GetFiles(dirname, "*.lst").Length < 5 Then
                         strPrintserverRoot = GetPrintserverRoot(dirname)
                     Else
-                        strPrintserverRoot = dirname.ToString
+                        strPrintserverRoot = dirname
                     End If
                     If strPrintserverRoot.Length <> 0 Then Exit For
                 Next
@@ -1295,7 +1280,7 @@ keine_Pfad:
                 AddLog("----")
             Else
                 ' Temp may end with a backslash, and the doubled separator is collapsed here.
-                For Each sFileName As String In System.IO.Directory.GetFiles(Convert.ToString(Tools.clsPath.Temp & "\WELROLOR\Dasi\").Replace("\\", "\"), "*.bak")
+                For Each sFileName As String In System.IO.Directory.GetFiles((Tools.clsPath.Temp & "\WELROLOR\Dasi\").Replace("\\", "\"), "*.bak")
                     DBExist = True
 
                     ' In a DataTable expression, single quotes are escaped by doubling them.
@@ -1352,7 +1337,7 @@ keine_Pfad:
 
                     ' Every .bak found in the temp folder is restored under the current name,
                     ' one after another.
-                    dbTarget = X5Backup.clsX5MandantenInfo.RestoreX5DB(CStr(sFileName), Mandantenname, moRestorConfig.DBServer, moRestorConfig.DBUser, moRestorConfig.DBPasswort, NewMDB)
+                    dbTarget = X5Backup.clsX5MandantenInfo.RestoreX5DB(sFileName, Mandantenname, moRestorConfig.DBServer, moRestorConfig.DBUser, moRestorConfig.DBPasswort, NewMDB)
 
 
 
@@ -1382,7 +1367,7 @@ keine_Pfad:
 
                     ' The .bak is deleted once it is restored. The temp folder is shared, so a
                     ' leftover .bak would be restored again for the next client.
-                    File.Delete(CStr(sFileName))
+                    File.Delete(sFileName)
 
                 Next
                 ' The return value is the RestoreX5DB result for the last .bak found. It stays
@@ -1659,7 +1644,7 @@ keine_Pfad:
             ' The archive counts as a backup when any entry name contains ".conf" or ".job".
             ' Otherwise the result is False.
             For Each zFile As String In zLookAt.Browse(sFilename)
-                If zFile.Contains(".conf") Or zFile.Contains(".conf") Or zFile.Contains(".job") Then
+                If zFile.Contains(".conf") Or zFile.Contains(".job") Then
                     Return True
                 End If
             Next
@@ -1693,7 +1678,7 @@ keine_Pfad:
             ' is rejected at the end.
             For Each sFile As String In zUpAck.Browse(moConfig.BackupPath)
 
-                If sFile.Contains(".conf") Or sFile.Contains(".conf") Or sFile.Contains(".job") Then
+                If sFile.Contains(".conf") Or sFile.Contains(".job") Then
                     AddLog("Konfiguration gefunden für Mandant: " & sFile.Replace(".conf", ""))
 
                     If ZipFiles Is Nothing Then
@@ -2487,8 +2472,7 @@ skipSicherungsConfig:
             If marLog Is Nothing Then
                 marLog = New ArrayList
             End If
-            Dim pack = DateTime.Now & ": " & txt
-            marLog.Add(pack)
+            marLog.Add(DateTime.Now & ": " & txt)
         Catch ex As Exception
 
         End Try
@@ -2537,7 +2521,7 @@ skipSicherungsConfig:
         If txt <> "" Then
             ' Abort is passed as a literal, so a handler cannot cancel the burn through this
             ' event.
-            RaiseEvent ZipProgress(Percent, "Backup CD wird erstellt", "Backup CD wird erstellt", CLng(0), CLng(0), Zip.clsZip.eZipMethod.Compress, False)
+            RaiseEvent ZipProgress(Percent, "Backup CD wird erstellt", "Backup CD wird erstellt", 0, 0, Zip.clsZip.eZipMethod.Compress, False)
         End If
     End Sub
 

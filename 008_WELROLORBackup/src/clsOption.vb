@@ -40,8 +40,6 @@ Public Class clsOption
         mblnSaveTERRAFTP = False
         mblnSaveOnCD = False
         mblnSaveOnDisk = True
-        marOtherFolders = New ArrayList
-        marX5Catalogs = New ArrayList
         mblnAutokonfig = False
         mstrFTPServer = ""
         mstrFTPUser = ""
