@@ -260,14 +260,14 @@ Public Class clsBackup
 
             ' The checks run before anything is written to the temp folder.
             If moConfig.BackupPath.Length = 0 Then
-                Dim ex = New Exception("Es wurde kein Speicherpfad angegeben!", New Exception("101610000001"))
-                AddLog("Es wurde kein Speicherpfad angegeben! ERRCode: " & "101610000001")
+                Dim ex = New Exception("Es wurde kein Speicherpfad angegeben!", New Exception(CStr(TDBACKUP_ERR_CONFIG_NOSAVEPATH)))
+                AddLog("Es wurde kein Speicherpfad angegeben! ERRCode: " & TDBACKUP_ERR_CONFIG_NOSAVEPATH)
                 Throw ex
             End If
 
             If (moConfig.CD = False And moConfig.FTP = False And moConfig.OnDisk = False And moConfig.WELROLORTresor = False) Then
-                Dim ex = New Exception("Es wurde keine Art der Sicherung ausgewählt!", New Exception("101610000002"))
-                AddLog("Es wurde keine Art der Sicherung ausgewählt! ERRCode:" & "101610000002")
+                Dim ex = New Exception("Es wurde keine Art der Sicherung ausgewählt!", New Exception(CStr(TDBACKUP_ERR_CONFIG_NOBACKUPMEDIUM)))
+                AddLog("Es wurde keine Art der Sicherung ausgewählt! ERRCode:" & TDBACKUP_ERR_CONFIG_NOBACKUPMEDIUM)
                 Throw ex
             End If
 
@@ -491,7 +491,7 @@ Public Class clsBackup
                                 ' returns.
                                 mblnIsBurning = True
                             Else
-                                AddLog("Kein Medium im CD Recorder ERRCode: " & "101610000003")
+                                AddLog("Kein Medium im CD Recorder ERRCode: " & TDBACKUP_ERR_CONFIG_INSERTOPTICALDISC)
                                 moBurner.OpenRecorder()
                                 RaiseEvent Message("Bitte legen Sie ein beschreibbares Medium in das Laufwerk(" & moBurner.Recorders(moConfig.CDRecorder) & ") ", lngRNr)
                                 If lngRNr = MsgBoxResult.Retry Then
@@ -1793,19 +1793,19 @@ skipSicherungsConfig:
 
 
                         Else
-                            Throw New Exception("Die Backupdatei konnte nicht entpackt werden, anscheinend ist das Archiv defekt.", New Exception("101610000004"))
+                            Throw New Exception("Die Backupdatei konnte nicht entpackt werden, anscheinend ist das Archiv defekt.", New Exception(CStr(TDBACKUP_ERR_Backup_DEFEKT)))
                         End If
 
                     Else
-                        Throw New Exception("Es bestehen keine Schreibrechte auf den temporären Ordner, bitte zuerst korrigieren!", New Exception("101610000005"))
+                        Throw New Exception("Es bestehen keine Schreibrechte auf den temporären Ordner, bitte zuerst korrigieren!", New Exception(CStr(TDBACKUP_ERR_Backup_NOWRITERIGHTSONTEMP)))
                     End If
 
                 End If
 
             Else
-                ' Code "101600003003" in the inner exception marks an archive without
+                ' TDBACKUP_ERR_Backup_NOTTERRA in the inner exception marks an archive without
                 ' configuration entries.
-                Throw New Exception("Das ausgewählte Archiv ist kein WELROLOR Datensicherungsarchiv!", New Exception("101600003003"))
+                Throw New Exception("Das ausgewählte Archiv ist kein WELROLOR Datensicherungsarchiv!", New Exception(CStr(TDBACKUP_ERR_Backup_NOTTERRA)))
             End If
 
         Catch ex As Exception
@@ -2703,9 +2703,9 @@ skipSicherungsConfig:
                         AddHandler ftp.progress, AddressOf FTPAction
                         ftp.AddFileToDelete(filename, "/")
 
-                        ' DoFileEvents must return -1 for success. Every exception, including
+                        ' DoFileEvents must return Erfolgreich for success. Every exception, including
                         ' the ones thrown below, ends in the empty Catch and gives False.
-                        FTPDeleteFile = (CInt(ftp.DoFileEvents(False)) = -1)
+                        FTPDeleteFile = (ftp.DoFileEvents(False) = Network.FTP.clsFTP.FTPResults.Erfolgreich)
                     Else
                         AddLog("Es wurde kein FTP Host angegeben!")
                         Throw New Exception("Es wurde kein FTP Host angegeben!")

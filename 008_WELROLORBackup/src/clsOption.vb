@@ -408,7 +408,7 @@ Public Class clsOption
                     For Each dt In ds.Tables
                         If dt.TableName = "BackupConfiguration" Then
                             If dt.Rows.Count = 0 Then
-                                Throw New Exception("Es ist ein Fehler in der Konfigurationsdatei festgestellt worden: Allgemeine Konfiguration", New Exception(101600000001))
+                                Throw New Exception("Es ist ein Fehler in der Konfigurationsdatei festgestellt worden: Allgemeine Konfiguration", New Exception(TDBACKUP_ERR_DEFEKTE_BUJ_DATEI))
                             Else
                                 For Each row In dt.Rows
                                     mblnX5Catalog = row("SaveCatalogs")
@@ -505,11 +505,11 @@ Public Class clsOption
                         Next
                     End If
                     If bFound = False Or wrongversion = True Then
-                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & " Die Version, die Sie nutzen ist inkompatibel!", New Exception(101610000001))
+                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & " Die Version, die Sie nutzen ist inkompatibel!", New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI))
 
                     End If
                     If dbversion <> 2 Then
-                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT, New Exception(101610000001))
+                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT, New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI))
                     End If
 
                     'FTP Paßwort
@@ -730,7 +730,7 @@ Public Class clsOption
                                                         wrongversion = Not AddPrintserver(iMandantID, dr2(1), True, True, True, True)
                                                     Else
                                                         wrongversion = True
-                                                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & "Die Version, die Sie nutzen ist inkompatibel!", New Exception(101610000001))
+                                                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & "Die Version, die Sie nutzen ist inkompatibel!", New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI))
 
                                                     End If
                                                 Next
@@ -745,12 +745,12 @@ Public Class clsOption
                                 End If
                             Else
                                 wrongversion = True
-                                Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & "Die Version, die Sie nutzen ist inkompatibel!", New Exception(101610000001))
+                                Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT & "Die Version, die Sie nutzen ist inkompatibel!", New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI))
                             End If
                         Next
                     End If
                     If bFound = False Or wrongversion = True Then
-                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT, New Exception(101610000001))
+                        Throw New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI_TXT, New Exception(TDBACKUP_ERR_NICHT_UNTERSTUETZTE_BJB_DATEI))
                     End If
                     If sDBName.Length <> 0 Then
                         X5Catalogs.Add(sDBName)
