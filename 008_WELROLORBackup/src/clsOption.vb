@@ -1,4 +1,3 @@
-Imports System
 Imports System.ComponentModel
 Imports WELROLOR.Tools.clsPath
 Imports WELROLOR.Backup.X5Backup

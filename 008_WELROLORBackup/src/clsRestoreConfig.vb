@@ -1,6 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports Microsoft.VisualBasic
 
 ''' <summary>
 ''' Holds what a restore needs: the files to restore and the login for the database server.

@@ -1,6 +1,5 @@
 Option Strict On
 Option Explicit On
-Imports Microsoft.VisualBasic
 
 ''' <summary>
 ''' Error codes for backup and restore. They are Int64 because values such as 101610000001
