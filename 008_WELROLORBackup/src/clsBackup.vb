@@ -720,7 +720,7 @@ Wiederholung:
             Dim iCounterBackupFiles As Integer = -1
 
 
-            For Each kvpSich As clsSicherungsSatzConfig In moRestorConfig.FilesToRestore
+            For Each sichSatz As clsSicherungsSatzConfig In moRestorConfig.FilesToRestore
 
                 iCount += 1
                 Dim strMandant As String = ""
@@ -728,14 +728,14 @@ Wiederholung:
                 Dim strDokuBackup As String = ""
 
 
-                strMandant = kvpSich.Mandantenname
-                strBackup = kvpSich.Backupname
-                strDokuBackup = kvpSich.Printserver
+                strMandant = sichSatz.Mandantenname
+                strBackup = sichSatz.Backupname
+                strDokuBackup = sichSatz.Printserver
 
 
                 RaiseEvent Progress(2, 2, "Prüfen der Wiederherstellungseinstellungen")
                 ' Any type other than X5 is handled as a POS backup.
-                If kvpSich.Backuptype = clsSicherungsSatzConfig.eType.X5 Then
+                If sichSatz.Backuptype = clsSicherungsSatzConfig.eType.X5 Then
 
                     AddLog("    Datenblock (X5)" & iCount & ": ")
                     AddLog("      Mandantname: " & strMandant)
@@ -762,13 +762,13 @@ Wiederholung:
                     ' New archives store each client database as "DB" plus Mandantenname plus
                     ' ".zip", the name BackupX5 gives it. Old archives store a single
                     ' X5_Backup.zip.
-                    If kvpSich.OldArchive Then
+                    If sichSatz.OldArchive Then
                         arZipFiles.Add("X5_Backup.zip")
                     Else
-                        arZipFiles.Add("DB" & kvpSich.Mandantenname & ".zip")
+                        arZipFiles.Add("DB" & sichSatz.Mandantenname & ".zip")
                     End If
 
-                    AddLog("  Dekomprimierung Datenbank (DB" & kvpSich.Mandantenname & ")")
+                    AddLog("  Dekomprimierung Datenbank (DB" & sichSatz.Mandantenname & ")")
                     iCounterBackupFiles += 1
                     RaiseEvent Progress(iCounterBackupFiles, moRestorConfig.FilesToRestore.Count * 3, "Wiederherstellungsvorgang Mandant: " & strMandant & "(Datenbank)")
 
@@ -781,13 +781,13 @@ Wiederholung:
                     ' Only the entries listed in arZipFiles are taken out of the outer
                     ' archive.
                     If zRestore.DeCompressFiles(moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi", arZipFiles) Then
-                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
 
 
                         bSuccess = True
 
                     Else
-                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
                         AddLog("        Log:")
 
                         For Each logtext As String In zRestore.LogFile
@@ -805,7 +805,7 @@ Wiederholung:
                         'Entpacken der zwischenarchive war erfolgreich, prüfen ob die Daten in dem Archiv in einen unterordner entpackte worden
 
 
-                        If kvpSich.OldArchive Then
+                        If sichSatz.OldArchive Then
                             AddLog("    Es handelt sich um eine alte Datensicherung, ein Zwischenschritt ist erforderlich.")
 
                             If File.Exists(Tools.clsPath.Temp & "\WELROLOR\Dasi\X5_Backup.zip") Then
@@ -828,25 +828,25 @@ Wiederholung:
                         End If
 
                         iCounterBackupFiles = iCounterBackupFiles + 1
-                        If kvpSich.Printserver.Length > 0 Then
+                        If sichSatz.Printserver.Length > 0 Then
 
                             RaiseEvent Progress(iCounterBackupFiles, moRestorConfig.FilesToRestore.Count * 3, "Wiederherstellungsvorgang Mandant: " & strMandant & "(X5 Dokumente)")
 
 
-                            If kvpSich.OldArchive = False Then
+                            If sichSatz.OldArchive = False Then
                                 ' The archive name is rebuilt as "PS" plus Mandantenname; the
                                 ' stored Printserver value is ignored. It matches the backup
                                 ' only when the MandantName in the printserver row equals the
                                 ' client name in the .conf. The documents go to the folder of
                                 ' the client restored.
-                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, strMandant, "PS" & kvpSich.Mandantenname & ".zip")
+                                strX5PrSv = RestoreX5PrintServer(sichSatz.Printserver, strMandant, "PS" & sichSatz.Mandantenname & ".zip")
 
                             Else
 
                                 ' For old archives, Printserver holds the entry name found by
                                 ' GetConfigFromFile. That name is passed as the archive to
                                 ' extract.
-                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, strMandant, kvpSich.Printserver)
+                                strX5PrSv = RestoreX5PrintServer(sichSatz.Printserver, strMandant, sichSatz.Printserver)
 
                                 Dim sPsRoot As String = ""
 
@@ -919,7 +919,7 @@ Wiederholung:
                             ' The share and drive are set up only when both the documents and
                             ' the database were restored.
                             If (strX5PrSv <> "") And (sTargetDB.Length <> 0) Then
-                                If kvpSich.Printserver.Length Then SetNetzwerk(strX5PrSv, strMandant)
+                                If sichSatz.Printserver.Length Then SetNetzwerk(strX5PrSv, strMandant)
                             End If
 
                         End If
@@ -978,9 +978,9 @@ Wiederholung:
                     'Wenn zip
                     arZipFiles = New ArrayList
                     ' "POS" plus the name matches the inner archive written by BackupX5POS.
-                    arZipFiles.Add("POS" & kvpSich.Mandantenname & ".zip")
+                    arZipFiles.Add("POS" & sichSatz.Mandantenname & ".zip")
 
-                    AddLog("  Dekomprimierung Datenbank (DB" & kvpSich.Mandantenname & ")")
+                    AddLog("  Dekomprimierung Datenbank (DB" & sichSatz.Mandantenname & ")")
                     iCounterBackupFiles += 1
                     RaiseEvent Progress(iCounterBackupFiles, moRestorConfig.FilesToRestore.Count * 3, "Wiederherstellungsvorgang Mandant: " & strMandant & "(Datenbank)")
 
@@ -991,13 +991,13 @@ Wiederholung:
                     End If
 
                     If zRestore.DeCompressFiles(moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi", arZipFiles) Then
-                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
 
 
                         bSuccess = True
 
                     Else
-                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
                         AddLog("        Log:")
 
                         For Each logtext As String In zRestore.LogFile
@@ -1026,7 +1026,7 @@ Wiederholung:
                         End If
                         AddLog("Dekomprimiere Datenbank aus Datensicherung")
 
-                        zRestore.ZipFile = Tools.clsPath.Temp & "\WELROLOR\Dasi\POS" & kvpSich.Mandantenname & ".zip"
+                        zRestore.ZipFile = Tools.clsPath.Temp & "\WELROLOR\Dasi\POS" & sichSatz.Mandantenname & ".zip"
                         bSuccess = zRestore.DeCompress(Tools.clsPath.Temp & "\WELROLOR\Dasi")
 
                         AddLog("Ermittel MDB Datei...")

@@ -711,10 +711,9 @@ Public Class clsOption
 
                                     SaveX5PrintServer = True
                                     If sMandantName.Length Then
-                                        For Each drbackupweb As DataRow In clsX5MandantenInfo.GetX5Mandanten(Nothing).Rows
-                                            row = drbackupweb
-                                            If drbackupweb("Mandantenname") = sMandantName Then
-                                                iMandantID = drbackupweb("ID")
+                                        For Each drMandant As DataRow In clsX5MandantenInfo.GetX5Mandanten(Nothing).Rows
+                                            If drMandant("Mandantenname") = sMandantName Then
+                                                iMandantID = drMandant("ID")
 
 
                                                 Exit For
