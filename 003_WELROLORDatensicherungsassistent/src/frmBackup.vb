@@ -47,7 +47,7 @@ Public Class frmBackup
             AddDebug("Kassen: " & ex.Message)
         End Try
         Try
-            For Each oRecorder As Object In moBackup.CDREcorders
+            For Each oRecorder As Object In moBackup.CDRecorders
                 cboRecorder.Items.Add(oRecorder)
             Next
         Catch ex As Exception

@@ -85,7 +85,7 @@ Public Class clsBackup
     ''' The burner is created on first use. BackItUp replaces it with a new instance for each
     ''' burn.
     ''' </summary>
-    ReadOnly Property CDREcorders() As ArrayList
+    ReadOnly Property CDRecorders() As ArrayList
 
         Get
 
@@ -2512,7 +2512,7 @@ skipSicherungsConfig:
 
         mblnIsBurning = False
         RaiseEvent EndBackup(Not failed)
-        ' Setting the WithEvents field to Nothing detaches the Handles methods. CDREcorders
+        ' Setting the WithEvents field to Nothing detaches the Handles methods. CDRecorders
         ' creates a fresh burner on its next call.
         moBurner = Nothing
     End Sub
