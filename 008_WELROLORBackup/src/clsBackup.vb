@@ -2361,7 +2361,7 @@ skipSicherungsConfig:
     <Description("Kopieren von Dateien")>
     Private Function CopyFile(ByVal SourceFile As String, ByVal Destination As String) As Boolean
 
-        Dim befFS As FileStream = Nothing
+        Dim quelleFS As FileStream = Nothing
         Dim zielFS As FileStream = Nothing
         Dim buffer() As Byte
 
@@ -2371,7 +2371,7 @@ skipSicherungsConfig:
 
         Dim started As Double = 0
         Dim lastSpeed As Double = 0
-        Dim BackupSatz As Double = 0
+        Dim dblProzent As Double = 0
         Try
             ' A missing source returns False and leaves the destination untouched. An existing
             ' destination is deleted before the copy starts.
@@ -2380,7 +2380,7 @@ skipSicherungsConfig:
                     File.Delete(Destination)
                 End If
 
-                befFS = New FileStream(SourceFile, FileMode.Open, FileAccess.Read)
+                quelleFS = New FileStream(SourceFile, FileMode.Open, FileAccess.Read)
                 zielFS = New FileStream(Destination, FileMode.Create)
 
                 ' The chunk size starts at 1024 bytes. When a batch takes longer than the one
@@ -2388,17 +2388,17 @@ skipSicherungsConfig:
                 ' bytes. The first check always grows, because started is 0.
                 While DataLength <> 0
                     ReDim buffer(Sect - 1)
-                    DataLength = befFS.Read(buffer, 0, buffer.Length)
+                    DataLength = quelleFS.Read(buffer, 0, buffer.Length)
 
                     If DataLength > 0 Then
                         zielFS.Write(buffer, 0, DataLength)
                         ' The percentage is the bytes written against the source length. For
                         ' example, 512 of 2048 bytes gives 25. An empty source ends the loop
                         ' on the first read, so no division takes place.
-                        BackupSatz = ((zielFS.Length * Convert.ToDouble(100)) / befFS.Length)
+                        dblProzent = ((zielFS.Length * Convert.ToDouble(100)) / quelleFS.Length)
 
                         ' Underprogress takes Integer, so the percentage is rounded.
-                        Underprogress(BackupSatz, 100)
+                        Underprogress(dblProzent, 100)
 
                         bytesTransfered += DataLength
 
@@ -2420,9 +2420,9 @@ skipSicherungsConfig:
         Catch ex As Exception
             Throw ex
         Finally
-            If befFS Is Nothing = False Then
-                befFS.Close()
-                befFS = Nothing
+            If quelleFS Is Nothing = False Then
+                quelleFS.Close()
+                quelleFS = Nothing
             End If
             If zielFS Is Nothing = False Then
                 zielFS.Close()

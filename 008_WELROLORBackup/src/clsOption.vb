@@ -364,15 +364,15 @@ Public Class clsOption
             ds.Tables.Add(dtX5CAtalogs)
             ds.Tables.Add(dtOtherFiles)
             ds.Tables.Add(dtpos)
-            Dim mdtPrintserver As DataTable = CreatePrintserverTable()
+            Dim dtPrintserver As DataTable = CreatePrintserverTable()
             For Each row As DataRow In mdtX5Printserver.Rows
-                datrow = mdtPrintserver.NewRow
+                datrow = dtPrintserver.NewRow
                 For Each col As DataColumn In mdtX5Printserver.Columns
                     datrow(col.ColumnName) = row(col)
                 Next
-                mdtPrintserver.Rows.Add(datrow)
+                dtPrintserver.Rows.Add(datrow)
             Next
-            ds.Tables.Add(mdtPrintserver)
+            ds.Tables.Add(dtPrintserver)
             If Not Filename.EndsWith(".buj") Then Filename = Filename & ".buj"
             ds.WriteXml(Filename)
             WriteOptions = True
