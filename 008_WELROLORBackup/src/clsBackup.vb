@@ -26,7 +26,7 @@ Public Class clsBackup
 
 
     Private moConfig As clsOption
-    Private marError As ArrayList
+    Private marLog As ArrayList
     Private moRestorConfig As clsRestoreConfig
     Private mblnIsBurning As Boolean = False
     Private mstrApplicationPath As String = ""
@@ -68,10 +68,10 @@ Public Class clsBackup
     ''' </summary>
     Public ReadOnly Property Log() As String()
         Get
-            If marError Is Nothing Then
-                marError = New ArrayList
+            If marLog Is Nothing Then
+                marLog = New ArrayList
             End If
-            Return marError.ToArray(GetType(String))
+            Return marLog.ToArray(GetType(String))
         End Get
     End Property
     ReadOnly Property RestoreConfig() As clsRestoreConfig
@@ -85,7 +85,7 @@ Public Class clsBackup
     ''' The burner is created on first use. BackItUp replaces it with a new instance for each
     ''' burn.
     ''' </summary>
-    ReadOnly Property CDREcorders() As ArrayList
+    ReadOnly Property CDRecorders() As ArrayList
 
         Get
 
@@ -244,7 +244,7 @@ Public Class clsBackup
 
         Dim AKFile As FileInfo
 
-        Dim strKasseBackupPath As String = ""
+        Dim strBaseBackupPath As String = ""
 
         Dim blnKasseSuccess As Boolean = False
         Dim blnX5DBSuccess As Boolean = False
@@ -260,21 +260,21 @@ Public Class clsBackup
 
             ' The checks run before anything is written to the temp folder.
             If moConfig.BackupPath.Length = 0 Then
-                Dim ex = New Exception("Es wurde kein Speicherpfad angegeben!", New Exception("101610000001"))
-                AddLog("Es wurde kein Speicherpfad angegeben! ERRCode: " & "101610000001")
+                Dim ex = New Exception("Es wurde kein Speicherpfad angegeben!", New Exception(CStr(TDBACKUP_ERR_CONFIG_NOSAVEPATH)))
+                AddLog("Es wurde kein Speicherpfad angegeben! ERRCode: " & TDBACKUP_ERR_CONFIG_NOSAVEPATH)
                 Throw ex
             End If
 
             If (moConfig.CD = False And moConfig.FTP = False And moConfig.OnDisk = False And moConfig.WELROLORTresor = False) Then
-                Dim ex = New Exception("Es wurde keine Art der Sicherung ausgewählt!", New Exception("101610000002"))
-                AddLog("Es wurde keine Art der Sicherung ausgewählt! ERRCode:" & "101610000002")
+                Dim ex = New Exception("Es wurde keine Art der Sicherung ausgewählt!", New Exception(CStr(TDBACKUP_ERR_CONFIG_NOBACKUPMEDIUM)))
+                AddLog("Es wurde keine Art der Sicherung ausgewählt! ERRCode:" & TDBACKUP_ERR_CONFIG_NOBACKUPMEDIUM)
                 Throw ex
             End If
 
             If moConfig.OnDisk Then
                 ' The unnumbered path is kept so it can be restored after copying. Otherwise
                 ' each run would append another suffix to the already numbered name.
-                strKasseBackupPath = moConfig.BackupPath
+                strBaseBackupPath = moConfig.BackupPath
                 Dim fiTemp As New FileInfo(moConfig.BackupPath)
                 Dim intTemp As Integer = 0
                 ' This counts existing archives whose names start with the configured name.
@@ -491,7 +491,7 @@ Public Class clsBackup
                                 ' returns.
                                 mblnIsBurning = True
                             Else
-                                AddLog("Kein Medium im CD Recorder ERRCode: " & "101610000003")
+                                AddLog("Kein Medium im CD Recorder ERRCode: " & TDBACKUP_ERR_CONFIG_INSERTOPTICALDISC)
                                 moBurner.OpenRecorder()
                                 RaiseEvent Message("Bitte legen Sie ein beschreibbares Medium in das Laufwerk(" & moBurner.Recorders(moConfig.CDRecorder) & ") ", lngRNr)
                                 If lngRNr = MsgBoxResult.Retry Then
@@ -519,11 +519,11 @@ Public Class clsBackup
                 ElseIf moConfig.FTP Then
 
                     ' Both FTP targets connect on port 21 and start in the root folder.
-                    Dim lRue As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
+                    Dim ftp As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
 
-                    lRue.KeepAlive = False
+                    ftp.KeepAlive = False
 
-                    AddHandler lRue.progress, AddressOf FTPAction
+                    AddHandler ftp.progress, AddressOf FTPAction
 
                     Do While True
                         AddLog("Lade Backup per FTP hoch")
@@ -532,24 +532,22 @@ Public Class clsBackup
                         If moConfig.BackupPath.Length = 0 Then
                             ' In FTP mode BackupPath is used as the remote folder, not as a
                             ' local file.
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "\" & "", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "\" & "", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
                         Else
                             ' The remote name is built from Now.Date.ToString, so it depends
                             ' on the current culture. A culture that writes dd.MM.yyyy
                             ' 00:00:00 gives dd_MM_yyyy. Other cultures can leave slashes or
                             ' time text in the name.
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
                         End If
 
-                        Dim lFTPErrCont As Object = 0
-
-                        blnDone = CBool(lRue.DoFileEvents(False))
+                        blnDone = CBool(ftp.DoFileEvents(False))
                         If blnDone Then
                             ' Jumping to FTPSuccess has the same effect as Exit Do.
                             GoTo FTPSuccess
                         Else
                             AddLog("Fehler bei FTP Upload: ")
-                            For Each sTemp As String In lRue.Errors
+                            For Each sTemp As String In ftp.Errors
                                 AddLog("  " & sTemp)
                             Next
                             RaiseEvent Message("Daten konnten nicht per FTP hochgeladen werden, klicken Sie auf 'OK' um den Vorgang zu wiederholen.", lngRNr)
@@ -566,7 +564,7 @@ Public Class clsBackup
                         Exit Do
                     Loop
 FTPSuccess:
-                    For Each sTemp As String In lRue.Errors
+                    For Each sTemp As String In ftp.Errors
                         AddLog("  " & sTemp)
                     Next
 
@@ -583,8 +581,8 @@ FTPSuccess:
                     blnDone = CopyFile(Tools.clsPath.Temp & "\WELROLOR\Dasi\dasi.zip", AKFile.FullName)
                     ' This puts the configured base name back so the next run on this instance
                     ' numbers from it again.
-                    If strKasseBackupPath.Length <> 0 Then
-                        moConfig.BackupPath = strKasseBackupPath
+                    If strBaseBackupPath.Length <> 0 Then
+                        moConfig.BackupPath = strBaseBackupPath
                     End If
 #Region "welrolor tresor"
 
@@ -592,8 +590,8 @@ FTPSuccess:
 
                     Dim intFTPTryAgain As Integer = 0
 
-                    Dim lRue As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
-                    AddHandler lRue.progress, AddressOf FTPAction
+                    Dim ftp As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
+                    AddHandler ftp.progress, AddressOf FTPAction
 
                     AddLog("Lade Backup per FTP hoch")
 
@@ -602,10 +600,10 @@ FTPSuccess:
                     If moConfig.WELROLORTresorIntern = False Then
 
                         If AKFile.Name.Length = 0 Then
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & lRue.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & ftp.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
                         Else
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & lRue.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", "/users/" & ftp.User & "/", Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
                         End If
 
@@ -613,10 +611,10 @@ FTPSuccess:
 
                         If AKFile.Name.Length = 0 Then
 
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
                         Else
-                            lRue.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
+                            ftp.AddFileToUpload("Datensicherung_von_" & strSicherungsName & "_" & Now.Date.ToString.Replace(".", "_").Replace("00:00:00", "").Replace(" ", "") & ".zip", "dasi.zip", AKFile.Name, Tools.clsPath.Temp & "\WELROLOR\Dasi\")
 
 
                         End If
@@ -627,7 +625,7 @@ Wiederholung:
 
                     Try
 
-                        blnDone = CBool(lRue.DoFileEvents(False))
+                        blnDone = CBool(ftp.DoFileEvents(False))
 
                     Catch ex As Exception
                         ' Only errors whose message contains "503" are retried. That gives at
@@ -637,14 +635,14 @@ Wiederholung:
                         If ex.Message.Contains("503") Then
                             intFTPTryAgain += 1
                             If intFTPTryAgain < 4 Then
-                                lRue.KeepAlive = Not lRue.KeepAlive
+                                ftp.KeepAlive = Not ftp.KeepAlive
                                 GoTo Wiederholung
                             End If
                         End If
                     End Try
 
 
-                    For Each sTemp As String In lRue.Errors
+                    For Each sTemp As String In ftp.Errors
                         AddLog("  " & sTemp)
                     Next
 
@@ -690,10 +688,7 @@ Wiederholung:
         Dim sTargetDB As String = ""
         Dim strX5PrSv As String = ""
         Dim arZipFiles As ArrayList = Nothing
-        Dim sicherungssatz As clsSicherungsSatzConfig = Nothing
-        Dim oResult As DataSet = Nothing
-        Dim oResultX5Kasse As DataTable = Nothing
-        Dim FiBackup As FileInfo = Nothing
+        Dim dtClientConfig As DataTable = Nothing
 
         AddLog("Start der Rücksicherung")
 
@@ -725,7 +720,7 @@ Wiederholung:
             Dim iCounterBackupFiles As Integer = -1
 
 
-            For Each kvpSich As clsSicherungsSatzConfig In moRestorConfig.FilesToRestore
+            For Each sichSatz As clsSicherungsSatzConfig In moRestorConfig.FilesToRestore
 
                 iCount += 1
                 Dim strMandant As String = ""
@@ -733,14 +728,14 @@ Wiederholung:
                 Dim strDokuBackup As String = ""
 
 
-                strMandant = kvpSich.Mandantenname
-                strBackup = kvpSich.Backupname
-                strDokuBackup = kvpSich.Printserver
+                strMandant = sichSatz.Mandantenname
+                strBackup = sichSatz.Backupname
+                strDokuBackup = sichSatz.Printserver
 
 
                 RaiseEvent Progress(2, 2, "Prüfen der Wiederherstellungseinstellungen")
                 ' Any type other than X5 is handled as a POS backup.
-                If CInt(kvpSich.Backuptype) = clsSicherungsSatzConfig.eType.X5 Then
+                If sichSatz.Backuptype = clsSicherungsSatzConfig.eType.X5 Then
 
                     AddLog("    Datenblock (X5)" & iCount & ": ")
                     AddLog("      Mandantname: " & strMandant)
@@ -767,13 +762,13 @@ Wiederholung:
                     ' New archives store each client database as "DB" plus Mandantenname plus
                     ' ".zip", the name BackupX5 gives it. Old archives store a single
                     ' X5_Backup.zip.
-                    If kvpSich.OldArchive Then
+                    If sichSatz.OldArchive Then
                         arZipFiles.Add("X5_Backup.zip")
                     Else
-                        arZipFiles.Add("DB" & kvpSich.Mandantenname & ".zip")
+                        arZipFiles.Add("DB" & sichSatz.Mandantenname & ".zip")
                     End If
 
-                    AddLog("  Dekomprimierung Datenbank (DB" & kvpSich.Mandantenname & ")")
+                    AddLog("  Dekomprimierung Datenbank (DB" & sichSatz.Mandantenname & ")")
                     iCounterBackupFiles += 1
                     RaiseEvent Progress(iCounterBackupFiles, moRestorConfig.FilesToRestore.Count * 3, "Wiederherstellungsvorgang Mandant: " & strMandant & "(Datenbank)")
 
@@ -786,13 +781,13 @@ Wiederholung:
                     ' Only the entries listed in arZipFiles are taken out of the outer
                     ' archive.
                     If zRestore.DeCompressFiles(moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi", arZipFiles) Then
-                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
 
 
                         bSuccess = True
 
                     Else
-                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
                         AddLog("        Log:")
 
                         For Each logtext As String In zRestore.LogFile
@@ -810,14 +805,13 @@ Wiederholung:
                         'Entpacken der zwischenarchive war erfolgreich, prüfen ob die Daten in dem Archiv in einen unterordner entpackte worden
 
 
-                        If kvpSich.OldArchive Then
+                        If sichSatz.OldArchive Then
                             AddLog("    Es handelt sich um eine alte Datensicherung, ein Zwischenschritt ist erforderlich.")
 
                             If File.Exists(Tools.clsPath.Temp & "\WELROLOR\Dasi\X5_Backup.zip") Then
                             Else
                                 AddLog("    Fehler: die Daten aus dem alten Archiv konnten nicht dekomprimiert werden.")
-                                Dim iEX As New Exception("    Fehler: die Daten aus dem alten Archiv konnten nicht dekomprimiert werden.", New Exception("101610000006"))
-                                Throw iEX
+                                Throw New Exception("    Fehler: die Daten aus dem alten Archiv konnten nicht dekomprimiert werden.", New Exception("101610000006"))
                             End If
 
                             'dort soll X5_Backup.zip archiv entpackt und als DB weiter verarbeitet werden
@@ -834,25 +828,25 @@ Wiederholung:
                         End If
 
                         iCounterBackupFiles = iCounterBackupFiles + 1
-                        If kvpSich.Printserver.Length > 0 Then
+                        If sichSatz.Printserver.Length > 0 Then
 
                             RaiseEvent Progress(iCounterBackupFiles, moRestorConfig.FilesToRestore.Count * 3, "Wiederherstellungsvorgang Mandant: " & strMandant & "(X5 Dokumente)")
 
 
-                            If kvpSich.OldArchive = False Then
+                            If sichSatz.OldArchive = False Then
                                 ' The archive name is rebuilt as "PS" plus Mandantenname; the
                                 ' stored Printserver value is ignored. It matches the backup
                                 ' only when the MandantName in the printserver row equals the
                                 ' client name in the .conf. The documents go to the folder of
                                 ' the client restored.
-                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, strMandant, "PS" & kvpSich.Mandantenname & ".zip")
+                                strX5PrSv = RestoreX5PrintServer(sichSatz.Printserver, strMandant, "PS" & sichSatz.Mandantenname & ".zip")
 
                             Else
 
                                 ' For old archives, Printserver holds the entry name found by
                                 ' GetConfigFromFile. That name is passed as the archive to
                                 ' extract.
-                                strX5PrSv = RestoreX5PrintServer(kvpSich.Printserver, strMandant, kvpSich.Printserver)
+                                strX5PrSv = RestoreX5PrintServer(sichSatz.Printserver, strMandant, sichSatz.Printserver)
 
                                 Dim sPsRoot As String = ""
 
@@ -925,7 +919,7 @@ Wiederholung:
                             ' The share and drive are set up only when both the documents and
                             ' the database were restored.
                             If (strX5PrSv <> "") And (sTargetDB.Length <> 0) Then
-                                If kvpSich.Printserver.Length Then SetNetzwerk(strX5PrSv, strMandant)
+                                If sichSatz.Printserver.Length Then SetNetzwerk(strX5PrSv, strMandant)
                             End If
 
                         End If
@@ -936,19 +930,19 @@ Wiederholung:
 
 
                     If moConfig.AutoClientKonfiguration Then
-                        If oResultX5Kasse Is Nothing Then
-                            oResultX5Kasse = New DataTable("ClientConfig")
-                            oResultX5Kasse.Columns.Add("Mandantname", GetType(String))
-                            oResultX5Kasse.Columns.Add("SQLServer", GetType(String))
-                            oResultX5Kasse.Columns.Add("SQLUser", GetType(String))
-                            oResultX5Kasse.Columns.Add("SQLPW", GetType(String))
-                            oResultX5Kasse.Columns.Add("DBName", GetType(String))
-                            oResultX5Kasse.Columns.Add("Laufwerk", GetType(String))
-                            oResultX5Kasse.Columns.Add("UNCPath", GetType(String))
+                        If dtClientConfig Is Nothing Then
+                            dtClientConfig = New DataTable("ClientConfig")
+                            dtClientConfig.Columns.Add("Mandantname", GetType(String))
+                            dtClientConfig.Columns.Add("SQLServer", GetType(String))
+                            dtClientConfig.Columns.Add("SQLUser", GetType(String))
+                            dtClientConfig.Columns.Add("SQLPW", GetType(String))
+                            dtClientConfig.Columns.Add("DBName", GetType(String))
+                            dtClientConfig.Columns.Add("Laufwerk", GetType(String))
+                            dtClientConfig.Columns.Add("UNCPath", GetType(String))
                         End If
 
 
-                        Dim dr As DataRow = oResultX5Kasse.NewRow
+                        Dim dr As DataRow = dtClientConfig.NewRow
                         dr("Mandantname") = strMandant
                         dr("SQLServer") = moRestorConfig.DBServer.Replace("localhost", Network.clsNetwork.GetHostName)
                         dr("DBName") = sTargetDB
@@ -956,7 +950,7 @@ Wiederholung:
                         dr("sqlPW") = moRestorConfig.DBPasswort
                         dr("Laufwerk") = moConfig.NetzlaufwerkBuchstabe
                         dr("UNCPath") = "\\" & Network.clsNetwork.GetHostName & "\X5Database"
-                        oResultX5Kasse.Rows.Add(dr)
+                        dtClientConfig.Rows.Add(dr)
 
                     End If
 
@@ -984,9 +978,9 @@ Wiederholung:
                     'Wenn zip
                     arZipFiles = New ArrayList
                     ' "POS" plus the name matches the inner archive written by BackupX5POS.
-                    arZipFiles.Add("POS" & kvpSich.Mandantenname & ".zip")
+                    arZipFiles.Add("POS" & sichSatz.Mandantenname & ".zip")
 
-                    AddLog("  Dekomprimierung Datenbank (DB" & kvpSich.Mandantenname & ")")
+                    AddLog("  Dekomprimierung Datenbank (DB" & sichSatz.Mandantenname & ")")
                     iCounterBackupFiles += 1
                     RaiseEvent Progress(iCounterBackupFiles, moRestorConfig.FilesToRestore.Count * 3, "Wiederherstellungsvorgang Mandant: " & strMandant & "(Datenbank)")
 
@@ -997,13 +991,13 @@ Wiederholung:
                     End If
 
                     If zRestore.DeCompressFiles(moConfig.BackupPath, Tools.clsPath.Temp & "\WELROLOR\Dasi", arZipFiles) Then
-                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Erfolgreiche Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
 
 
                         bSuccess = True
 
                     Else
-                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & kvpSich.Mandantenname & ".zip)")
+                        AddLog("    Fehlgeschlagene Dekomprimierung der Datenbank (DB" & sichSatz.Mandantenname & ".zip)")
                         AddLog("        Log:")
 
                         For Each logtext As String In zRestore.LogFile
@@ -1032,7 +1026,7 @@ Wiederholung:
                         End If
                         AddLog("Dekomprimiere Datenbank aus Datensicherung")
 
-                        zRestore.ZipFile = Tools.clsPath.Temp & "\WELROLOR\Dasi\POS" & kvpSich.Mandantenname & ".zip"
+                        zRestore.ZipFile = Tools.clsPath.Temp & "\WELROLOR\Dasi\POS" & sichSatz.Mandantenname & ".zip"
                         bSuccess = zRestore.DeCompress(Tools.clsPath.Temp & "\WELROLOR\Dasi")
 
                         AddLog("Ermittel MDB Datei...")
@@ -1076,7 +1070,7 @@ Wiederholung:
             Next
 
             ' The client configuration program (005) reads this table from welrolorX5Config.xml.
-            If Not oResultX5Kasse Is Nothing Then oResultX5Kasse.WriteXml(moConfig.AutoConfigPath & "welrolorX5Config.xml")
+            If Not dtClientConfig Is Nothing Then dtClientConfig.WriteXml(moConfig.AutoConfigPath & "welrolorX5Config.xml")
         Catch ex As Exception
             AddLog("Fehler: ")
             AddLog(ex.Message)
@@ -1091,17 +1085,8 @@ Wiederholung:
             If Not arZipFiles Is Nothing Then
                 arZipFiles = Nothing
             End If
-            If Not sicherungssatz Is Nothing Then
-                sicherungssatz = Nothing
-            End If
-            If Not oResultX5Kasse Is Nothing Then
-                oResultX5Kasse = Nothing
-            End If
-            If Not oResult Is Nothing Then
-                oResult = Nothing
-            End If
-            If Not FiBackup Is Nothing Then
-                FiBackup = Nothing
+            If Not dtClientConfig Is Nothing Then
+                dtClientConfig = Nothing
             End If
             ' This is raised on success and on failure. It carries bSuccess as it stood for
             ' the last entry processed.
@@ -1124,7 +1109,7 @@ Wiederholung:
                     If Directory.GetFiles(dirname, "*.lst").Length < 5 Then
                         strPrintserverRoot = GetPrintserverRoot(dirname)
                     Else
-                        strPrintserverRoot = dirname.ToString
+                        strPrintserverRoot = dirname
                     End If
                     If strPrintserverRoot.Length <> 0 Then Exit For
                 Next
@@ -1295,7 +1280,7 @@ keine_Pfad:
                 AddLog("----")
             Else
                 ' Temp may end with a backslash, and the doubled separator is collapsed here.
-                For Each sFileName As String In System.IO.Directory.GetFiles(Convert.ToString(Tools.clsPath.Temp & "\WELROLOR\Dasi\").Replace("\\", "\"), "*.bak")
+                For Each sFileName As String In System.IO.Directory.GetFiles((Tools.clsPath.Temp & "\WELROLOR\Dasi\").Replace("\\", "\"), "*.bak")
                     DBExist = True
 
                     ' In a DataTable expression, single quotes are escaped by doubling them.
@@ -1352,7 +1337,7 @@ keine_Pfad:
 
                     ' Every .bak found in the temp folder is restored under the current name,
                     ' one after another.
-                    dbTarget = X5Backup.clsX5MandantenInfo.RestoreX5DB(CStr(sFileName), Mandantenname, moRestorConfig.DBServer, moRestorConfig.DBUser, moRestorConfig.DBPasswort, NewMDB)
+                    dbTarget = X5Backup.clsX5MandantenInfo.RestoreX5DB(sFileName, Mandantenname, moRestorConfig.DBServer, moRestorConfig.DBUser, moRestorConfig.DBPasswort, NewMDB)
 
 
 
@@ -1382,7 +1367,7 @@ keine_Pfad:
 
                     ' The .bak is deleted once it is restored. The temp folder is shared, so a
                     ' leftover .bak would be restored again for the next client.
-                    File.Delete(CStr(sFileName))
+                    File.Delete(sFileName)
 
                 Next
                 ' The return value is the RestoreX5DB result for the last .bak found. It stays
@@ -1659,7 +1644,7 @@ keine_Pfad:
             ' The archive counts as a backup when any entry name contains ".conf" or ".job".
             ' Otherwise the result is False.
             For Each zFile As String In zLookAt.Browse(sFilename)
-                If zFile.Contains(".conf") Or zFile.Contains(".conf") Or zFile.Contains(".job") Then
+                If zFile.Contains(".conf") Or zFile.Contains(".job") Then
                     Return True
                 End If
             Next
@@ -1693,7 +1678,7 @@ keine_Pfad:
             ' is rejected at the end.
             For Each sFile As String In zUpAck.Browse(moConfig.BackupPath)
 
-                If sFile.Contains(".conf") Or sFile.Contains(".conf") Or sFile.Contains(".job") Then
+                If sFile.Contains(".conf") Or sFile.Contains(".job") Then
                     AddLog("Konfiguration gefunden für Mandant: " & sFile.Replace(".conf", ""))
 
                     If ZipFiles Is Nothing Then
@@ -1808,19 +1793,19 @@ skipSicherungsConfig:
 
 
                         Else
-                            Throw New Exception("Die Backupdatei konnte nicht entpackt werden, anscheinend ist das Archiv defekt.", New Exception("101610000004"))
+                            Throw New Exception("Die Backupdatei konnte nicht entpackt werden, anscheinend ist das Archiv defekt.", New Exception(CStr(TDBACKUP_ERR_Backup_DEFEKT)))
                         End If
 
                     Else
-                        Throw New Exception("Es bestehen keine Schreibrechte auf den temporären Ordner, bitte zuerst korrigieren!", New Exception("101610000005"))
+                        Throw New Exception("Es bestehen keine Schreibrechte auf den temporären Ordner, bitte zuerst korrigieren!", New Exception(CStr(TDBACKUP_ERR_Backup_NOWRITERIGHTSONTEMP)))
                     End If
 
                 End If
 
             Else
-                ' Code "101600003003" in the inner exception marks an archive without
+                ' TDBACKUP_ERR_Backup_NOTTERRA in the inner exception marks an archive without
                 ' configuration entries.
-                Throw New Exception("Das ausgewählte Archiv ist kein WELROLOR Datensicherungsarchiv!", New Exception("101600003003"))
+                Throw New Exception("Das ausgewählte Archiv ist kein WELROLOR Datensicherungsarchiv!", New Exception(CStr(TDBACKUP_ERR_Backup_NOTTERRA)))
             End If
 
         Catch ex As Exception
@@ -2039,7 +2024,7 @@ skipSicherungsConfig:
 
         Dim diTemp As DirectoryInfo
         Dim fiTemp As FileInfo
-        Dim RadixMandantenID As Integer = 0
+        Dim iMandantIndex As Integer = 0
         Dim success As Boolean = False
         Dim Sicherungen As ArrayList = New ArrayList
 
@@ -2064,13 +2049,13 @@ skipSicherungsConfig:
                 diTemp = New DirectoryInfo(Tools.clsPath.Temp & "\WELROLOR\Dasi")
                 If diTemp.Exists Then
                     'Backuping Database(s)
-                    RadixMandantenID = 0
+                    iMandantIndex = 0
                     AddLog("Sichere ausgewählte Datenbanken")
                     RaiseEvent Progress(1, 4, "Sichern der Datenbanken (je nach Datenbank, kann dieser Vorgang einige Minuten dauern)")
 
                     For Each Mandant As Integer In moConfig.X5Catalogs
 
-                        RaiseEvent Progress(1, 4, "Sichern der Datenbanken " & (RadixMandantenID + 1) & " von " & moConfig.X5Catalogs.Count & " (je nach Datenbank, kann dieser Vorgang einige Minuten dauern)")
+                        RaiseEvent Progress(1, 4, "Sichern der Datenbanken " & (iMandantIndex + 1) & " von " & moConfig.X5Catalogs.Count & " (je nach Datenbank, kann dieser Vorgang einige Minuten dauern)")
 
                         AddLog("  Erstelle Backup von Datenbank " & X5Backup.clsX5MandantenInfo.GetMandantenName(Mandant))
                         ' A client that cannot be saved is only logged, and no .conf is
@@ -2168,7 +2153,7 @@ skipSicherungsConfig:
 
                         End If
 
-                        RadixMandantenID += 1
+                        iMandantIndex += 1
 
                     Next
 
@@ -2221,7 +2206,7 @@ skipSicherungsConfig:
 
                         AddLog("  Komprimiere Formularpfad beendet")
 
-                        Dim blnW As Boolean = False
+                        Dim blnFound As Boolean = False
 
                         ' The items are Objects in an ArrayList, so MandantID and printserver
                         ' are late-bound here. Only the file name of the archive is stored,
@@ -2229,12 +2214,12 @@ skipSicherungsConfig:
                         For i As Integer = 0 To Sicherungen.Count - 1
                             If Sicherungen(i).MandantID = dRow("MandantID") Then
                                 Sicherungen(i).printserver = New FileInfo(zKomprimiere.ZipFile).Name
-                                blnW = True
+                                blnFound = True
                                 Exit For
                             End If
                         Next
 
-                        If blnW = False Then
+                        If blnFound = False Then
 
                             Dim sConfig As clsSicherungsSatzConfig = New clsSicherungsSatzConfig
 
@@ -2343,8 +2328,8 @@ skipSicherungsConfig:
                     LogText &= Environment.NewLine & strTempError
                 Next
             End If
-            For Each X5Mandantnevt As String In X5Backup.clsX5MandantenInfo.Errors
-                LogText &= Environment.NewLine & X5Mandantnevt
+            For Each sX5Error As String In X5Backup.clsX5MandantenInfo.Errors
+                LogText &= Environment.NewLine & sX5Error
             Next
 
             AddLog("----")
@@ -2376,7 +2361,7 @@ skipSicherungsConfig:
     <Description("Kopieren von Dateien")>
     Private Function CopyFile(ByVal SourceFile As String, ByVal Destination As String) As Boolean
 
-        Dim befFS As FileStream = Nothing
+        Dim quelleFS As FileStream = Nothing
         Dim zielFS As FileStream = Nothing
         Dim buffer() As Byte
 
@@ -2386,7 +2371,7 @@ skipSicherungsConfig:
 
         Dim started As Double = 0
         Dim lastSpeed As Double = 0
-        Dim BackupSatz As Double = 0
+        Dim dblProzent As Double = 0
         Try
             ' A missing source returns False and leaves the destination untouched. An existing
             ' destination is deleted before the copy starts.
@@ -2395,7 +2380,7 @@ skipSicherungsConfig:
                     File.Delete(Destination)
                 End If
 
-                befFS = New FileStream(SourceFile, FileMode.Open, FileAccess.Read)
+                quelleFS = New FileStream(SourceFile, FileMode.Open, FileAccess.Read)
                 zielFS = New FileStream(Destination, FileMode.Create)
 
                 ' The chunk size starts at 1024 bytes. When a batch takes longer than the one
@@ -2403,17 +2388,17 @@ skipSicherungsConfig:
                 ' bytes. The first check always grows, because started is 0.
                 While DataLength <> 0
                     ReDim buffer(Sect - 1)
-                    DataLength = befFS.Read(buffer, 0, buffer.Length)
+                    DataLength = quelleFS.Read(buffer, 0, buffer.Length)
 
                     If DataLength > 0 Then
                         zielFS.Write(buffer, 0, DataLength)
                         ' The percentage is the bytes written against the source length. For
                         ' example, 512 of 2048 bytes gives 25. An empty source ends the loop
                         ' on the first read, so no division takes place.
-                        BackupSatz = ((zielFS.Length * Convert.ToDouble(100)) / befFS.Length)
+                        dblProzent = ((zielFS.Length * Convert.ToDouble(100)) / quelleFS.Length)
 
                         ' Underprogress takes Integer, so the percentage is rounded.
-                        Underprogress(BackupSatz, 100)
+                        Underprogress(dblProzent, 100)
 
                         bytesTransfered += DataLength
 
@@ -2435,9 +2420,9 @@ skipSicherungsConfig:
         Catch ex As Exception
             Throw ex
         Finally
-            If befFS Is Nothing = False Then
-                befFS.Close()
-                befFS = Nothing
+            If quelleFS Is Nothing = False Then
+                quelleFS.Close()
+                quelleFS = Nothing
             End If
             If zielFS Is Nothing = False Then
                 zielFS.Close()
@@ -2484,11 +2469,10 @@ skipSicherungsConfig:
     ''' </summary>
     Private Sub AddLog(ByVal txt As String)
         Try
-            If marError Is Nothing Then
-                marError = New ArrayList
+            If marLog Is Nothing Then
+                marLog = New ArrayList
             End If
-            Dim pack = DateTime.Now & ": " & txt
-            marError.Add(pack)
+            marLog.Add(DateTime.Now & ": " & txt)
         Catch ex As Exception
 
         End Try
@@ -2528,7 +2512,7 @@ skipSicherungsConfig:
 
         mblnIsBurning = False
         RaiseEvent EndBackup(Not failed)
-        ' Setting the WithEvents field to Nothing detaches the Handles methods. CDREcorders
+        ' Setting the WithEvents field to Nothing detaches the Handles methods. CDRecorders
         ' creates a fresh burner on its next call.
         moBurner = Nothing
     End Sub
@@ -2537,7 +2521,7 @@ skipSicherungsConfig:
         If txt <> "" Then
             ' Abort is passed as a literal, so a handler cannot cancel the burn through this
             ' event.
-            RaiseEvent ZipProgress(Percent, "Backup CD wird erstellt", "Backup CD wird erstellt", CLng(0), CLng(0), Zip.clsZip.eZipMethod.Compress, False)
+            RaiseEvent ZipProgress(Percent, "Backup CD wird erstellt", "Backup CD wird erstellt", 0, 0, Zip.clsZip.eZipMethod.Compress, False)
         End If
     End Sub
 
@@ -2715,13 +2699,13 @@ skipSicherungsConfig:
             If moConfig.FTPPasswort <> "" Then
                 If moConfig.FTPUser <> "" Then
                     If moConfig.FTPServer <> "" Then
-                        Dim lue As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
-                        AddHandler lue.progress, AddressOf FTPAction
-                        lue.AddFileToDelete(filename, "/")
+                        Dim ftp As New Network.FTP.clsFTP(moConfig.FTPServer, moConfig.FTPUser, moConfig.FTPPasswort, 21, "/")
+                        AddHandler ftp.progress, AddressOf FTPAction
+                        ftp.AddFileToDelete(filename, "/")
 
-                        ' DoFileEvents must return -1 for success. Every exception, including
+                        ' DoFileEvents must return Erfolgreich for success. Every exception, including
                         ' the ones thrown below, ends in the empty Catch and gives False.
-                        FTPDeleteFile = (CInt(lue.DoFileEvents(False)) = -1)
+                        FTPDeleteFile = (ftp.DoFileEvents(False) = Network.FTP.clsFTP.FTPResults.Erfolgreich)
                     Else
                         AddLog("Es wurde kein FTP Host angegeben!")
                         Throw New Exception("Es wurde kein FTP Host angegeben!")
