@@ -1,5 +1,4 @@
 Imports WELROLOR.Registry
-Imports WELROLOR.Error
 
 Imports System.Security.Principal
 

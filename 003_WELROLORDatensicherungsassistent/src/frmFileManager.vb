@@ -2,11 +2,9 @@ Imports System
 Imports System.Data
 Imports System.ComponentModel
 Imports System.Windows.Forms
-Imports WELROLOR.Tools.Multitasking
 Imports WELROLOR.Tools
 Imports WELROLOR.Backup
 Imports System.IO
-Imports tdZip.clsUnzip
 Public Class frmFileManager
     Private mstrFolder As String = "/"
     Private mblnShowFiles As Boolean = False
