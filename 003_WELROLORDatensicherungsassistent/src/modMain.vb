@@ -106,7 +106,7 @@ Module modMain
                     End If
                 End If
             Else
-                Dim ofrmCheck As New CheckFunctionalityvb
+                Dim ofrmCheck As New CheckFunctionality
                 ofrmCheck.ShowDialog()
             End If
         Catch ex As Exception

@@ -242,7 +242,7 @@ Public Class AssistentTests
     <Fact>
     Public Sub Check_PrueftDieFTPVerbindung()
         ImThread(Sub()
-                     Dim ofrm As New CheckFunctionalityvb
+                     Dim ofrm As New CheckFunctionality
                      ofrm.Show()
                      CType(Feld(ofrm, "txtFTPServer"), TextBox).Text = "localhost"
                      CType(Feld(ofrm, "txtFTPUser"), TextBox).Text = "welrolor"
@@ -263,7 +263,7 @@ Public Class AssistentTests
         ' die Dateien von GetTempFileName
         Dim vorher As String() = Directory.GetFiles(Path.GetTempPath, "tmp*.tmp")
         ImThread(Sub()
-                     Dim ofrm As New CheckFunctionalityvb
+                     Dim ofrm As New CheckFunctionality
                      ofrm.Show()
                      CType(Feld(ofrm, "txtFTPServer"), TextBox).Text = "localhost"
                      ' ohne Benutzername bricht schon der erste Upload ab: Fehlermeldungen, dann "Abbruch Fehler"

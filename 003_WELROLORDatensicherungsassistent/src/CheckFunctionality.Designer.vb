@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class CheckFunctionalityvb
+Partial Class CheckFunctionality
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -197,7 +197,7 @@ Partial Class CheckFunctionalityvb
         Me.Button1.Text = "Start FTP Test"
         Me.Button1.UseVisualStyleBackColor = True
         '
-        'CheckFunctionalityvb
+        'CheckFunctionality
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -205,7 +205,7 @@ Partial Class CheckFunctionalityvb
         Me.Controls.Add(Me.GroupBox2)
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.StatusStrip1)
-        Me.Name = "CheckFunctionalityvb"
+        Me.Name = "CheckFunctionality"
         Me.Text = "Supportbereich Datensicherungsassistent"
         Me.StatusStrip1.ResumeLayout(False)
         Me.StatusStrip1.PerformLayout()

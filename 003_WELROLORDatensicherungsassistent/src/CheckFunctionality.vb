@@ -1,7 +1,7 @@
 Imports WELROLOR.Network.FTP
 Imports WELROLOR.Backup
 Imports WELROLOR
-Public Class CheckFunctionalityvb
+Public Class CheckFunctionality
 
     Private WithEvents moBackup As New clsBackup(Application.StartupPath)
     Private WithEvents _ftp As clsFTP
@@ -226,7 +226,7 @@ Public Class CheckFunctionalityvb
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub CheckFunctionalityvb_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub CheckFunctionality_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' GetFiles returns only the files directly in the startup folder, not subfolders.
         Dim strFolders() As String = System.IO.Directory.GetFiles(Application.StartupPath)
         For Each strFolder As String In strFolders
