@@ -210,7 +210,7 @@ Public Class CheckFunctionality
         Try
             Dim f As New System.IO.FileStream(filename, IO.FileMode.Create)
 
-            SetState(0, length, "Erstelle Dummy Datei " & Tools.clsMath.GetReadableSize(length, 1024, 0))
+            SetState(0, length, "Erstelle Dummy Datei " & Tools.clsMath.GetReadableSize(length, 1024, Tools.clsMath.eUmwandlungspraefix.Automatisch))
             f.Write(ba, 0, ba.Length)
             f.Close()
             Return True
