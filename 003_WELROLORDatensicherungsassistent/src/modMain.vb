@@ -166,7 +166,7 @@ Module modMain
             Else
                 AddToEventLog(" ERR Code: 101600000001" & Environment.NewLine & "Es wurde keine Datei angegeben um den Verbosemode nutzen zu können." &
                               Environment.NewLine & "Programm wird beendet", EventLogEntryType.Error)
-                Throw New Exception("Sie müssen eine Backupkonfigurationsdatei angeben, um den Verbosemodus zu nutzen!", New Exception(CStr(101600000002L)))
+                Throw New Exception("Sie müssen eine Backupkonfigurationsdatei angeben, um den Verbosemodus zu nutzen!", New Exception("101600000002"))
             End If
         Catch ex As Exception
             Dim za As String
