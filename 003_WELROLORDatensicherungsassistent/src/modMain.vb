@@ -226,39 +226,39 @@ Module modMain
     End Sub
 
     Private Sub ParseCommands()
-        Dim as_ As String
+        Dim astr As String
         ' The first argument is the program path. Each argument takes only the first branch whose
         ' substring matches, so the order of these checks decides which switch wins.
-        For Each as_ In Environment.GetCommandLineArgs()
-            If as_.ToLower.Contains("/restore") Then
+        For Each astr In Environment.GetCommandLineArgs()
+            If astr.ToLower.Contains("/restore") Then
                 mblnRestore = True
-            ElseIf as_.ToLower.Contains("/reg") Then
+            ElseIf astr.ToLower.Contains("/reg") Then
                 Dim ofrm As Form1 = New Form1
                 ' /reg opens its dialog modally while parsing, before any other window is created.
                 ofrm.ShowDialog()
-            ElseIf as_.ToLower.Contains("/verbose") Or as_.ToLower.Contains("/run") Then
+            ElseIf astr.ToLower.Contains("/verbose") Or astr.ToLower.Contains("/run") Then
                 mblnVerbose = True
-            ElseIf as_.ToLower.Contains("/mandant") Or as_.ToLower.Contains("/mandant") Then
+            ElseIf astr.ToLower.Contains("/mandant") Or astr.ToLower.Contains("/mandant") Then
                 ' Only the text after the first "=" is used, e.g. "/mandant=12" adds "12". The
                 ' list is created even when the value is not numeric, so it can exist with no
                 ' entries.
-                If as_.Split("=").Length > 1 Then
-                    If as_.Split("=")(1).Length >= 1 Then
+                If astr.Split("=").Length > 1 Then
+                    If astr.Split("=")(1).Length >= 1 Then
                         If marMandantToSave Is Nothing Then marMandantToSave = New ArrayList
-                        If Tools.clsVB6.IsNumeric(as_.Split("=")(1)) Then
-                            marMandantToSave.Add(as_.Split("=")(1))
+                        If Tools.clsVB6.IsNumeric(astr.Split("=")(1)) Then
+                            marMandantToSave.Add(astr.Split("=")(1))
                         End If
                     End If
                 End If
-            ElseIf as_.ToLower.Contains("/debug") Then
+            ElseIf astr.ToLower.Contains("/debug") Then
                 mofrmDebug = New frmDebug
                 mofrmDebug.Visible = True
-            ElseIf as_.ToLower.Contains("/manager") Then
+            ElseIf astr.ToLower.Contains("/manager") Then
                 mblnFileManager = True
-            ElseIf as_.ToLower.Contains("/check") Then
+            ElseIf astr.ToLower.Contains("/check") Then
                 mblnCheck = True
-            ElseIf as_.EndsWith("buj") Or as_.EndsWith("bjb") Then
-                If System.IO.File.Exists(as_) Then mstrJobFile = as_
+            ElseIf astr.EndsWith("buj") Or astr.EndsWith("bjb") Then
+                If System.IO.File.Exists(astr) Then mstrJobFile = astr
             End If
         Next
     End Sub
