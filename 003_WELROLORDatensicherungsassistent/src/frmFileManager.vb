@@ -208,7 +208,7 @@ Public Class frmFileManager
     End Sub
 
     Private Sub txtUser_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txtUser.KeyUp
-        If (e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Enter) Then
+        If e.KeyCode = Keys.Enter Then
             If txtPassword.Text.Length = 0 Then
                 txtPassword.Focus()
             Else
@@ -220,7 +220,7 @@ Public Class frmFileManager
     End Sub
 
     Private Sub txtPassword_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txtPassword.KeyUp
-        If (e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Enter) Then
+        If e.KeyCode = Keys.Enter Then
             If txtUser.Text.Length = 0 Then
                 txtUser.Focus()
                 Exit Sub

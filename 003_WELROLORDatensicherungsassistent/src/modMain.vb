@@ -238,7 +238,7 @@ Module modMain
                 ofrm.ShowDialog()
             ElseIf astr.ToLower.Contains("/verbose") Or astr.ToLower.Contains("/run") Then
                 mblnVerbose = True
-            ElseIf astr.ToLower.Contains("/mandant") Or astr.ToLower.Contains("/mandant") Then
+            ElseIf astr.ToLower.Contains("/mandant") Then
                 ' Only the text after the first "=" is used, e.g. "/mandant=12" adds "12". The
                 ' list is created even when the value is not numeric, so it can exist with no
                 ' entries.
