@@ -61,8 +61,7 @@ Public Class frmFileManager
             If ShowFiles Then
                 ' Lists the server a second time so that zip files come after all folders. Other
                 ' files are never shown.
-                Dim tab As DataTable = mobackup.getFTPDirectorys(Path)
-                For Each r As DataRow In tab.Rows
+                For Each r As DataRow In mobackup.getFTPDirectorys(Path).Rows
                     If r(2) = "file" AndAlso r(1).ToString.EndsWith("zip") Then
                         Dim newrow As DataRow = dt.NewRow
                         newrow(0) = r(1)
