@@ -228,10 +228,9 @@ Public Class CheckFunctionality
     ''' <remarks></remarks>
     Private Sub CheckFunctionality_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' GetFiles returns only the files directly in the startup folder, not subfolders.
-        Dim strFolders() As String = System.IO.Directory.GetFiles(Application.StartupPath)
-        For Each strFolder As String In strFolders
-            If System.IO.File.Exists(strFolder) Then
-                Dim objFI As New System.IO.FileInfo(strFolder)
+        For Each strFile As String In System.IO.Directory.GetFiles(Application.StartupPath)
+            If System.IO.File.Exists(strFile) Then
+                Dim objFI As New System.IO.FileInfo(strFile)
                 lstVersion.Items.Add(objFI.Name)
             End If
         Next
