@@ -2,11 +2,9 @@ Imports System
 Imports System.Data
 Imports System.ComponentModel
 Imports System.Windows.Forms
-Imports WELROLOR.Tools.Multitasking
 Imports WELROLOR.Tools
 Imports WELROLOR.Backup
 Imports System.IO
-Imports tdZip.clsUnzip
 Public Class frmFileManager
     Private mstrFolder As String = "/"
     Private mblnShowFiles As Boolean = False
@@ -63,8 +61,7 @@ Public Class frmFileManager
             If ShowFiles Then
                 ' Lists the server a second time so that zip files come after all folders. Other
                 ' files are never shown.
-                Dim tab As DataTable = mobackup.getFTPDirectorys(Path)
-                For Each r As DataRow In tab.Rows
+                For Each r As DataRow In mobackup.getFTPDirectorys(Path).Rows
                     If r(2) = "file" AndAlso r(1).ToString.EndsWith("zip") Then
                         Dim newrow As DataRow = dt.NewRow
                         newrow(0) = r(1)
@@ -210,7 +207,7 @@ Public Class frmFileManager
     End Sub
 
     Private Sub txtUser_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txtUser.KeyUp
-        If (e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Enter) Then
+        If e.KeyCode = Keys.Enter Then
             If txtPassword.Text.Length = 0 Then
                 txtPassword.Focus()
             Else
@@ -222,7 +219,7 @@ Public Class frmFileManager
     End Sub
 
     Private Sub txtPassword_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txtPassword.KeyUp
-        If (e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Enter) Then
+        If e.KeyCode = Keys.Enter Then
             If txtUser.Text.Length = 0 Then
                 txtUser.Focus()
                 Exit Sub

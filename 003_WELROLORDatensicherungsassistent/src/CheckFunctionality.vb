@@ -1,7 +1,7 @@
 Imports WELROLOR.Network.FTP
 Imports WELROLOR.Backup
 Imports WELROLOR
-Public Class CheckFunctionalityvb
+Public Class CheckFunctionality
 
     Private WithEvents moBackup As New clsBackup(Application.StartupPath)
     Private WithEvents _ftp As clsFTP
@@ -210,7 +210,7 @@ Public Class CheckFunctionalityvb
         Try
             Dim f As New System.IO.FileStream(filename, IO.FileMode.Create)
 
-            SetState(0, length, "Erstelle Dummy Datei " & Tools.clsMath.GetReadableSize(length, 1024, 0))
+            SetState(0, length, "Erstelle Dummy Datei " & Tools.clsMath.GetReadableSize(length, 1024, Tools.clsMath.eUmwandlungspraefix.Automatisch))
             f.Write(ba, 0, ba.Length)
             f.Close()
             Return True
@@ -226,12 +226,11 @@ Public Class CheckFunctionalityvb
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub CheckFunctionalityvb_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub CheckFunctionality_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' GetFiles returns only the files directly in the startup folder, not subfolders.
-        Dim strFolders() As String = System.IO.Directory.GetFiles(Application.StartupPath)
-        For Each strFolder As String In strFolders
-            If System.IO.File.Exists(strFolder) Then
-                Dim objFI As New System.IO.FileInfo(strFolder)
+        For Each strFile As String In System.IO.Directory.GetFiles(Application.StartupPath)
+            If System.IO.File.Exists(strFile) Then
+                Dim objFI As New System.IO.FileInfo(strFile)
                 lstVersion.Items.Add(objFI.Name)
             End If
         Next
