@@ -707,7 +707,7 @@ Public Class clsFTP
         Dim positiveBytes As Long = 0
         Dim fileSize As Long
         Dim dblFileStart As Double
-        Dim upsLast As Double
+        Dim dblLetzteDauer As Double
         Try
             If mstrHost.Length = 0 Then
                 AddError(New Exception("Es wurde kein FTP Server angegeben!", New Exception("100670000005")))
@@ -764,15 +764,15 @@ Public Class clsFTP
                     positiveBytes += blockSizeReaded
                     Call BerechnerUebertragungsZeit(ReadedBytes, oFileSTR.Length)
                     If positiveBytes >= 1024 Then
-                        If upsLast < Date.Now.ToOADate - dblFileStart Then
+                        If dblLetzteDauer < Date.Now.ToOADate - dblFileStart Then
                             BlockSize += 512
-                        ElseIf upsLast > Date.Now.ToOADate - dblFileStart Then
+                        ElseIf dblLetzteDauer > Date.Now.ToOADate - dblFileStart Then
                             BlockSize -= 512
                         End If
 
                         If BlockSize <= 50 Then BlockSize = 1024
 
-                        upsLast = Date.Now.ToOADate - dblFileStart       'Weil THREAD/PROZESS/ZEIT abhängig
+                        dblLetzteDauer = Date.Now.ToOADate - dblFileStart       'Weil THREAD/PROZESS/ZEIT abhängig
                         dblFileStart = Date.Now.ToOADate
                         positiveBytes = 0
                         mintByteBlock = CInt(BlockSize)
@@ -1015,7 +1015,7 @@ Public Class clsFTP
         Dim BlockSize As Long = 1024
         Dim positiveBytes As Long = 0
         Dim dblFileStart As Double
-        Dim upsLast As Double
+        Dim dblLetzteDauer As Double
 
         Try
             If mstrHost.Length = 0 Then
@@ -1075,9 +1075,9 @@ Public Class clsFTP
                             End Try
 
                             If positiveBytes >= 1024 Then
-                                If upsLast < Date.Now.ToOADate - dblFileStart Then
+                                If dblLetzteDauer < Date.Now.ToOADate - dblFileStart Then
                                     BlockSize += 512
-                                ElseIf upsLast > Date.Now.ToOADate - dblFileStart Then
+                                ElseIf dblLetzteDauer > Date.Now.ToOADate - dblFileStart Then
                                     BlockSize -= 512
                                 End If
 
@@ -1087,7 +1087,7 @@ Public Class clsFTP
                                     BlockSize = 1024
                                 End If
 
-                                upsLast = Date.Now.ToOADate - dblFileStart       'Weil THREAD/PROZESS/ZEIT abhängig
+                                dblLetzteDauer = Date.Now.ToOADate - dblFileStart       'Weil THREAD/PROZESS/ZEIT abhängig
                                 dblFileStart = Date.Now.ToOADate
                                 mintByteBlock = CInt(BlockSize)
                                 positiveBytes = 0
@@ -1682,15 +1682,15 @@ Public Class clsFTP
     End Sub
 
     Private Sub BerechnerUebertragungsZeit(ByVal readedbytes As Long, ByVal FileLenght As Long)
-        Dim ups As Double
+        Dim dblRestzeit As Double
         Static dblFS As Double = Date.Now.ToOADate
-        Dim totalUps As Double
+        Dim dblRestzeitSumme As Double
         Dim cnter As Long = 0
         Try
-            ups = Date.Now.ToOADate - dblFS
+            dblRestzeit = Date.Now.ToOADate - dblFS
 
-            ups = ups * ((FileLenght - readedbytes) / mintByteBlock)
-            mdblTimeRemain = ups
+            dblRestzeit = dblRestzeit * ((FileLenght - readedbytes) / mintByteBlock)
+            mdblTimeRemain = dblRestzeit
             If marTimeRemain Is Nothing Then marTimeRemain = New ArrayList
 
             If marTimeRemain.Count >= 50 Then marTimeRemain = New ArrayList
@@ -1699,10 +1699,10 @@ Public Class clsFTP
 
             For Each obj As Object In marTimeRemain
                 cnter += 1
-                totalUps += CDbl(obj)
+                dblRestzeitSumme += CDbl(obj)
             Next
-            totalUps /= cnter
-            mdblTimeRemain = totalUps
+            dblRestzeitSumme /= cnter
+            mdblTimeRemain = dblRestzeitSumme
 
             dblFS = Date.Now.ToOADate
         Catch ex As Exception
