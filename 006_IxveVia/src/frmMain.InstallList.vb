@@ -150,8 +150,8 @@ Partial Public Class frmMain
 
             If Not modtInstall Is Nothing Then
                 'Remove each Mandant Programs
-                Dim riP As New ArrayList
-                Dim ieP As New ArrayList
+                Dim arGesehen As New ArrayList
+                Dim arEntfernen As New ArrayList
                 Dim dr As DataRow
 
                 modtInstall.DefaultView.Sort = "progid"
@@ -161,16 +161,16 @@ Partial Public Class frmMain
                 ' unless the program is installed per Mandant. Per-Mandant rows are kept once for
                 ' each parameter, that is for each Mandant and the server copy.
                 For Each dr In modtInstall.Rows
-                    If Not riP.Contains(dr("progid")) Then
-                        riP.Add(dr("progid"))
+                    If Not arGesehen.Contains(dr("progid")) Then
+                        arGesehen.Add(dr("progid"))
                     Else
-                        If Not Install4EachMandant(dr) OrElse riP.Contains(dr("progid") & " " & dr("parameter")) Then ieP.Add(dr)
+                        If Not Install4EachMandant(dr) OrElse arGesehen.Contains(dr("progid") & " " & dr("parameter")) Then arEntfernen.Add(dr)
                     End If
-                    riP.Add(dr("progid") & " " & dr("parameter"))
+                    arGesehen.Add(dr("progid") & " " & dr("parameter"))
                 Next
                 ' Removal waits until after the loop because removing rows while enumerating
                 ' modtInstall.Rows would break the enumeration.
-                For Each dr In ieP
+                For Each dr In arEntfernen
                     modtInstall.Rows.Remove(dr)
                 Next
             End If
