@@ -1671,12 +1671,12 @@ keine_Pfad:
         Try
 
             Dim conf As clsSicherungsSatzConfig
-            Dim zUpAck As New Zip.clsZip
+            Dim zUnpack As New Zip.clsZip
             AddLog("Suche Konfigurationsdateien")
 
             ' Only the .conf and .job entries are extracted. Without any of them, the archive
             ' is rejected at the end.
-            For Each sFile As String In zUpAck.Browse(moConfig.BackupPath)
+            For Each sFile As String In zUnpack.Browse(moConfig.BackupPath)
 
                 If sFile.Contains(".conf") Or sFile.Contains(".job") Then
                     AddLog("Konfiguration gefunden für Mandant: " & sFile.Replace(".conf", ""))
@@ -1722,10 +1722,10 @@ keine_Pfad:
 
                     If diTemp.Exists Then
                         If moConfig.Encrypt Then
-                            zUpAck.Password = CRYPPWD
+                            zUnpack.Password = CRYPPWD
                         End If
 
-                        If zUpAck.DeCompressFiles(moConfig.BackupPath, TemporaererPfad, ZipFiles) Then
+                        If zUnpack.DeCompressFiles(moConfig.BackupPath, TemporaererPfad, ZipFiles) Then
 
                             'dekomprimierung erfolgreich
                             'Dateien lesen
@@ -1769,7 +1769,7 @@ skipSicherungsConfig:
                                         conf.Mandantenname = conf.Backupname.Substring(3)
                                     End If
 
-                                    For Each strFileName As String In zUpAck.Browse(moConfig.BackupPath)
+                                    For Each strFileName As String In zUnpack.Browse(moConfig.BackupPath)
                                         If strFileName.Contains("X5_Formulare.zip") Then
                                             conf.Printserver = "X5_Formulare.zip"
                                             Exit For
@@ -1833,12 +1833,12 @@ skipSicherungsConfig:
 
         Try
 
-            Dim zUpAck As New Zip.clsZip
+            Dim zUnpack As New Zip.clsZip
 
             Dim diTemp As DirectoryInfo
             AddLog("Suche Konfigurationsdateien")
 
-            For Each sFile As String In zUpAck.Browse(moConfig.BackupPath)
+            For Each sFile As String In zUnpack.Browse(moConfig.BackupPath)
 
                 ' Contains also matches a client .conf whose name ends in "of", such as
                 ' Prof.conf. When several entries match, the last one wins.
@@ -1870,13 +1870,13 @@ skipSicherungsConfig:
                     'Daten entpacken
 
                     If moConfig.Encrypt Then
-                        zUpAck.Password = CRYPPWD
+                        zUnpack.Password = CRYPPWD
                     End If
 
 
                     ' Only the file named exactly of.conf is read. The result is an empty
                     ' table when it is missing, unreadable, or holds more than one table.
-                    If zUpAck.DeCompressFiles(moConfig.BackupPath, TemporaererPfad, ar) Then
+                    If zUnpack.DeCompressFiles(moConfig.BackupPath, TemporaererPfad, ar) Then
 
                         'dekomprimierung erfolgreich
                         'Dateien lesen
